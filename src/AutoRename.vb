@@ -416,13 +416,13 @@ Public Class AutoRename
         End If
         ' The lengths are read as strings and converted implicitly into the Integer fields, so a
         ' stored non-numeric value throws during Load.
-        _contentfield = MyGetSetting("BralaTor Systems", "Win2PDF", "PDFAutoRenameDefinedContentField", "", RegistryValueOptions.None)
-        _searchfield = MyGetSetting("BralaTor Systems", "Win2PDF", "PDFAutoRenameDefinedSearchField", "", RegistryValueOptions.None)
-        _searchfield2 = MyGetSetting("BralaTor Systems", "Win2PDF", "PDFAutoRenameDefinedSearchField2", "", RegistryValueOptions.None)
-        _searchfield3 = MyGetSetting("BralaTor Systems", "Win2PDF", "PDFAutoRenameDefinedSearchField3", "", RegistryValueOptions.None)
-        _searchfieldlen = MyGetSetting("BralaTor Systems", "Win2PDF", "PDFAutoRenameDefinedSearchFieldLen", "0", RegistryValueOptions.None)
-        _searchfield2len = MyGetSetting("BralaTor Systems", "Win2PDF", "PDFAutoRenameDefinedSearchField2Len", "0", RegistryValueOptions.None)
-        _searchfield3len = MyGetSetting("BralaTor Systems", "Win2PDF", "PDFAutoRenameDefinedSearchField3Len", "0", RegistryValueOptions.None)
+        _contentfield = DesktopModule.MyGetSetting("BralaTor Systems", "Win2PDF", "PDFAutoRenameDefinedContentField", "", RegistryValueOptions.None)
+        _searchfield = DesktopModule.MyGetSetting("BralaTor Systems", "Win2PDF", "PDFAutoRenameDefinedSearchField", "", RegistryValueOptions.None)
+        _searchfield2 = DesktopModule.MyGetSetting("BralaTor Systems", "Win2PDF", "PDFAutoRenameDefinedSearchField2", "", RegistryValueOptions.None)
+        _searchfield3 = DesktopModule.MyGetSetting("BralaTor Systems", "Win2PDF", "PDFAutoRenameDefinedSearchField3", "", RegistryValueOptions.None)
+        _searchfieldlen = DesktopModule.MyGetSetting("BralaTor Systems", "Win2PDF", "PDFAutoRenameDefinedSearchFieldLen", "0", RegistryValueOptions.None)
+        _searchfield2len = DesktopModule.MyGetSetting("BralaTor Systems", "Win2PDF", "PDFAutoRenameDefinedSearchField2Len", "0", RegistryValueOptions.None)
+        _searchfield3len = DesktopModule.MyGetSetting("BralaTor Systems", "Win2PDF", "PDFAutoRenameDefinedSearchField3Len", "0", RegistryValueOptions.None)
         ' The label keeps "Not defined" unless the field yields text.
         If _contentfield.Length > 0 And (Not IsNothing(_pdf)) Then
             _contentfieldsample = CopyPageObjects.GetTextFromField(_pdf, _contentfield)

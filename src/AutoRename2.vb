@@ -571,18 +571,18 @@ Public Class AutoRename2
     Private Sub AutoRename_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.txtUserDefined.Text = AutoNameConfig.MyGetValue("Win2PDF", "PDFAutoRenameUserDefined", "")
 
-        _contentfield = MyGetSetting("BriviRex", "Win2PDF", "PDFAutoRenameDefinedContentField", "", Microsoft.Win32.RegistryValueOptions.None)
-        _searchfield = MyGetSetting("BriviRex", "Win2PDF", "PDFAutoRenameDefinedSearchField", "", Microsoft.Win32.RegistryValueOptions.None)
-        _searchfield2 = MyGetSetting("BriviRex", "Win2PDF", "PDFAutoRenameDefinedSearchField2", "", Microsoft.Win32.RegistryValueOptions.None)
-        _searchfield3 = MyGetSetting("BriviRex", "Win2PDF", "PDFAutoRenameDefinedSearchField3", "", Microsoft.Win32.RegistryValueOptions.None)
+        _contentfield = DesktopModule.MyGetSetting("BriviRex", "Win2PDF", "PDFAutoRenameDefinedContentField", "", Microsoft.Win32.RegistryValueOptions.None)
+        _searchfield = DesktopModule.MyGetSetting("BriviRex", "Win2PDF", "PDFAutoRenameDefinedSearchField", "", Microsoft.Win32.RegistryValueOptions.None)
+        _searchfield2 = DesktopModule.MyGetSetting("BriviRex", "Win2PDF", "PDFAutoRenameDefinedSearchField2", "", Microsoft.Win32.RegistryValueOptions.None)
+        _searchfield3 = DesktopModule.MyGetSetting("BriviRex", "Win2PDF", "PDFAutoRenameDefinedSearchField3", "", Microsoft.Win32.RegistryValueOptions.None)
 
-        _searchfieldlen = MyGetSetting("BriviRex", "Win2PDF", "PDFAutoRenameDefinedSearchFieldLen", "0", Microsoft.Win32.RegistryValueOptions.None)
-        _searchfield2len = MyGetSetting("BriviRex", "Win2PDF", "PDFAutoRenameDefinedSearchField2Len", "0", Microsoft.Win32.RegistryValueOptions.None)
-        _searchfield3len = MyGetSetting("BriviRex", "Win2PDF", "PDFAutoRenameDefinedSearchField3Len", "0", Microsoft.Win32.RegistryValueOptions.None)
+        _searchfieldlen = DesktopModule.MyGetSetting("BriviRex", "Win2PDF", "PDFAutoRenameDefinedSearchFieldLen", "0", Microsoft.Win32.RegistryValueOptions.None)
+        _searchfield2len = DesktopModule.MyGetSetting("BriviRex", "Win2PDF", "PDFAutoRenameDefinedSearchField2Len", "0", Microsoft.Win32.RegistryValueOptions.None)
+        _searchfield3len = DesktopModule.MyGetSetting("BriviRex", "Win2PDF", "PDFAutoRenameDefinedSearchField3Len", "0", Microsoft.Win32.RegistryValueOptions.None)
 
-        _searchfielddir = MyGetSetting("BriviRex", "Win2PDF", "PDFAutoRenameDefinedSearchFieldDir", "0", Microsoft.Win32.RegistryValueOptions.None)
-        _searchfield2dir = MyGetSetting("BriviRex", "Win2PDF", "PDFAutoRenameDefinedSearchField2Dir", "0", Microsoft.Win32.RegistryValueOptions.None)
-        _searchfield3dir = MyGetSetting("BriviRex", "Win2PDF", "PDFAutoRenameDefinedSearchField3Dir", "0", Microsoft.Win32.RegistryValueOptions.None)
+        _searchfielddir = DesktopModule.MyGetSetting("BriviRex", "Win2PDF", "PDFAutoRenameDefinedSearchFieldDir", "0", Microsoft.Win32.RegistryValueOptions.None)
+        _searchfield2dir = DesktopModule.MyGetSetting("BriviRex", "Win2PDF", "PDFAutoRenameDefinedSearchField2Dir", "0", Microsoft.Win32.RegistryValueOptions.None)
+        _searchfield3dir = DesktopModule.MyGetSetting("BriviRex", "Win2PDF", "PDFAutoRenameDefinedSearchField3Dir", "0", Microsoft.Win32.RegistryValueOptions.None)
 
         ' Samples come from _pdf, the document the dialog was opened with, not from the folder's
         ' files.
@@ -595,11 +595,11 @@ Public Class AutoRename2
             _contentfieldsample = CopyPageObjects.GetTextFromField(_pdf, _contentfield)
         End If
 
-        _static_text1 = MyGetSetting("BriviRex", "Win2PDF", REGSTR_RENAME_TEXT1, "", Microsoft.Win32.RegistryValueOptions.None)
-        _static_text2 = MyGetSetting("BriviRex", "Win2PDF", REGSTR_RENAME_TEXT2, "", Microsoft.Win32.RegistryValueOptions.None)
-        _static_text3 = MyGetSetting("BriviRex", "Win2PDF", REGSTR_RENAME_TEXT3, "", Microsoft.Win32.RegistryValueOptions.None)
-        _static_text4 = MyGetSetting("BriviRex", "Win2PDF", REGSTR_RENAME_TEXT4, "", Microsoft.Win32.RegistryValueOptions.None)
-        _static_text5 = MyGetSetting("BriviRex", "Win2PDF", REGSTR_RENAME_TEXT5, "", Microsoft.Win32.RegistryValueOptions.None)
+        _static_text1 = DesktopModule.MyGetSetting("BriviRex", "Win2PDF", REGSTR_RENAME_TEXT1, "", Microsoft.Win32.RegistryValueOptions.None)
+        _static_text2 = DesktopModule.MyGetSetting("BriviRex", "Win2PDF", REGSTR_RENAME_TEXT2, "", Microsoft.Win32.RegistryValueOptions.None)
+        _static_text3 = DesktopModule.MyGetSetting("BriviRex", "Win2PDF", REGSTR_RENAME_TEXT3, "", Microsoft.Win32.RegistryValueOptions.None)
+        _static_text4 = DesktopModule.MyGetSetting("BriviRex", "Win2PDF", REGSTR_RENAME_TEXT4, "", Microsoft.Win32.RegistryValueOptions.None)
+        _static_text5 = DesktopModule.MyGetSetting("BriviRex", "Win2PDF", REGSTR_RENAME_TEXT5, "", Microsoft.Win32.RegistryValueOptions.None)
 
         For i As Integer = 0 To rename_formats.GetUpperBound(0)
             cboIncludeOption1.Items.Add(rename_formats(i, 0))

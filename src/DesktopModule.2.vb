@@ -17,7 +17,6 @@ Imports Tesseract
 Imports Win2PDF_Desktop.Win2PDFDesktop
 
 Partial Public Class DesktopModule
-    Public Const WIN2PDF_COMPANY As String = "BralaTor Systems"
 
 
     ''' <summary>

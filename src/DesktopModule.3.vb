@@ -8,10 +8,7 @@ Imports Win2PDF_Desktop.StartupModule
 
 Partial Public Class DesktopModule
 
-    Public Const WIN2PDF_DOCOTIC_LICENSE As String = "YOUR_DOCOTIC_LICENSE_KEY"
-    Public Const WIN2PDF_DOCOTIC_LICENSE_COMPANY As String = "YOUR_DOCOTIC_LICENSE_COMPANY"
 
-    Public Const OCR_REQUIRED_ERROR As String = "This feature requires the Win2PDF OCR add-on available at www.pdfaddons.example/download/ocr"
 
     Public Shared Function SetContentField(PrinterName As String, pdfFileName As String, password As String) As Boolean
         Dim bretv As Boolean = False

@@ -15,10 +15,7 @@ Imports System.Runtime.InteropServices
 
 Partial Public Class DesktopModule
 
-    Public Const WIN2PDF_DOCOTIC_LICENSE = "XXXXX-XXXXX-XXXXX-XXXXX-XXXXX"
-    Public Const WIN2PDF_DOCOTIC_LICENSE_COMPANY = "YOUR_COMPANY_NAME"
 
-    Public Const LICENSE_ERROR = "This feature requires an activated license of Win2PDF. Contact support@pdfvendor.example for a 30 day trial license."
 
 #Region "PDF Parameters"
 

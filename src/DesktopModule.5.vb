@@ -7,17 +7,13 @@ Imports System.Management
 
 Partial Public Class DesktopModule
 
-    Public Const ERROR_BAD_FORMAT As Integer = &HB
 
-    Public Const WIN2PDF_REGISTRY_KEY As String = "HKEY_CURRENT_USER\Software\BralaTor Systems\Win2PDF"
     Private Const WIN2PDF_EXTRACTDIRECTORY As String = "PDFExtractFolder"
     Private Const WIN2PDF_PAGESFROM As String = "PDFPagesFrom"
     Private Const WIN2PDF_PAGESTO As String = "PDFPagesTo"
     Private Const WIN2PDF_APPENDDIRECTORY As String = "PDFAppendFolder"
     Private Const WIN2PDF_PREPENDDIRECTORY As String = "PDFPrependFolder"
-    Public Const WIN2PDF_DOCOTIC_LICENSE_COMPANY As String = "YOUR-DOCOTIC-LICENSE-COMPANY"
 
-    Public Const WIN2PDF_COMPANY = "BralaTor Systems"
 
     Public Shared Sub HandlePDFVerb(verb As String, PagesFrom As Long, PagesTo As Long, filename As String,
                              NumPages As Long)
@@ -388,7 +384,7 @@ Partial Public Class DesktopModule
         ' continuations therefore do not need the calling UI thread, and GetResult rethrows the
         ' original exception rather than an AggregateException.
         Task.Run(Async Function()
-                     Await HtmlToPDF(address, pdffile, paperSize, timeout, marginleft, margintop, marginright,
+                     Await convertUrlToPdfAsync(address, pdffile, interactive, paperSize, timeout, marginleft, margintop, marginright,
                                            marginbottom, headertemplate, footertemplate)
                  End Function).GetAwaiter().GetResult()
 

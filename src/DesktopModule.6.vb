@@ -6,14 +6,10 @@ Imports BitMiracle.Docotic.Pdf
 
 Partial Public Class DesktopModule
 
-    Public Const ERROR_BAD_FORMAT = 11
 
 
-    Public Const WIN2PDF_DOCOTIC_LICENSE = "YOUR_DOCOTIC_LICENSE_KEY"
-    Public Const WIN2PDF_DOCOTIC_LICENSE_COMPANY = "YOUR_DOCOTIC_LICENSE_COMPANY"
 
 
-    Public Const WIN2PDF_COMPANY = "BralaTor Systems"
     Private Shared Function PrintFileNameToWin2PDF(filename As String, outfilename As String, waitforcomplete As Boolean) As Boolean
         Dim retval As Boolean = True
         ' Direct conversion is tried first; the printer route is used only when it fails.
@@ -190,7 +186,7 @@ Partial Public Class DesktopModule
         Try
             ' Deletes only files in the temp folder with the .win2pdftemp extension, so a caller's
             ' original input is never removed.
-            If inputfile.Length > 0 AndAlso Path.GetDirectoryName(inputfile).Equals(Path.GetTempPath) AndAlso Path.GetExtension(inputfile).Equals(".win2pdftemp") AndAlso File.Exists(inputfile) Then
+            If inputfile.Length > 0 AndAlso Path.GetDirectoryName(inputfile).Equals(Path.GetDirectoryName(Path.GetTempPath)) AndAlso Path.GetExtension(inputfile).Equals(".win2pdftemp") AndAlso File.Exists(inputfile) Then
                 File.Delete(inputfile)
             End If
         Catch ex As Exception

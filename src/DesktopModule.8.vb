@@ -16,9 +16,9 @@ Imports System.Printing.IndexedProperties
 Imports BitMiracle.Docotic.Pdf
 Imports BitMiracle.Docotic.Pdf.HtmlToPdf
 
-Partial Public Module DesktopModule
+Partial Public Class DesktopModule
 
-    Private Async Function convertUrlToPdfAsync(urlString As String, pdfFileName As String, interactive As Boolean, paperSize As String,
+    Private Shared Async Function convertUrlToPdfAsync(urlString As String, pdfFileName As String, interactive As Boolean, paperSize As String,
                                         timeout As Integer, marginleft As Integer, margintop As Integer, marginright As Integer, marginbottom As Integer,
                                          headertemplate As String, footertemplate As String) As Task(Of Boolean)
 
@@ -130,4 +130,4 @@ Partial Public Module DesktopModule
 
     End Function
 
-End Module
+End Class

@@ -105,7 +105,7 @@ Partial Public Class DesktopModule
     ''' write.
     ''' </summary>
     Public Shared Function IsRunAsAdmin() As Boolean
-        Dim windowsIdentity = WindowsIdentity.GetCurrent()
+        Dim windowsIdentity As WindowsIdentity = WindowsIdentity.GetCurrent()
         Dim windowsPrincipal = New WindowsPrincipal(windowsIdentity)
         Return windowsPrincipal.IsInRole(WindowsBuiltInRole.Administrator)
     End Function

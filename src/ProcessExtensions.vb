@@ -42,7 +42,14 @@ Public Class ProcessExtensions
     End Function
 
     Public Shared Function GetParentProcess(process As Process) As Process
-        Return FindPidFromIndexedProcessName(FindIndexedProcessName(process.Id))
+        Try
+            Return FindPidFromIndexedProcessName(FindIndexedProcessName(process.Id))
+        Catch When IO.File.Exists("/proc/" & process.Id & "/stat")
+            ' Where the counters give no parent (pid 0), the parent's pid is the second field after
+            ' the ")" that closes the process name in /proc/<pid>/stat.
+            Dim stat As String = IO.File.ReadAllText("/proc/" & process.Id & "/stat")
+            Return Process.GetProcessById(CInt(stat.Substring(stat.LastIndexOf(")"c) + 2).Split(" "c)(1)))
+        End Try
     End Function
 
     Public Shared Function GetParentProcessName(process As Process) As String

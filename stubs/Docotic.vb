@@ -1,0 +1,849 @@
+' Stand-in for the outside PDF library (BitMiracle.Docotic.Pdf): the members the program calls.
+' Opening, page editing, document information, bookmarks and saving hand on to PDFsharp; text
+' extraction hands on to PdfPig. The parts still to come are in Docotic.Pending.vb.
+Imports System.IO
+Imports System.Text
+Imports System.Text.RegularExpressions
+Imports PdfSharp.Drawing
+Imports PdfSharp.Fonts
+Imports PdfSharp.Pdf.IO
+Imports UglyToad.PdfPig.DocumentLayoutAnalysis.TextExtractor
+Imports PS = PdfSharp.Pdf
+Imports Pig = UglyToad.PdfPig
+
+Namespace BitMiracle.Docotic
+    Public NotInheritable Class LicenseManager
+        ''' <summary>Accepted and ignored: the stand-in needs no licence.</summary>
+        Public Shared Sub AddLicenseData(licenseKey As String, licensee As String)
+        End Sub
+    End Class
+End Namespace
+
+Namespace BitMiracle.Docotic.Pdf
+
+    Public Enum PdfVersion
+        Version10 = 10
+        Version11 = 11
+        Version12 = 12
+        Version13 = 13
+        Version14 = 14
+        Version15 = 15
+        Version16 = 16
+        Version17 = 17
+    End Enum
+
+    Public Enum PdfEncryptionAlgorithm
+        None
+        Rc4_40
+        Rc4_128
+        Aes_128
+        Aes_256
+        Aes256Bit = Aes_256
+    End Enum
+
+    Public Enum PdfRotation
+        None = 0
+        Rotate90 = 90
+        Rotate180 = 180
+        Rotate270 = 270
+    End Enum
+
+    Public Enum PdfPageMode
+        UseNone
+        UseOutlines
+    End Enum
+
+    ''' <summary>The PDF/A level a document claims in its XMP metadata.</summary>
+    Public Enum PdfPdfaConformance
+        None
+        PdfA1a
+        PdfA1b
+        PdfA2a
+        PdfA2b
+        PdfA2u
+        PdfA3a
+        PdfA3b
+        PdfA3u
+    End Enum
+
+    ''' <summary>Compared with PdfPdfaConformance by value (DesktopModule.3.vb uses this name).</summary>
+    Public Enum PdfaConformance
+        None
+    End Enum
+
+    ''' <summary>The permission bits of a PDF /P entry.</summary>
+    <Flags>
+    Public Enum PdfPermissionFlags
+        All = &HF3C
+    End Enum
+
+    Public Class IncorrectPasswordException
+        Inherits Exception
+        Public Sub New(message As String, inner As Exception)
+            MyBase.New(message, inner)
+        End Sub
+    End Class
+
+    Public Class UnexpectedStructureException
+        Inherits Exception
+        Public Sub New(message As String, inner As Exception)
+            MyBase.New(message, inner)
+        End Sub
+    End Class
+
+    Public NotInheritable Class PdfStandardDecryptionHandler
+        Friend ReadOnly Password As String
+        Public Sub New(password As String)
+            Me.Password = If(password, "")
+        End Sub
+    End Class
+
+    Public NotInheritable Class PdfPermissions
+        Private Const Print As Integer = 4, Modify As Integer = 8, Copy As Integer = 16, Assemble As Integer = 1024
+
+        Friend Sub New(flags As PdfPermissionFlags, isOwner As Boolean)
+            Me.Flags = flags
+            Me.IsOwner = isOwner
+        End Sub
+
+        Public Property Flags As PdfPermissionFlags
+        Public ReadOnly Property IsOwner As Boolean
+        Public ReadOnly Property PrintDocument As Boolean
+            Get
+                Return (Flags And Print) <> 0
+            End Get
+        End Property
+        Public ReadOnly Property ModifyContents As Boolean
+            Get
+                Return (Flags And Modify) <> 0
+            End Get
+        End Property
+        Public ReadOnly Property CopyContents As Boolean
+            Get
+                Return (Flags And Copy) <> 0
+            End Get
+        End Property
+        Public ReadOnly Property AssembleDocument As Boolean
+            Get
+                Return (Flags And Assemble) <> 0
+            End Get
+        End Property
+    End Class
+
+    Public Class PdfEncryptionInfo
+        Friend Sub New(algorithm As PdfEncryptionAlgorithm)
+            Me.Algorithm = algorithm
+        End Sub
+        Public ReadOnly Property Algorithm As PdfEncryptionAlgorithm
+    End Class
+
+    ''' <summary>Encryption by passwords (the /Standard security handler).</summary>
+    Public NotInheritable Class PdfStandardEncryptionInfo
+        Inherits PdfEncryptionInfo
+        Friend Sub New(algorithm As PdfEncryptionAlgorithm)
+            MyBase.New(algorithm)
+        End Sub
+    End Class
+
+    Public NotInheritable Class PdfTextExtractionOptions
+        Public Property WithFormatting As Boolean = True
+        Public Property SkipInvisibleText As Boolean
+    End Class
+
+    Public NotInheritable Class PdfSaveOptions
+        Public Property UpdateCreator As Boolean = True
+        ''' <summary>When False, the Producer set in Info is written as it is.</summary>
+        Public Property UpdateProducer As Boolean = True
+        Public Property ProducePdfA As Boolean
+        ''' <summary>Accepted; PDFsharp writes a classic cross-reference table either way.</summary>
+        Public Property UseObjectStreams As Boolean = True
+        ''' <summary>The version written in the file header; Nothing keeps the document's.</summary>
+        Public Property Version As PdfVersion?
+        Public Property EncryptionHandler As PdfStandardEncryptionHandler
+    End Class
+
+    Partial Public NotInheritable Class PdfDocument
+        Implements IDisposable
+
+        Private Shared ReadOnly Latin1 As Encoding = Encoding.GetEncoding(28591)
+        Private _doc As PS.PdfDocument
+        ' Unencrypted bytes that _doc was read from; stale once _changed is set.
+        Private _bytes As Byte()
+        Private _changed As Boolean
+        Private ReadOnly _source As Byte()
+        Private ReadOnly _password As String = ""
+        Private ReadOnly _version As Integer
+        Private ReadOnly _permissions As New PdfPermissions(PdfPermissionFlags.All, True)
+        Private _modifiedDate As Date?
+        Private _modifiedDateRead As Boolean
+        Private _pig As Pig.PdfDocument
+        Private ReadOnly _pages As New List(Of PdfPage)
+
+        ''' <summary>A new document with one empty page.</summary>
+        Public Sub New()
+            Me.New(New PS.PdfDocument())
+            AddPage()
+        End Sub
+
+        Public Sub New(path As String)
+            Me.New(path, New PdfStandardDecryptionHandler(""))
+        End Sub
+
+        Public Sub New(path As String, handler As PdfStandardDecryptionHandler)
+            _source = File.ReadAllBytes(path)
+            _password = If(handler Is Nothing, "", handler.Password)
+            Dim header = Regex.Match(Latin1.GetString(_source, 0, Math.Min(_source.Length, 1024)), "%PDF-(\d)\.(\d)")
+            If Not header.Success Then
+                Throw New UnexpectedStructureException("Unexpected PDF structure: no PDF header in " & path, Nothing)
+            End If
+            Dim encrypt = EncryptDictionary(_source)
+            Try
+                _doc = PdfReader.Open(New MemoryStream(_source), _password, PdfDocumentOpenMode.Modify)
+                If encrypt Is Nothing Then _bytes = _source
+            Catch ex As PdfReaderException When encrypt IsNot Nothing
+                ' PDFsharp edits only with the owner password: with the user password, the pages
+                ' go into a new document and the /P entry limits what is granted.
+                Dim imported As PS.PdfDocument
+                Try
+                    imported = PdfReader.Open(New MemoryStream(_source), _password, PdfDocumentOpenMode.Import)
+                Catch ex2 As PdfReaderException
+                    Throw New IncorrectPasswordException("The password is incorrect: " & ex2.Message, ex2)
+                End Try
+                _doc = New PS.PdfDocument()
+                For Each page As PS.PdfPage In imported.Pages
+                    _doc.AddPage(page)
+                Next
+                For Each key In {"/Title", "/Author", "/Subject", "/Keywords", "/Creator", "/Producer", "/CreationDate", "/ModDate"}
+                    If imported.Info.Elements.ContainsKey(key) Then _doc.Info.Elements(key) = imported.Info.Elements(key).Clone()
+                Next
+                _changed = True
+                Dim flags = CInt(DictionaryNumber(encrypt, "P", -1) And PdfPermissionFlags.All)
+                ' Revision 2 has no assembly bit: modifying covers it.
+                If DictionaryNumber(encrypt, "R", 2) = 2 AndAlso (flags And 8) <> 0 Then flags = flags Or 1024
+                _permissions = New PdfPermissions(flags, False)
+            Catch ex As Exception When Not TypeOf ex Is IncorrectPasswordException
+                Throw New UnexpectedStructureException("Unexpected PDF structure: " & ex.Message, ex)
+            End Try
+            _version = CInt(header.Groups(1).Value) * 10 + CInt(header.Groups(2).Value)
+            Dim catalogVersion = Regex.Match(_doc.Internals.Catalog.Elements.GetName("/Version"), "(\d)\.(\d)")
+            If catalogVersion.Success Then _version = Math.Max(_version, CInt(catalogVersion.Groups(1).Value) * 10 + CInt(catalogVersion.Groups(2).Value))
+            BindPages()
+        End Sub
+
+        Private Sub New(doc As PS.PdfDocument)
+            _doc = doc
+            _version = doc.Version
+            _changed = True
+            BindPages()
+        End Sub
+
+        Friend ReadOnly Property Inner As PS.PdfDocument
+            Get
+                Return _doc
+            End Get
+        End Property
+
+        Private Sub BindPages()
+            _pages.Clear()
+            For Each page As PS.PdfPage In _doc.Pages
+                _pages.Add(New PdfPage(Me, page))
+            Next
+        End Sub
+
+        ''' <summary>Called by every change that alters pages or their content.</summary>
+        Friend Sub MarkChanged()
+            _changed = True
+            If _pig IsNot Nothing Then _pig.Dispose()
+            _pig = Nothing
+        End Sub
+
+#Region "Encryption dictionary"
+
+        ''' <summary>The text of the file's /Encrypt dictionary, or Nothing when it has none.</summary>
+        Private Shared Function EncryptDictionary(bytes As Byte()) As String
+            Dim text = Latin1.GetString(bytes)
+            Dim refs = Regex.Matches(text, "/Encrypt\s*(\d+)\s+(\d+)\s+R")
+            If refs.Count = 0 Then
+                Dim direct = Regex.Match(text, "/Encrypt\s*(<<.*?>>)", RegexOptions.Singleline)
+                Return If(direct.Success, direct.Groups(1).Value, Nothing)
+            End If
+            Dim last = refs(refs.Count - 1)
+            Dim objects = Regex.Matches(text, "(?<!\d)" & last.Groups(1).Value & "\s+" & last.Groups(2).Value & "\s+obj\b(.*?)endobj", RegexOptions.Singleline)
+            Return If(objects.Count = 0, "", objects(objects.Count - 1).Groups(1).Value)
+        End Function
+
+        Private Shared Function DictionaryNumber(dictionary As String, key As String, fallback As Long) As Long
+            Dim m = Regex.Match(dictionary, "/" & key & "\s*(-?\d+)")
+            Return If(m.Success, CLng(m.Groups(1).Value), fallback)
+        End Function
+
+        ''' <summary>Nothing when the file is not encrypted.</summary>
+        Public Shared Function GetEncryptionInfo(path As String) As PdfEncryptionInfo
+            Dim bytes = File.ReadAllBytes(path)
+            If Not Latin1.GetString(bytes, 0, Math.Min(bytes.Length, 1024)).Contains("%PDF-") Then
+                Throw New UnexpectedStructureException("Unexpected PDF structure: no PDF header in " & path, Nothing)
+            End If
+            Dim dictionary = EncryptDictionary(bytes)
+            If dictionary Is Nothing Then Return Nothing
+            Dim algorithm As PdfEncryptionAlgorithm
+            Select Case DictionaryNumber(dictionary, "V", 0)
+                Case 2
+                    algorithm = If(DictionaryNumber(dictionary, "Length", 40) > 40, PdfEncryptionAlgorithm.Rc4_128, PdfEncryptionAlgorithm.Rc4_40)
+                Case 4
+                    algorithm = If(dictionary.Contains("/AESV2"), PdfEncryptionAlgorithm.Aes_128, PdfEncryptionAlgorithm.Rc4_128)
+                Case 5
+                    algorithm = PdfEncryptionAlgorithm.Aes_256
+                Case Else
+                    algorithm = PdfEncryptionAlgorithm.Rc4_40
+            End Select
+            If Regex.IsMatch(dictionary, "/Filter\s*/Standard\b") Then Return New PdfStandardEncryptionInfo(algorithm)
+            Return New PdfEncryptionInfo(algorithm)
+        End Function
+
+#End Region
+
+#Region "Pages"
+
+        Public ReadOnly Property Pages As PdfPageCollection
+            Get
+                Return New PdfPageCollection(_pages)
+            End Get
+        End Property
+
+        Public ReadOnly Property PageCount As Integer
+            Get
+                Return _pages.Count
+            End Get
+        End Property
+
+        Public Function AddPage() As PdfPage
+            Return InsertPage(_pages.Count)
+        End Function
+
+        Public Function InsertPage(index As Integer) As PdfPage
+            Dim page As New PdfPage(Me, _doc.InsertPage(index))
+            _pages.Insert(index, page)
+            MarkChanged()
+            Return page
+        End Function
+
+        Public Sub RemovePage(index As Integer)
+            RemovePages(index, 1)
+        End Sub
+
+        Public Sub RemovePages(index As Integer, count As Integer)
+            For i As Integer = 1 To count
+                _doc.Pages.RemoveAt(index)
+                _pages.RemoveAt(index)
+            Next
+            MarkChanged()
+        End Sub
+
+        ''' <summary>A new document holding copies of count pages starting at index.</summary>
+        Public Function CopyPages(index As Integer, count As Integer) As PdfDocument
+            If index < 0 OrElse count < 0 OrElse index + count > _pages.Count Then Throw New ArgumentOutOfRangeException(NameOf(index))
+            Dim source = PdfReader.Open(New MemoryStream(CurrentBytes()), PdfDocumentOpenMode.Import)
+            Dim target As New PS.PdfDocument()
+            target.Version = Math.Max(12, Math.Min(20, _version))
+            For i As Integer = index To index + count - 1
+                target.AddPage(source.Pages(i))
+            Next
+            Return New PdfDocument(target)
+        End Function
+
+        ''' <summary>Adds all pages of another PDF file at the end.</summary>
+        Public Sub Append(path As String)
+            Dim source As PS.PdfDocument
+            Try
+                source = PdfReader.Open(New MemoryStream(File.ReadAllBytes(path)), "", PdfDocumentOpenMode.Import)
+            Catch ex As PdfReaderException When ex.Message.ToLowerInvariant().Contains("password")
+                Throw New IncorrectPasswordException("The password is incorrect: " & ex.Message, ex)
+            Catch ex As Exception
+                Throw New UnexpectedStructureException("Unexpected PDF structure: " & ex.Message, ex)
+            End Try
+            For Each page As PS.PdfPage In source.Pages
+                _pages.Add(New PdfPage(Me, _doc.AddPage(page)))
+            Next
+            MarkChanged()
+        End Sub
+
+        ''' <summary>Nothing to do: PDFsharp drops unreachable objects when it saves.</summary>
+        Public Sub RemoveUnusedResources()
+        End Sub
+
+#End Region
+
+#Region "Document properties"
+
+        Public ReadOnly Property Info As New PdfInfo(Me)
+
+        Public ReadOnly Property GrantedPermissions As PdfPermissions
+            Get
+                Return _permissions
+            End Get
+        End Property
+
+        ''' <summary>The version the file was opened with (header, or the catalog's /Version if higher).</summary>
+        Public ReadOnly Property Version As PdfVersion
+            Get
+                Return CType(Math.Max(10, Math.Min(17, _version)), PdfVersion)
+            End Get
+        End Property
+
+        Public Property PageMode As PdfPageMode
+            Get
+                Return If(_doc.PageMode = PS.PdfPageMode.UseOutlines, PdfPageMode.UseOutlines, PdfPageMode.UseNone)
+            End Get
+            Set(value As PdfPageMode)
+                _doc.PageMode = If(value = PdfPageMode.UseOutlines, PS.PdfPageMode.UseOutlines, PS.PdfPageMode.UseNone)
+            End Set
+        End Property
+
+        Public ReadOnly Property OutlineRoot As New PdfOutlineItem(Me, Nothing)
+
+        ''' <summary>Reads the pdfaid entries of the XMP metadata.</summary>
+        Public Function GetPdfaConformance() As PdfPdfaConformance
+            Dim metadata = _doc.Internals.Catalog.Elements.GetDictionary("/Metadata")
+            If metadata Is Nothing OrElse metadata.Stream Is Nothing Then Return PdfPdfaConformance.None
+            Dim xmp = Encoding.UTF8.GetString(metadata.Stream.UnfilteredValue)
+            Dim part = Regex.Match(xmp, "pdfaid:part\s*(?:=\s*[""']|>)\s*(\d)")
+            Dim level = Regex.Match(xmp, "pdfaid:conformance\s*(?:=\s*[""']|>)\s*([ABUabu])")
+            If Not part.Success Then Return PdfPdfaConformance.None
+            Dim name = "PdfA" & part.Groups(1).Value & If(level.Success, level.Groups(1).Value.ToLowerInvariant(), "b")
+            Dim result As PdfPdfaConformance
+            Return If([Enum].TryParse(name, result), result, PdfPdfaConformance.PdfA1b)
+        End Function
+
+        ''' <summary>Nothing to do: PDFsharp writes XMP metadata from Info when it saves.</summary>
+        Public Sub SyncMetadata(Optional updateModificationDate As Boolean = True)
+        End Sub
+
+        ''' <summary>The modification date stored in the opened file (PDFsharp resets it on opening).</summary>
+        Friend Function OriginalModifiedDate() As Date?
+            If Not _modifiedDateRead Then
+                _modifiedDateRead = True
+                If _source Is Nothing Then
+                    _modifiedDate = Nothing
+                Else
+                    Dim original = PdfReader.Open(New MemoryStream(_source), _password, PdfDocumentOpenMode.Import)
+                    If original.Info.Elements.ContainsKey("/ModDate") Then _modifiedDate = original.Info.ModificationDate
+                End If
+            End If
+            Return _modifiedDate
+        End Function
+
+#End Region
+
+#Region "Saving"
+
+        Public Sub Save(path As String)
+            Save(path, New PdfSaveOptions())
+        End Sub
+
+        Public Sub Save(path As String, options As PdfSaveOptions)
+            If options Is Nothing Then options = New PdfSaveOptions()
+            If options.EncryptionHandler IsNot Nothing Then Throw New NotImplementedException(PendingIssue.Encryption)
+            If options.ProducePdfA Then
+                ' PDFsharp 6.2.4 writes its own of these and fails on those read from a file.
+                _doc.Internals.Catalog.Elements.Remove("/ViewerPreferences")
+                _doc.Internals.Catalog.Elements.Remove("/OutputIntents")
+                _doc.SetPdfA()
+            End If
+            Dim bytes = Snapshot(Not options.UpdateProducer)
+            If options.Version.HasValue Then
+                bytes = CType(bytes.Clone(), Byte())
+                bytes(5) = CByte(AscW("0"c) + CInt(options.Version.Value) \ 10)
+                bytes(7) = CByte(AscW("0"c) + CInt(options.Version.Value) Mod 10)
+            End If
+            File.WriteAllBytes(path, bytes)
+        End Sub
+
+        ''' <summary>Unencrypted bytes of the document as it is now.</summary>
+        Friend Function CurrentBytes() As Byte()
+            If _bytes Is Nothing OrElse _changed Then Snapshot(True)
+            Return _bytes
+        End Function
+
+        ''' <summary>
+        ''' Writes the document and reads the result back, since PDFsharp writes a document only once.
+        ''' keepProducer undoes PDFsharp's own Producer entry.
+        ''' </summary>
+        Private Function Snapshot(keepProducer As Boolean) As Byte()
+            Dim producer = _doc.Info.Producer
+            Dim bytes As Byte()
+            Using stream As New MemoryStream()
+                _doc.Save(stream, False)
+                bytes = stream.ToArray()
+            End Using
+            If keepProducer Then RestoreProducer(bytes, producer)
+            _doc.Dispose()
+            _doc = PdfReader.Open(New MemoryStream(bytes), PdfDocumentOpenMode.Modify)
+            For i As Integer = 0 To _pages.Count - 1
+                _pages(i).Inner = _doc.Pages(i)
+            Next
+            _bytes = bytes
+            _changed = False
+            Return bytes
+        End Function
+
+        ''' <summary>
+        ''' PDFsharp writes its own name as Producer (with the set one as "Original"), in Info and XMP.
+        ''' Both are overwritten in place with the set value, padded with blanks so offsets stay valid.
+        ''' </summary>
+        Private Shared Sub RestoreProducer(bytes As Byte(), producer As String)
+            If producer.StartsWith(PdfSharp.PdfSharpProductVersionInformation.Title, StringComparison.Ordinal) Then Return
+            Dim written = PdfSharp.PdfSharpProductVersionInformation.Creator & If(producer = "", "", " (Original: " & producer & ")")
+            Dim xml = Function(s As String) s.Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;")
+            Replace(bytes, "/Producer" & PdfLiteral(written), "/Producer" & PdfLiteral(producer), Latin1)
+            Replace(bytes, "<pdf:Producer>" & xml(written) & "</pdf:Producer>", "<pdf:Producer>" & xml(producer) & "</pdf:Producer>", Encoding.UTF8)
+        End Sub
+
+        Private Shared Function PdfLiteral(s As String) As String
+            If s.Any(Function(c) AscW(c) > 255) Then
+                Return "<FEFF" & String.Concat(s.Select(Function(c) AscW(c).ToString("X4"))) & ">"
+            End If
+            Return "(" & s.Replace("\", "\\").Replace("(", "\(").Replace(")", "\)") & ")"
+        End Function
+
+        Private Shared Sub Replace(bytes As Byte(), find As String, replacement As String, encoding As Encoding)
+            Dim findBytes = encoding.GetBytes(find)
+            Dim newBytes = encoding.GetBytes(replacement)
+            If newBytes.Length > findBytes.Length Then Return
+            Dim text = Latin1.GetString(bytes)
+            Dim at = text.IndexOf(Latin1.GetString(findBytes), StringComparison.Ordinal)
+            While at >= 0
+                Array.Copy(newBytes, 0, bytes, at, newBytes.Length)
+                For i As Integer = newBytes.Length To findBytes.Length - 1
+                    bytes(at + i) = 32
+                Next
+                at = text.IndexOf(Latin1.GetString(findBytes), at + findBytes.Length, StringComparison.Ordinal)
+            End While
+        End Sub
+
+#End Region
+
+#Region "Text"
+
+        Friend Function TextPage(page As PdfPage) As Pig.Content.Page
+            If _pig Is Nothing Then _pig = Pig.PdfDocument.Open(CurrentBytes())
+            Return _pig.GetPage(_pages.IndexOf(page) + 1)
+        End Function
+
+#End Region
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            If _pig IsNot Nothing Then _pig.Dispose()
+            _pig = Nothing
+            _doc.Dispose()
+        End Sub
+    End Class
+
+    Public NotInheritable Class PdfPageCollection
+        Implements IEnumerable(Of PdfPage)
+
+        Private ReadOnly _pages As List(Of PdfPage)
+
+        Friend Sub New(pages As List(Of PdfPage))
+            _pages = pages
+        End Sub
+
+        Default Public ReadOnly Property Item(index As Integer) As PdfPage
+            Get
+                Return _pages(index)
+            End Get
+        End Property
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return _pages.Count
+            End Get
+        End Property
+
+        Public Function GetEnumerator() As IEnumerator(Of PdfPage) Implements IEnumerable(Of PdfPage).GetEnumerator
+            Return _pages.ToList().GetEnumerator()
+        End Function
+
+        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return GetEnumerator()
+        End Function
+    End Class
+
+    ''' <summary>Document information; dates are Nothing when the file has none.</summary>
+    Public NotInheritable Class PdfInfo
+        Private ReadOnly _owner As PdfDocument
+
+        Friend Sub New(owner As PdfDocument)
+            _owner = owner
+        End Sub
+
+        Private ReadOnly Property Info As PS.PdfDocumentInformation
+            Get
+                Return _owner.Inner.Info
+            End Get
+        End Property
+
+        Public Property Author As String
+            Get
+                Return Info.Author
+            End Get
+            Set(value As String)
+                Info.Author = value
+            End Set
+        End Property
+
+        Public Property Title As String
+            Get
+                Return Info.Title
+            End Get
+            Set(value As String)
+                Info.Title = value
+            End Set
+        End Property
+
+        Public Property Subject As String
+            Get
+                Return Info.Subject
+            End Get
+            Set(value As String)
+                Info.Subject = value
+            End Set
+        End Property
+
+        Public Property Keywords As String
+            Get
+                Return Info.Keywords
+            End Get
+            Set(value As String)
+                Info.Keywords = value
+            End Set
+        End Property
+
+        Public Property Creator As String
+            Get
+                Return Info.Creator
+            End Get
+            Set(value As String)
+                Info.Creator = value
+            End Set
+        End Property
+
+        Public Property Producer As String
+            Get
+                Return Info.Producer
+            End Get
+            Set(value As String)
+                Info.Elements.SetString("/Producer", If(value, ""))
+            End Set
+        End Property
+
+        Public ReadOnly Property CreationDate As Date?
+            Get
+                If Not Info.Elements.ContainsKey("/CreationDate") Then Return Nothing
+                Return Info.CreationDate
+            End Get
+        End Property
+
+        Public ReadOnly Property ModifiedDate As Date?
+            Get
+                Return _owner.OriginalModifiedDate()
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>A rectangle in PDF points: X and Y are its lower left corner.</summary>
+    Public Structure PdfRectangle
+        Public Sub New(x As Double, y As Double, width As Double, height As Double)
+            Me.X = x
+            Me.Y = y
+            Me.Width = width
+            Me.Height = height
+        End Sub
+
+        Public Property X As Double
+        Public Property Y As Double
+        Public Property Width As Double
+        Public Property Height As Double
+
+        Public Sub Inflate(dx As Double, dy As Double)
+            X -= dx
+            Y -= dy
+            Width += 2 * dx
+            Height += 2 * dy
+        End Sub
+
+        Public Function Contains(other As PdfRectangle) As Boolean
+            Return other.X >= X AndAlso other.Y >= Y AndAlso other.X + other.Width <= X + Width AndAlso other.Y + other.Height <= Y + Height
+        End Function
+
+        Public Shared Operator =(a As PdfRectangle, b As PdfRectangle) As Boolean
+            Return a.X = b.X AndAlso a.Y = b.Y AndAlso a.Width = b.Width AndAlso a.Height = b.Height
+        End Operator
+
+        Public Shared Operator <>(a As PdfRectangle, b As PdfRectangle) As Boolean
+            Return Not a = b
+        End Operator
+
+        Friend Shared Function FromPdfSharp(r As PS.PdfRectangle) As PdfRectangle
+            Return New PdfRectangle(r.X1, r.Y1, r.Width, r.Height)
+        End Function
+
+        Friend Function ToPdfSharp() As PS.PdfRectangle
+            Return New PS.PdfRectangle(New XPoint(X, Y), New XPoint(X + Width, Y + Height))
+        End Function
+    End Structure
+
+    Public Structure PdfPoint
+        Public Shared ReadOnly Empty As New PdfPoint()
+        Public Property X As Double
+        Public Property Y As Double
+    End Structure
+
+    Partial Public NotInheritable Class PdfPage
+        Private ReadOnly _owner As PdfDocument
+
+        Friend Sub New(owner As PdfDocument, page As PS.PdfPage)
+            _owner = owner
+            Inner = page
+        End Sub
+
+        Friend Property Inner As PS.PdfPage
+
+        Friend ReadOnly Property Owner As PdfDocument
+            Get
+                Return _owner
+            End Get
+        End Property
+
+        ''' <summary>The media box width in points (rotation does not swap width and height).</summary>
+        Public ReadOnly Property Width As Double
+            Get
+                Return Inner.Width.Point
+            End Get
+        End Property
+
+        Public ReadOnly Property Height As Double
+            Get
+                Return Inner.Height.Point
+            End Get
+        End Property
+
+        Public Property Rotation As PdfRotation
+            Get
+                Return CType(((Inner.Rotate Mod 360) + 360) Mod 360, PdfRotation)
+            End Get
+            Set(value As PdfRotation)
+                Inner.Rotate = CInt(value)
+                _owner.MarkChanged()
+            End Set
+        End Property
+
+        Public Property MediaBox As PdfRectangle
+            Get
+                Return PdfRectangle.FromPdfSharp(Inner.MediaBox)
+            End Get
+            Set(value As PdfRectangle)
+                Inner.MediaBox = value.ToPdfSharp()
+                _owner.MarkChanged()
+            End Set
+        End Property
+
+        ''' <summary>The crop box, or the media box when the page has none.</summary>
+        Public Property CropBox As PdfRectangle
+            Get
+                Return If(Inner.HasCropBox, PdfRectangle.FromPdfSharp(Inner.CropBox), MediaBox)
+            End Get
+            Set(value As PdfRectangle)
+                Inner.CropBox = value.ToPdfSharp()
+                _owner.MarkChanged()
+            End Set
+        End Property
+
+        Public ReadOnly Property Canvas As PdfCanvas
+            Get
+                Return New PdfCanvas(Me)
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The text in content order, its last line ended like the others so that pages written one
+        ''' after another stay apart; options.WithFormatting gives GetTextWithFormatting.
+        ''' </summary>
+        Public Function GetText(options As PdfTextExtractionOptions) As String
+            If options IsNot Nothing AndAlso options.WithFormatting Then Return GetTextWithFormatting()
+            Dim text = ContentOrderTextExtractor.GetText(_owner.TextPage(Me))
+            Return If(text.Length = 0 OrElse text.EndsWith(vbLf), text, text & vbCrLf)
+        End Function
+
+        ''' <summary>The text line by line, top to bottom, with the words of a line left to right; each line ends in a line break.</summary>
+        Public Function GetTextWithFormatting() As String
+            Dim words = _owner.TextPage(Me).GetWords().Where(Function(w) w.Text.Trim().Length > 0).
+                OrderByDescending(Function(w) w.BoundingBox.Bottom).ThenBy(Function(w) w.BoundingBox.Left).ToList()
+            Dim lines As New List(Of List(Of Pig.Content.Word))
+            Dim baseline As Double = Double.NaN
+            For Each word In words
+                If lines.Count = 0 OrElse Math.Abs(word.BoundingBox.Bottom - baseline) > Math.Max(1.0, word.BoundingBox.Height / 2) Then
+                    lines.Add(New List(Of Pig.Content.Word))
+                    baseline = word.BoundingBox.Bottom
+                End If
+                lines(lines.Count - 1).Add(word)
+            Next
+            Return String.Concat(lines.Select(Function(line) String.Join(" ", line.OrderBy(Function(w) w.BoundingBox.Left).Select(Function(w) w.Text)) & vbCrLf))
+        End Function
+    End Class
+
+    ''' <summary>A bookmark, or the outline root (the document's bookmark list).</summary>
+    Public NotInheritable Class PdfOutlineItem
+        Private ReadOnly _owner As PdfDocument
+        Private ReadOnly _outline As PS.PdfOutline
+
+        Friend Sub New(owner As PdfDocument, outline As PS.PdfOutline)
+            _owner = owner
+            _outline = outline
+        End Sub
+
+        Private ReadOnly Property Children As PS.PdfOutlineCollection
+            Get
+                Return If(_outline Is Nothing, _owner.Inner.Outlines, _outline.Outlines)
+            End Get
+        End Property
+
+        ''' <summary>Adds a bookmark to the zero-based page pageIndex.</summary>
+        Public Function AddChild(title As String, pageIndex As Integer) As PdfOutlineItem
+            Return New PdfOutlineItem(_owner, Children.Add(title, _owner.Pages(pageIndex).Inner, True))
+        End Function
+
+        Public Sub RemoveAllChildren()
+            Children.Clear()
+        End Sub
+    End Class
+
+    ''' <summary>Serves the DejaVu fonts of /usr/share/fonts/truetype/dejavu to PDFsharp.</summary>
+    Friend NotInheritable Class DejaVuFontResolver
+        Implements IFontResolver
+
+        Private Const Folder As String = "/usr/share/fonts/truetype/dejavu/"
+        Private Shared ReadOnly Lock As New Object()
+
+        ''' <summary>Sets the resolver once, unless one is set already or the fonts are missing.</summary>
+        Friend Shared Sub Install()
+            SyncLock Lock
+                If GlobalFontSettings.FontResolver Is Nothing AndAlso Directory.Exists(Folder) Then
+                    GlobalFontSettings.FontResolver = New DejaVuFontResolver()
+                End If
+            End SyncLock
+        End Sub
+
+        Public Function ResolveTypeface(familyName As String, isBold As Boolean, isItalic As Boolean) As FontResolverInfo Implements IFontResolver.ResolveTypeface
+            Dim family = familyName.ToLowerInvariant()
+            Dim face = If(family.Contains("mono") OrElse family.Contains("courier"), "DejaVuSansMono",
+                       If(family.Contains("serif") OrElse family.Contains("times"), "DejaVuSerif", "DejaVuSans"))
+            Dim style = If(isBold, "Bold", "") & If(isItalic, If(face = "DejaVuSerif", "Italic", "Oblique"), "")
+            Return New FontResolverInfo(If(style = "", face, face & "-" & style))
+        End Function
+
+        Public Function GetFont(faceName As String) As Byte() Implements IFontResolver.GetFont
+            Return File.ReadAllBytes(Folder & faceName & ".ttf")
+        End Function
+    End Class
+
+End Namespace
