@@ -395,10 +395,8 @@ Partial Public Class DesktopModule
         ' StreamWriter.
         If withFormatting = 2 Then
             If pagenum = -1 Then
-                For pagen = 0 To pdf.PageCount
-                    CopyPageObjects.ExportTextObjects(pdf, filenamedest, pagen)
-                Next
-            ElseIf 0 < pagenum And pagenum < pdf.PageCount Then
+                CopyPageObjects.ExportTextObjects(pdf, filenamedest, 0)
+            ElseIf 0 < pagenum And pagenum <= pdf.PageCount Then
                 CopyPageObjects.ExportTextObjects(pdf, filenamedest, pagenum)
             Else
                 DisplayError(String.Format("invalid page number for pdf, page number {0}, number of pages {1}", pagenum, pdf.PageCount), False)

@@ -1,6 +1,7 @@
 ' Stand-in for the outside PDF library (BitMiracle.Docotic.Pdf): the members the program calls.
 ' Opening, page editing, document information, bookmarks and saving hand on to PDFsharp; text
-' extraction hands on to PdfPig. The parts still to come are in Docotic.Pending.vb.
+' extraction and page objects hand on to PdfPig. The parts still to come are in Docotic.Pending.vb.
+Imports System.Collections.ObjectModel
 Imports System.IO
 Imports System.Text
 Imports System.Text.RegularExpressions
@@ -8,6 +9,7 @@ Imports PdfSharp.Drawing
 Imports PdfSharp.Fonts
 Imports PdfSharp.Pdf.IO
 Imports UglyToad.PdfPig.DocumentLayoutAnalysis.TextExtractor
+Imports UglyToad.PdfPig.DocumentLayoutAnalysis.WordExtractor
 Imports PS = PdfSharp.Pdf
 Imports Pig = UglyToad.PdfPig
 
@@ -650,7 +652,11 @@ Namespace BitMiracle.Docotic.Pdf
         End Property
     End Class
 
-    ''' <summary>A rectangle in PDF points: X and Y are its lower left corner.</summary>
+    ''' <summary>
+    ''' A rectangle in points. Page boxes (MediaBox, CropBox) are in PDF coordinates, X and Y being
+    ''' the lower left corner; page objects' bounds and the areas searched for text are in points from
+    ''' the page's top left corner with y growing downward, X and Y being the top left corner.
+    ''' </summary>
     Public Structure PdfRectangle
         Public Sub New(x As Double, y As Double, width As Double, height As Double)
             Me.X = x
@@ -675,6 +681,11 @@ Namespace BitMiracle.Docotic.Pdf
             Return other.X >= X AndAlso other.Y >= Y AndAlso other.X + other.Width <= X + Width AndAlso other.Y + other.Height <= Y + Height
         End Function
 
+        ''' <summary>True when the two overlap or touch.</summary>
+        Friend Function IntersectsWith(other As PdfRectangle) As Boolean
+            Return other.X <= X + Width AndAlso X <= other.X + other.Width AndAlso other.Y <= Y + Height AndAlso Y <= other.Y + other.Height
+        End Function
+
         Public Shared Operator =(a As PdfRectangle, b As PdfRectangle) As Boolean
             Return a.X = b.X AndAlso a.Y = b.Y AndAlso a.Width = b.Width AndAlso a.Height = b.Height
         End Operator
@@ -690,12 +701,30 @@ Namespace BitMiracle.Docotic.Pdf
         Friend Function ToPdfSharp() As PS.PdfRectangle
             Return New PS.PdfRectangle(New XPoint(X, Y), New XPoint(X + Width, Y + Height))
         End Function
+
+        ''' <summary>
+        ''' The upright box around PdfPig rectangles (which may be turned), from the page's top left
+        ''' corner, rounded like PdfPoint.FromPig.
+        ''' </summary>
+        Friend Shared Function FromPig(boxes As IEnumerable(Of Pig.Core.PdfRectangle), pageHeight As Double) As PdfRectangle
+            Dim corners = boxes.SelectMany(Function(r) {r.TopLeft, r.TopRight, r.BottomLeft, r.BottomRight}).Select(Function(c) PdfPoint.FromPig(c, pageHeight)).ToList()
+            Dim left = corners.Min(Function(c) c.X), top = corners.Min(Function(c) c.Y)
+            Return New PdfRectangle(left, top, Math.Round(corners.Max(Function(c) c.X) - left, 3), Math.Round(corners.Max(Function(c) c.Y) - top, 3))
+        End Function
     End Structure
 
     Public Structure PdfPoint
         Public Shared ReadOnly Empty As New PdfPoint()
         Public Property X As Double
         Public Property Y As Double
+
+        ''' <summary>
+        ''' A PdfPig page point, from the page's top left corner; rounded to a thousandth of a point so
+        ''' that the flip leaves no binary fractions such as 83.1559999999999.
+        ''' </summary>
+        Friend Shared Function FromPig(p As Pig.Core.PdfPoint, pageHeight As Double) As PdfPoint
+            Return New PdfPoint With {.X = Math.Round(p.X, 3), .Y = Math.Round(pageHeight - p.Y, 3)}
+        End Function
     End Structure
 
     Partial Public NotInheritable Class PdfPage
@@ -789,6 +818,30 @@ Namespace BitMiracle.Docotic.Pdf
             Next
             Return String.Concat(lines.Select(Function(line) String.Join(" ", line.OrderBy(Function(w) w.BoundingBox.Left).Select(Function(w) w.Text)) & vbCrLf))
         End Function
+
+        ''' <summary>
+        ''' The painted paths in drawing order, then the words (blank ones left out) in content order,
+        ''' all in points from the top left corner of the page as displayed (after /Rotate). Each
+        ''' object's clip region holds the page's clipping paths whose bounds overlap its own. Images
+        ''' are not included. Form XObjects and marked content always come flattened, whatever the
+        ''' options say.
+        ''' </summary>
+        Public Function GetObjects(options As PdfObjectExtractionOptions) As IList(Of PdfPageObject)
+            Dim page = _owner.TextPage(Me)
+            Dim height = page.Height
+            Dim clips = page.Paths.Where(Function(p) p.IsClipping).Select(Function(p) New PdfPath(p, height, PdfClipRegion.Empty)).ToList()
+            Dim regionOf = Function(bounds As PdfRectangle?) New PdfClipRegion(
+                clips.Where(Function(c) bounds.HasValue AndAlso c.Bounds.HasValue AndAlso c.Bounds.Value.IntersectsWith(bounds.Value)).ToList())
+            Dim objects As New List(Of PdfPageObject)
+            For Each path In page.Paths.Where(Function(p) Not p.IsClipping AndAlso (p.IsFilled OrElse p.IsStroked))
+                objects.Add(New PdfPath(path, height, regionOf(PdfPath.BoundsOf(path, height))))
+            Next
+            For Each word In page.GetWords(NearestNeighbourWordExtractor.Instance).Where(Function(w) w.Text.Trim().Length > 0)
+                Dim bounds = PdfRectangle.FromPig(word.Letters.Select(Function(l) l.BoundingBox), height)
+                objects.Add(New PdfTextData(word, bounds, regionOf(bounds)))
+            Next
+            Return objects
+        End Function
     End Class
 
     ''' <summary>A bookmark, or the outline root (the document's bookmark list).</summary>
@@ -816,6 +869,541 @@ Namespace BitMiracle.Docotic.Pdf
             Children.Clear()
         End Sub
     End Class
+
+#Region "Canvas"
+
+    ''' <summary>
+    ''' Draws on a page in points from its top left corner. Apart from DrawString(x, y, text) it keeps
+    ''' state only: the transformation matrix, brush and pen (SaveState and RestoreState keep them on a
+    ''' stack), the text settings, and the path being built, which clipping, painting and ResetPath end
+    ''' without drawing anything.
+    ''' </summary>
+    Partial Public NotInheritable Class PdfCanvas
+        Private ReadOnly _page As PdfPage
+        Private _matrix As PdfMatrix = PdfMatrix.Identity
+        Private _brush As New PdfBrush()
+        Private _pen As New PdfPen()
+        Private ReadOnly _saved As New Stack(Of Tuple(Of PdfMatrix, PdfBrush, PdfPen))()
+        ' The path: each subpath starts with a point segment or is a rectangle segment.
+        Private ReadOnly _path As New List(Of PdfPathSegment)()
+        Private _position, _subpathStart, _textPosition As PdfPoint
+        Private _textRenderingMode As PdfTextRenderingMode
+        Private _font As PdfFont
+        Private _fontSize, _characterSpacing, _wordSpacing As Double
+        Private _textHorizontalScaling As Double = 100
+
+        Friend Sub New(page As PdfPage)
+            _page = page
+        End Sub
+
+        ''' <summary>Draws text in 12-point DejaVu Sans, its top left corner x, y points from the page's top left.</summary>
+        Public Sub DrawString(x As Double, y As Double, text As String)
+            DejaVuFontResolver.Install()
+            Using gfx = XGraphics.FromPdfPage(_page.Inner, XGraphicsPdfPageOptions.Append)
+                gfx.DrawString(text, New XFont("DejaVu Sans", 12), XBrushes.Black, x, y, XStringFormats.TopLeft)
+            End Using
+            _page.Owner.MarkChanged()
+        End Sub
+
+        Public Sub SaveState()
+            _saved.Push(Tuple.Create(_matrix, _brush, _pen))
+            _brush = _brush.Clone()
+            _pen = _pen.Clone()
+        End Sub
+
+        Public Sub RestoreState()
+            If _saved.Count = 0 Then Throw New InvalidOperationException("RestoreState without a matching SaveState.")
+            Dim state = _saved.Pop()
+            _matrix = state.Item1
+            _brush = state.Item2
+            _pen = state.Item3
+        End Sub
+
+        Public ReadOnly Property TransformationMatrix As PdfMatrix
+            Get
+                Return _matrix
+            End Get
+        End Property
+
+        ''' <summary>Applies matrix before the current transformation, as the PDF cm operator does.</summary>
+        Public Sub Transform(matrix As PdfMatrix)
+            _matrix = matrix.Multiply(_matrix)
+        End Sub
+
+        Public Sub TranslateTransform(offsetX As Double, offsetY As Double)
+            Transform(New PdfMatrix(1, 0, 0, 1, offsetX, offsetY))
+        End Sub
+
+        Public Sub ResetTransform()
+            _matrix = PdfMatrix.Identity
+        End Sub
+
+        Public ReadOnly Property Brush As PdfBrush
+            Get
+                Return _brush
+            End Get
+        End Property
+
+        Public ReadOnly Property Pen As PdfPen
+            Get
+                Return _pen
+            End Get
+        End Property
+
+        ''' <summary>Starts a new subpath, unless the path already ends at value.</summary>
+        Public WriteOnly Property CurrentPosition As PdfPoint
+            Set(value As PdfPoint)
+                If _path.Count = 0 OrElse value.X <> _position.X OrElse value.Y <> _position.Y Then
+                    _path.Add(New PdfPointSegment(value))
+                    _subpathStart = value
+                End If
+                _position = value
+            End Set
+        End Property
+
+        Public Sub AppendLineTo(point As PdfPoint)
+            _path.Add(New PdfLineSegment(_position, point))
+            _position = point
+        End Sub
+
+        Public Sub AppendCurveTo(firstControl As PdfPoint, secondControl As PdfPoint, [end] As PdfPoint)
+            _path.Add(New PdfBezierSegment(_position, firstControl, secondControl, [end]))
+            _position = [end]
+        End Sub
+
+        Public Sub AppendRectangle(rectangle As PdfRectangle)
+            _path.Add(New PdfRectangleSegment(rectangle))
+            _position = New PdfPoint With {.X = rectangle.X, .Y = rectangle.Y}
+            _subpathStart = _position
+        End Sub
+
+        Public Sub ClosePath()
+            _path.Add(New PdfCloseSegment())
+            _position = _subpathStart
+        End Sub
+
+        Public Sub SetClip(mode As PdfFillMode)
+            ResetPath()
+        End Sub
+
+        Public Sub FillPath(mode As PdfFillMode)
+            ResetPath()
+        End Sub
+
+        Public Sub FillAndStrokePath(mode As PdfFillMode)
+            ResetPath()
+        End Sub
+
+        Public Sub StrokePath()
+            ResetPath()
+        End Sub
+
+        Public Sub ResetPath()
+            _path.Clear()
+        End Sub
+
+        Public WriteOnly Property TextPosition As PdfPoint
+            Set(value As PdfPoint)
+                _textPosition = value
+            End Set
+        End Property
+        Public WriteOnly Property TextRenderingMode As PdfTextRenderingMode
+            Set(value As PdfTextRenderingMode)
+                _textRenderingMode = value
+            End Set
+        End Property
+        Public WriteOnly Property Font As PdfFont
+            Set(value As PdfFont)
+                _font = value
+            End Set
+        End Property
+        Public WriteOnly Property FontSize As Double
+            Set(value As Double)
+                _fontSize = value
+            End Set
+        End Property
+        Public WriteOnly Property CharacterSpacing As Double
+            Set(value As Double)
+                _characterSpacing = value
+            End Set
+        End Property
+        Public WriteOnly Property WordSpacing As Double
+            Set(value As Double)
+                _wordSpacing = value
+            End Set
+        End Property
+        Public WriteOnly Property TextHorizontalScaling As Double
+            Set(value As Double)
+                _textHorizontalScaling = value
+            End Set
+        End Property
+    End Class
+
+    ''' <summary>Opacity is in percent.</summary>
+    Public NotInheritable Class PdfBrush
+        Friend Sub New()
+        End Sub
+        Public Property Color As PdfColor = New PdfRgbColor(0, 0, 0)
+        Public Property Opacity As Integer = 100
+        Public Property Pattern As PdfPattern
+
+        Friend Function Clone() As PdfBrush
+            Return DirectCast(MemberwiseClone(), PdfBrush)
+        End Function
+    End Class
+
+    Public NotInheritable Class PdfPen
+        Friend Sub New()
+        End Sub
+        Public Property Color As PdfColor = New PdfRgbColor(0, 0, 0)
+        Public Property Opacity As Integer = 100
+        Public Property Pattern As PdfPattern
+        Public Property DashPattern As PdfDashPattern
+        Public Property EndCap As PdfLineCap
+        Public Property LineJoin As PdfLineJoin
+        Public Property MiterLimit As Double = 10
+        Public Property Width As Double = 1
+
+        Friend Function Clone() As PdfPen
+            Return DirectCast(MemberwiseClone(), PdfPen)
+        End Function
+    End Class
+
+    Public MustInherit Class PdfColor
+        ''' <summary>Nothing for no colour or a pattern.</summary>
+        Friend Shared Function FromPig(color As Pig.Graphics.Colors.IColor) As PdfColor
+            If color Is Nothing OrElse TypeOf color Is Pig.Graphics.Colors.PatternColor Then Return Nothing
+            Dim rgb = color.ToRGBValues()
+            Return New PdfRgbColor(CInt(Math.Round(rgb.Item1 * 255)), CInt(Math.Round(rgb.Item2 * 255)), CInt(Math.Round(rgb.Item3 * 255)))
+        End Function
+    End Class
+
+    Public NotInheritable Class PdfRgbColor
+        Inherits PdfColor
+        Private ReadOnly _red, _green, _blue As Integer
+        Public Sub New(red As Integer, green As Integer, blue As Integer)
+            _red = red
+            _green = green
+            _blue = blue
+        End Sub
+    End Class
+
+    Public NotInheritable Class PdfPattern
+        Friend Sub New()
+        End Sub
+    End Class
+
+    Public NotInheritable Class PdfDashPattern
+        Friend Sub New()
+        End Sub
+    End Class
+
+    Public Enum PdfLineCap
+        ButtEnd
+        Round
+        ProjectingSquare
+    End Enum
+
+    Public Enum PdfLineJoin
+        Miter
+        Round
+        Bevel
+    End Enum
+
+    Public Enum PdfFillMode
+        Winding
+        Alternate
+    End Enum
+
+    Public Enum PdfTextRenderingMode
+        Fill
+        Stroke
+        FillAndStroke
+    End Enum
+
+    ''' <summary>The PDF matrix [M11 M12 M21 M22 OffsetX OffsetY]: a point [x y 1] becomes [x y 1] times the matrix.</summary>
+    Public NotInheritable Class PdfMatrix
+        Friend Shared ReadOnly Identity As New PdfMatrix(1, 0, 0, 1, 0, 0)
+        Private ReadOnly _m11, _m12, _m21, _m22, _offsetX, _offsetY As Double
+
+        Friend Sub New(m11 As Double, m12 As Double, m21 As Double, m22 As Double, offsetX As Double, offsetY As Double)
+            _m11 = m11
+            _m12 = m12
+            _m21 = m21
+            _m22 = m22
+            _offsetX = offsetX
+            _offsetY = offsetY
+        End Sub
+
+        ''' <summary>This matrix followed by other.</summary>
+        Friend Function Multiply(other As PdfMatrix) As PdfMatrix
+            Return New PdfMatrix(_m11 * other._m11 + _m12 * other._m21, _m11 * other._m12 + _m12 * other._m22,
+                                 _m21 * other._m11 + _m22 * other._m21, _m21 * other._m12 + _m22 * other._m22,
+                                 _offsetX * other._m11 + _offsetY * other._m21 + other._offsetX,
+                                 _offsetX * other._m12 + _offsetY * other._m22 + other._offsetY)
+        End Function
+    End Class
+
+    Public NotInheritable Class PdfFont
+        Friend Sub New()
+        End Sub
+    End Class
+
+#End Region
+
+#Region "Page objects"
+
+    ''' <summary>Accepted; form XObjects and marked content always come flattened.</summary>
+    Public NotInheritable Class PdfObjectExtractionOptions
+        Public Property FlattenMarkedContent As Boolean
+        Public Property FlattenXObjects As Boolean
+    End Class
+
+    Public Enum PdfPageObjectType
+        Text
+        Image
+        Path
+    End Enum
+
+    Public Enum PdfDrawMode
+        Fill
+        Stroke
+        FillAndStroke
+    End Enum
+
+    Public MustInherit Class PdfPageObject
+        Friend Sub New(type As PdfPageObjectType, clipRegion As PdfClipRegion)
+            Me.Type = type
+            Me.ClipRegion = clipRegion
+        End Sub
+        Public ReadOnly Property Type As PdfPageObjectType
+        ''' <summary>Never Nothing: without clipping paths it is empty.</summary>
+        Public ReadOnly Property ClipRegion As PdfClipRegion
+    End Class
+
+    Public NotInheritable Class PdfClipRegion
+        Friend Shared ReadOnly Empty As New PdfClipRegion(New List(Of PdfPath)())
+        Friend Sub New(paths As IList(Of PdfPath))
+            IntersectedPaths = New ReadOnlyCollection(Of PdfPath)(paths)
+        End Sub
+        Public ReadOnly Property IntersectedPaths As IList(Of PdfPath)
+    End Class
+
+    ''' <summary>Opacity is in percent; PdfPig gives none, so it is always 100.</summary>
+    Public NotInheritable Class PdfBrushInfo
+        Friend Sub New(color As PdfColor)
+            Me.Color = color
+        End Sub
+        Public ReadOnly Property Color As PdfColor
+        Public ReadOnly Property Opacity As Integer = 100
+        Public ReadOnly Property Pattern As PdfPattern
+    End Class
+
+    Public NotInheritable Class PdfPenInfo
+        Friend Sub New(color As PdfColor, endCap As PdfLineCap, lineJoin As PdfLineJoin, width As Double)
+            Me.Color = color
+            Me.EndCap = endCap
+            Me.LineJoin = lineJoin
+            Me.Width = width
+        End Sub
+        Public ReadOnly Property Color As PdfColor
+        Public ReadOnly Property Opacity As Integer = 100
+        Public ReadOnly Property Pattern As PdfPattern
+        Public ReadOnly Property DashPattern As PdfDashPattern
+        Public ReadOnly Property EndCap As PdfLineCap
+        Public ReadOnly Property LineJoin As PdfLineJoin
+        Public ReadOnly Property MiterLimit As Double = 10
+        Public ReadOnly Property Width As Double
+    End Class
+
+    ''' <summary>
+    ''' A painted or clipping path, in points from the page's top left corner. PdfPig gives its
+    ''' segments in page space already, so its matrix is the identity.
+    ''' </summary>
+    Public NotInheritable Class PdfPath
+        Inherits PdfPageObject
+
+        Friend Sub New(path As Pig.Graphics.PdfPath, pageHeight As Double, clipRegion As PdfClipRegion)
+            MyBase.New(PdfPageObjectType.Path, clipRegion)
+            Bounds = BoundsOf(path, pageHeight)
+            Subpaths = path.Select(Function(s) New PdfSubpath(ToSegments(s, pageHeight))).ToList().AsReadOnly()
+            PaintMode = If(path.IsFilled AndAlso path.IsStroked, PdfDrawMode.FillAndStroke, If(path.IsStroked, PdfDrawMode.Stroke, PdfDrawMode.Fill))
+            Dim rule = If(path.FillingRule = Pig.Core.FillingRule.EvenOdd, PdfFillMode.Alternate, PdfFillMode.Winding)
+            If path.IsFilled Then FillMode = rule
+            If path.IsClipping Then ClipMode = rule
+            Brush = New PdfBrushInfo(PdfColor.FromPig(path.FillColor))
+            Pen = New PdfPenInfo(PdfColor.FromPig(path.StrokeColor), CType(path.LineCapStyle, PdfLineCap), CType(path.LineJoinStyle, PdfLineJoin), path.LineWidth)
+        End Sub
+
+        Public ReadOnly Property TransformationMatrix As PdfMatrix = PdfMatrix.Identity
+        Public ReadOnly Property PaintMode As PdfDrawMode
+        Public ReadOnly Property Brush As PdfBrushInfo
+        Public ReadOnly Property Pen As PdfPenInfo
+        Public ReadOnly Property Subpaths As IList(Of PdfSubpath)
+        ''' <summary>Set for clipping paths only.</summary>
+        Public ReadOnly Property ClipMode As PdfFillMode?
+        ''' <summary>Set for filled paths only.</summary>
+        Public ReadOnly Property FillMode As PdfFillMode?
+        ''' <summary>Nothing for a path without segments.</summary>
+        Friend ReadOnly Property Bounds As PdfRectangle?
+
+        Friend Shared Function BoundsOf(path As Pig.Graphics.PdfPath, pageHeight As Double) As PdfRectangle?
+            Dim box = path.GetBoundingRectangle()
+            If Not box.HasValue Then Return Nothing
+            Return PdfRectangle.FromPig({box.Value}, pageHeight)
+        End Function
+
+        ''' <summary>
+        ''' An upright rectangle drawn with "re" becomes one rectangle segment; otherwise a lone move
+        ''' becomes a point segment, and quadratic curves become the equal cubic ones.
+        ''' </summary>
+        Private Shared Function ToSegments(subpath As Pig.Core.PdfSubpath, pageHeight As Double) As IList(Of PdfPathSegment)
+            Dim segments As New List(Of PdfPathSegment)
+            Dim p = Function(point As Pig.Core.PdfPoint) PdfPoint.FromPig(point, pageHeight)
+            Dim drawn = subpath.GetDrawnRectangle()
+            If drawn.HasValue AndAlso drawn.Value.TopLeft.X = drawn.Value.BottomLeft.X AndAlso drawn.Value.TopLeft.Y = drawn.Value.TopRight.Y Then
+                segments.Add(New PdfRectangleSegment(PdfRectangle.FromPig({drawn.Value}, pageHeight)))
+                Return segments.AsReadOnly()
+            End If
+            For Each instruction In subpath.Commands
+                Dim move = TryCast(instruction, Pig.Core.PdfSubpath.Move)
+                Dim line = TryCast(instruction, Pig.Core.PdfSubpath.Line)
+                Dim cubic = TryCast(instruction, Pig.Core.PdfSubpath.CubicBezierCurve)
+                Dim quadratic = TryCast(instruction, Pig.Core.PdfSubpath.QuadraticBezierCurve)
+                If move IsNot Nothing AndAlso subpath.Commands.Count = 1 Then
+                    segments.Add(New PdfPointSegment(p(move.Location)))
+                ElseIf line IsNot Nothing Then
+                    segments.Add(New PdfLineSegment(p(line.From), p(line.To)))
+                ElseIf cubic IsNot Nothing Then
+                    segments.Add(New PdfBezierSegment(p(cubic.StartPoint), p(cubic.FirstControlPoint), p(cubic.SecondControlPoint), p(cubic.EndPoint)))
+                ElseIf quadratic IsNot Nothing Then
+                    Dim s = p(quadratic.StartPoint), c = p(quadratic.ControlPoint), e = p(quadratic.EndPoint)
+                    Dim towards = Function(a As PdfPoint) New PdfPoint With {.X = a.X + 2 / 3 * (c.X - a.X), .Y = a.Y + 2 / 3 * (c.Y - a.Y)}
+                    segments.Add(New PdfBezierSegment(s, towards(s), towards(e), e))
+                ElseIf TypeOf instruction Is Pig.Core.PdfSubpath.Close Then
+                    segments.Add(New PdfCloseSegment())
+                End If
+            Next
+            Return segments.AsReadOnly()
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' One word as PdfPig's word extraction gives it, in points from the page's top left corner with
+    ''' y growing downward. Bounds is the upright box around its glyphs as drawn (descenders and side
+    ''' bearings included); Position is the top left corner of Bounds (not the baseline start), and
+    ''' its matrix is the identity.
+    ''' </summary>
+    Partial Public NotInheritable Class PdfTextData
+        Inherits PdfPageObject
+        Private ReadOnly _text As String
+
+        Friend Sub New(word As Pig.Content.Word, bounds As PdfRectangle, clipRegion As PdfClipRegion)
+            MyBase.New(PdfPageObjectType.Text, clipRegion)
+            _text = word.Text
+            Me.Bounds = bounds
+            Position = New PdfPoint With {.X = bounds.X, .Y = bounds.Y}
+            Dim letter = word.Letters(0)
+            FontSize = letter.PointSize
+            Dim mode = CInt(letter.RenderingMode) Mod 4
+            RenderingMode = If(mode = 1, PdfTextRenderingMode.Stroke, If(mode = 2, PdfTextRenderingMode.FillAndStroke, PdfTextRenderingMode.Fill))
+            Brush = New PdfBrushInfo(PdfColor.FromPig(letter.FillColor))
+            Pen = New PdfPenInfo(PdfColor.FromPig(letter.StrokeColor), PdfLineCap.ButtEnd, PdfLineJoin.Miter, 1)
+        End Sub
+
+        Public ReadOnly Property Bounds As PdfRectangle
+        Public ReadOnly Property Position As PdfPoint
+        Public ReadOnly Property RenderingMode As PdfTextRenderingMode
+        Public ReadOnly Property Brush As PdfBrushInfo
+        Public ReadOnly Property Pen As PdfPenInfo
+        ''' <summary>Always Nothing: the stand-in has no font objects.</summary>
+        Public ReadOnly Property Font As PdfFont
+        Public ReadOnly Property FontSize As Double
+        Public ReadOnly Property CharacterSpacing As Double
+        Public ReadOnly Property WordSpacing As Double
+        Public ReadOnly Property HorizontalScaling As Double = 100
+        Public ReadOnly Property TransformationMatrix As PdfMatrix = PdfMatrix.Identity
+
+        Public Function GetText() As String
+            Return _text
+        End Function
+    End Class
+
+    Public NotInheritable Class PdfSubpath
+        Friend Sub New(segments As IList(Of PdfPathSegment))
+            Me.Segments = segments
+        End Sub
+        Public ReadOnly Property Segments As IList(Of PdfPathSegment)
+    End Class
+
+    Public Enum PdfPathSegmentType
+        Point
+        Line
+        Bezier
+        Rectangle
+        Close
+    End Enum
+
+    Public MustInherit Class PdfPathSegment
+        Friend Sub New(type As PdfPathSegmentType)
+            Me.Type = type
+        End Sub
+        Public ReadOnly Property Type As PdfPathSegmentType
+    End Class
+
+    Public NotInheritable Class PdfPointSegment
+        Inherits PdfPathSegment
+        Friend Sub New(value As PdfPoint)
+            MyBase.New(PdfPathSegmentType.Point)
+            Me.Value = value
+        End Sub
+        Public ReadOnly Property Value As PdfPoint
+    End Class
+
+    Public NotInheritable Class PdfLineSegment
+        Inherits PdfPathSegment
+        Friend Sub New(start As PdfPoint, [end] As PdfPoint)
+            MyBase.New(PdfPathSegmentType.Line)
+            Me.Start = start
+            Me.End = [end]
+        End Sub
+        Public ReadOnly Property Start As PdfPoint
+        Public ReadOnly Property [End] As PdfPoint
+    End Class
+
+    Public NotInheritable Class PdfBezierSegment
+        Inherits PdfPathSegment
+        Friend Sub New(start As PdfPoint, firstControl As PdfPoint, secondControl As PdfPoint, [end] As PdfPoint)
+            MyBase.New(PdfPathSegmentType.Bezier)
+            Me.Start = start
+            Me.FirstControl = firstControl
+            Me.SecondControl = secondControl
+            Me.End = [end]
+        End Sub
+        Public ReadOnly Property Start As PdfPoint
+        Public ReadOnly Property FirstControl As PdfPoint
+        Public ReadOnly Property SecondControl As PdfPoint
+        Public ReadOnly Property [End] As PdfPoint
+    End Class
+
+    Public NotInheritable Class PdfRectangleSegment
+        Inherits PdfPathSegment
+        Friend Sub New(bounds As PdfRectangle)
+            MyBase.New(PdfPathSegmentType.Rectangle)
+            Me.Bounds = bounds
+        End Sub
+        Public ReadOnly Property Bounds As PdfRectangle
+    End Class
+
+    ''' <summary>Closes the subpath; callers tell it by its Type.</summary>
+    Friend NotInheritable Class PdfCloseSegment
+        Inherits PdfPathSegment
+        Friend Sub New()
+            MyBase.New(PdfPathSegmentType.Close)
+        End Sub
+    End Class
+
+#End Region
 
     ''' <summary>Serves the DejaVu fonts of /usr/share/fonts/truetype/dejavu to PDFsharp.</summary>
     Friend NotInheritable Class DejaVuFontResolver

@@ -1,83 +1,10 @@
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
 ''' <summary>
 ''' The page verbs of DesktopModule.Main, run as a user runs them, on PDFs made here. No licence
 ''' helper is on this machine, so the verbs that check the licence first refuse; those are run
 ''' behind the check through the function the verb ends in.
 ''' </summary>
 Public Class PageVerbTests
-    Implements IDisposable
-
-    Private ReadOnly dir As String = Path.Combine(Path.GetTempPath(), "w2p" & Guid.NewGuid().ToString("N"))
-
-    Public Sub New()
-        Directory.CreateDirectory(dir)
-        DesktopModule.activefile = ""
-        DesktopModule._password = ""
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Directory.Delete(dir, True)
-    End Sub
-
-    ''' <summary>Writes a PDF with one page for each text, drawn in Helvetica.</summary>
-    Private Function MakePdf(name As String, ParamArray texts As String()) As String
-        Dim objs As New List(Of String) From {"<< /Type /Catalog /Pages 2 0 R >>", Nothing, "<< /Type /Font /Subtype /Type1 /BaseFont /Helvetica >>"}
-        Dim kids As New List(Of String)
-        For Each t In texts
-            Dim content = "BT /F1 14 Tf 72 700 Td (" & t & ") Tj ET"
-            objs.Add("<< /Length " & content.Length & " >>" & vbLf & "stream" & vbLf & content & vbLf & "endstream")
-            objs.Add("<< /Type /Page /Parent 2 0 R /MediaBox [0 0 612 792] /Resources << /Font << /F1 3 0 R >> >> /Contents " & objs.Count & " 0 R >>")
-            kids.Add(objs.Count & " 0 R")
-        Next
-        objs(1) = "<< /Type /Pages /Kids [" & String.Join(" ", kids) & "] /Count " & texts.Length & " >>"
-        Dim sb As New Text.StringBuilder("%PDF-1.4" & vbLf)
-        Dim offsets As New List(Of Integer)
-        For i = 0 To objs.Count - 1
-            offsets.Add(sb.Length)
-            sb.Append(i + 1 & " 0 obj" & vbLf & objs(i) & vbLf & "endobj" & vbLf)
-        Next
-        Dim xref = sb.Length
-        sb.Append("xref" & vbLf & "0 " & objs.Count + 1 & vbLf & "0000000000 65535 f " & vbLf)
-        For Each o In offsets
-            sb.Append(o.ToString("D10") & " 00000 n " & vbLf)
-        Next
-        sb.Append("trailer" & vbLf & "<< /Size " & objs.Count + 1 & " /Root 1 0 R >>" & vbLf & "startxref" & vbLf & xref & vbLf & "%%EOF" & vbLf)
-        Dim file = Path.Combine(dir, name)
-        IO.File.WriteAllText(file, sb.ToString(), Text.Encoding.ASCII)
-        Return file
-    End Function
-
-    Private Function Out(name As String) As String
-        Return Path.Combine(dir, name)
-    End Function
-
-    ''' <summary>Runs the program as a user does and returns its exit code; its console output goes to output.</summary>
-    Private Function RunOutput(ByRef output As String, ParamArray args As String()) As Integer
-        Dim exe = New Uri(GetType(DesktopModule).Assembly.CodeBase).LocalPath
-        Dim psi As New ProcessStartInfo("mono", """" & exe & """ " & String.Join(" ", args.Select(Function(a) """" & a & """"))) With {
-            .UseShellExecute = False, .RedirectStandardOutput = True}
-        psi.EnvironmentVariables("MONO_IOMAP") = "all"
-        Using p = Process.Start(psi)
-            Dim text = p.StandardOutput.ReadToEndAsync()
-            Dim exited = p.WaitForExit(120000)
-            If Not exited Then p.Kill()
-            output = text.Result
-            Assert.True(exited, "the program did not end")
-            Return p.ExitCode
-        End Using
-    End Function
-
-    Private Function Run(ParamArray args As String()) As Integer
-        Dim output As String = Nothing
-        Return RunOutput(output, args)
-    End Function
-
-    Private Shared Function Pages(file As String) As String()
-        Using doc = UglyToad.PdfPig.PdfDocument.Open(file)
-            Return doc.GetPages().Select(Function(p) p.Text).ToArray()
-        End Using
-    End Function
+    Inherits ProgramTest
 
     Private Shared Function Rotations(file As String) As Integer()
         Using doc = UglyToad.PdfPig.PdfDocument.Open(file)
