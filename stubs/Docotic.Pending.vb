@@ -6,34 +6,17 @@ Namespace BitMiracle.Docotic.Pdf
 
     Friend Module PendingIssue
         Public Const Text As String = "Text, search, content fields and bookmarks"
-        Public Const Encryption As String = "Encryption, watermarks, signatures and compression"
         Public Const Images As String = "Pages to images and images to PDF"
         Public Const Conversions As String = "Document conversions: office, web, XPS, OCR"
     End Module
 
     Partial Public NotInheritable Class PdfDocument
-        Public Sub New(path As String, handler As PdfPublicKeyDecryptionHandler)
-            Throw New NotImplementedException(PendingIssue.Encryption)
-        End Sub
-
-        Public Function CreateXObject(page As PdfPage) As PdfXObject
-            Throw New NotImplementedException(PendingIssue.Encryption)
-        End Function
-
-        Public Sub SignAndSave(options As PdfSigningOptions, path As String, saveOptions As PdfSaveOptions)
-            Throw New NotImplementedException(PendingIssue.Encryption)
-        End Sub
-
         Public Sub SaveAsTiff(path As String, options As PdfDrawOptions)
             Throw New NotImplementedException(PendingIssue.Images)
         End Sub
     End Class
 
     Partial Public NotInheritable Class PdfPage
-        Public Function AddSignatureField(x As Double, y As Double, width As Double, height As Double) As PdfSignatureField
-            Throw New NotImplementedException(PendingIssue.Encryption)
-        End Function
-
         Public Sub Save(path As String, options As PdfDrawOptions)
             Throw New NotImplementedException(PendingIssue.Images)
         End Sub
@@ -51,9 +34,6 @@ Namespace BitMiracle.Docotic.Pdf
         End Sub
         Public Sub DrawImage(image As PdfImage, x As Double, y As Double, angle As Double)
             Throw Pending()
-        End Sub
-        Public Sub DrawXObject(xObject As PdfXObject, x As Double, y As Double, width As Double, height As Double, angle As Double)
-            Throw New NotImplementedException(PendingIssue.Encryption)
         End Sub
     End Class
 
@@ -82,78 +62,6 @@ Namespace BitMiracle.Docotic.Pdf
         Public Function GetCharCodes() As Integer()
             Throw New NotImplementedException(PendingIssue.Text)
         End Function
-    End Class
-
-#End Region
-
-#Region "Encryption, watermarks and signatures"
-
-    Public NotInheritable Class PdfPublicKeyDecryptionHandler
-        Private ReadOnly _keyStore, _password As String
-        Public Sub New(keyStore As String, password As String)
-            _keyStore = keyStore
-            _password = password
-        End Sub
-    End Class
-
-    ''' <summary>Holds the settings; saving with it throws for now.</summary>
-    Public NotInheritable Class PdfStandardEncryptionHandler
-        Private ReadOnly _ownerPassword, _userPassword As String
-        Public Sub New(ownerPassword As String, userPassword As String)
-            _ownerPassword = ownerPassword
-            _userPassword = userPassword
-        End Sub
-        Public Property Algorithm As PdfEncryptionAlgorithm = PdfEncryptionAlgorithm.Aes_256
-        Public ReadOnly Property UserPermissions As New PdfPermissions(PdfPermissionFlags.All, False)
-    End Class
-
-    Public NotInheritable Class PdfXObject
-        Friend Sub New()
-        End Sub
-        Public Property DrawOnBackground As Boolean
-    End Class
-
-    Public Enum PdfDigestAlgorithm
-        Sha256
-    End Enum
-
-    Public Enum PdfSignatureFormat
-        Pkcs7Detached
-    End Enum
-
-    Public NotInheritable Class PdfSignatureField
-        Friend Sub New()
-        End Sub
-    End Class
-
-    Public NotInheritable Class PdfSignatureAppearanceOptions
-        Friend Sub New()
-        End Sub
-        Public Property IncludeName As Boolean
-        Public Property IncludeReason As Boolean
-        Public Property IncludeDate As Boolean
-    End Class
-
-    Public NotInheritable Class PdfSigningOptions
-        Private ReadOnly _certificatePath, _password As String
-        Public Sub New(certificatePath As String, password As String)
-            _certificatePath = certificatePath
-            _password = password
-        End Sub
-        Public Property DigestAlgorithm As PdfDigestAlgorithm
-        Public Property Format As PdfSignatureFormat
-        Public Property Reason As String
-        Public Property Location As String
-        Public Property ContactInfo As String
-        Public Property Field As PdfSignatureField
-        Public ReadOnly Property Appearance As New PdfSignatureAppearanceOptions()
-    End Class
-
-    Public Class DigitalSignatureException
-        Inherits Exception
-        Public Sub New(message As String)
-            MyBase.New(message)
-        End Sub
     End Class
 
 #End Region

@@ -1,13 +1,22 @@
 ' Stand-in for the outside PDF library (BitMiracle.Docotic.Pdf): the members the program calls.
-' Opening, page editing, document information, bookmarks and saving hand on to PDFsharp; text
-' extraction and page objects hand on to PdfPig. The parts still to come are in Docotic.Pending.vb.
+' Opening, page editing, document information, bookmarks, saving, encryption, watermarks and
+' signatures hand on to PDFsharp (signatures made with BouncyCastle); text extraction and page
+' objects hand on to PdfPig. The parts still to come are in Docotic.Pending.vb.
 Imports System.Collections.ObjectModel
 Imports System.IO
 Imports System.Text
 Imports System.Text.RegularExpressions
+Imports Org.BouncyCastle.Asn1.X509
+Imports Org.BouncyCastle.Cms
+Imports Org.BouncyCastle.Crypto
+Imports Org.BouncyCastle.Pkcs
+Imports Org.BouncyCastle.Utilities.Collections
+Imports Org.BouncyCastle.X509
 Imports PdfSharp.Drawing
 Imports PdfSharp.Fonts
+Imports PdfSharp.Pdf.Annotations
 Imports PdfSharp.Pdf.IO
+Imports PdfSharp.Pdf.Signatures
 Imports UglyToad.PdfPig.DocumentLayoutAnalysis.TextExtractor
 Imports UglyToad.PdfPig.DocumentLayoutAnalysis.WordExtractor
 Imports PS = PdfSharp.Pdf
@@ -199,6 +208,7 @@ Namespace BitMiracle.Docotic.Pdf
                 Throw New UnexpectedStructureException("Unexpected PDF structure: no PDF header in " & path, Nothing)
             End If
             Dim encrypt = EncryptDictionary(_source)
+            If encrypt IsNot Nothing Then BlankSignatureContents(_source)
             Try
                 _doc = PdfReader.Open(New MemoryStream(_source), _password, PdfDocumentOpenMode.Modify)
                 If encrypt Is Nothing Then _bytes = _source
@@ -232,6 +242,14 @@ Namespace BitMiracle.Docotic.Pdf
             BindPages()
         End Sub
 
+        ''' <summary>
+        ''' Opens a file that needs no certificate: the stand-in cannot decrypt with a certificate, and
+        ''' refuses a file encrypted for one (an /Encrypt dictionary whose /Filter is not /Standard).
+        ''' </summary>
+        Public Sub New(path As String, handler As PdfPublicKeyDecryptionHandler)
+            Me.New(path, PdfPublicKeyDecryptionHandler.Check(path))
+        End Sub
+
         Private Sub New(doc As PS.PdfDocument)
             _doc = doc
             _version = doc.Version
@@ -262,7 +280,7 @@ Namespace BitMiracle.Docotic.Pdf
 #Region "Encryption dictionary"
 
         ''' <summary>The text of the file's /Encrypt dictionary, or Nothing when it has none.</summary>
-        Private Shared Function EncryptDictionary(bytes As Byte()) As String
+        Friend Shared Function EncryptDictionary(bytes As Byte()) As String
             Dim text = Latin1.GetString(bytes)
             Dim refs = Regex.Matches(text, "/Encrypt\s*(\d+)\s+(\d+)\s+R")
             If refs.Count = 0 Then
@@ -273,6 +291,20 @@ Namespace BitMiracle.Docotic.Pdf
             Dim objects = Regex.Matches(text, "(?<!\d)" & last.Groups(1).Value & "\s+" & last.Groups(2).Value & "\s+obj\b(.*?)endobj", RegexOptions.Singleline)
             Return If(objects.Count = 0, "", objects(objects.Count - 1).Groups(1).Value)
         End Function
+
+        ''' <summary>
+        ''' Signatures' /Contents are not encrypted, but PDFsharp decrypts them as it reads and fails:
+        ''' each becomes an empty string, blanks keeping the offsets.
+        ''' </summary>
+        Private Shared Sub BlankSignatureContents(bytes As Byte())
+            Dim text = Latin1.GetString(bytes)
+            For Each signature As Match In Regex.Matches(text, "\bobj\b(?:(?!endobj).)*?/ByteRange(?:(?!endobj).)*?endobj", RegexOptions.Singleline)
+                For Each contents As Match In Regex.Matches(signature.Value, "/Contents\s*<[0-9A-Fa-f\s]*>")
+                    Dim blank = "/Contents<>".PadRight(contents.Length)
+                    Latin1.GetBytes(blank, 0, blank.Length, bytes, signature.Index + contents.Index)
+                Next
+            Next
+        End Sub
 
         Private Shared Function DictionaryNumber(dictionary As String, key As String, fallback As Long) As Long
             Dim m = Regex.Match(dictionary, "/" & key & "\s*(-?\d+)")
@@ -369,6 +401,13 @@ Namespace BitMiracle.Docotic.Pdf
             MarkChanged()
         End Sub
 
+        ''' <summary>A form of page (of this or another document) as it is now, to draw with PdfCanvas.DrawXObject.</summary>
+        Public Function CreateXObject(page As PdfPage) As PdfXObject
+            Dim form = XPdfForm.FromStream(New MemoryStream(page.Owner.CurrentBytes()))
+            form.PageNumber = page.Owner._pages.IndexOf(page) + 1
+            Return New PdfXObject(form)
+        End Function
+
         ''' <summary>Nothing to do: PDFsharp drops unreachable objects when it saves.</summary>
         Public Sub RemoveUnusedResources()
         End Sub
@@ -443,22 +482,70 @@ Namespace BitMiracle.Docotic.Pdf
         End Sub
 
         Public Sub Save(path As String, options As PdfSaveOptions)
+            File.WriteAllBytes(path, Write(options, Nothing, Nothing))
+        End Sub
+
+        ''' <summary>
+        ''' Saves the document with a detached PKCS#7 signature (SHA-256). The certificate is read first,
+        ''' so a missing file (FileNotFoundException) or one that cannot be read with the password
+        ''' (DigitalSignatureException) leaves path untouched.
+        ''' </summary>
+        Public Sub SignAndSave(options As PdfSigningOptions, path As String, saveOptions As PdfSaveOptions)
+            Dim signer As New PfxSigner(options.CertificatePath, options.Password)
+            File.WriteAllBytes(path, Write(saveOptions, options, signer))
+        End Sub
+
+        ''' <summary>
+        ''' The bytes of the document as options ask. Encrypting and signing work on a copy read back
+        ''' from the plain bytes, since PDFsharp writes a document only once.
+        ''' </summary>
+        Private Function Write(options As PdfSaveOptions, signing As PdfSigningOptions, signer As PfxSigner) As Byte()
             If options Is Nothing Then options = New PdfSaveOptions()
-            If options.EncryptionHandler IsNot Nothing Then Throw New NotImplementedException(PendingIssue.Encryption)
             If options.ProducePdfA Then
                 ' PDFsharp 6.2.4 writes its own of these and fails on those read from a file.
                 _doc.Internals.Catalog.Elements.Remove("/ViewerPreferences")
                 _doc.Internals.Catalog.Elements.Remove("/OutputIntents")
                 _doc.SetPdfA()
             End If
-            Dim bytes = Snapshot(Not options.UpdateProducer)
+            Dim keepProducer = Not options.UpdateProducer
+            Dim bytes = Snapshot(keepProducer)
+            Dim encryption = options.EncryptionHandler
+            If encryption IsNot Nothing AndAlso encryption.Algorithm = PdfEncryptionAlgorithm.None Then encryption = Nothing
+            If encryption IsNot Nothing OrElse signer IsNot Nothing Then
+                Dim producer = _doc.Info.Producer
+                Using doc = PdfReader.Open(New MemoryStream(bytes), PdfDocumentOpenMode.Modify), stream As New MemoryStream()
+                    If encryption IsNot Nothing Then encryption.Apply(doc)
+                    If signer IsNot Nothing Then
+                        ' The Producer goes back into the written bytes before they are signed; encrypted
+                        ' output keeps PDFsharp's.
+                        If keepProducer AndAlso encryption Is Nothing Then signer.BeforeSigning = Sub() RestoreProducer(stream.GetBuffer(), producer)
+                        DigitalSignatureHandler.ForDocument(doc, signer, SignatureSettings(signing, signer))
+                    End If
+                    doc.Save(stream, False)
+                    bytes = stream.ToArray()
+                End Using
+            End If
             If options.Version.HasValue Then
                 bytes = CType(bytes.Clone(), Byte())
                 bytes(5) = CByte(AscW("0"c) + CInt(options.Version.Value) \ 10)
                 bytes(7) = CByte(AscW("0"c) + CInt(options.Version.Value) Mod 10)
             End If
-            File.WriteAllBytes(path, bytes)
-        End Sub
+            Return bytes
+        End Function
+
+        ''' <summary>PDFsharp's settings for a signature; the field's rectangle goes from top-left to PDF coordinates.</summary>
+        Private Function SignatureSettings(options As PdfSigningOptions, signer As PfxSigner) As DigitalSignatureOptions
+            Dim field = options.Field
+            Dim rectangle As New XRect()
+            If field IsNot Nothing Then
+                Dim box = field.Page.Inner.MediaBox
+                rectangle = New XRect(box.X1 + field.Bounds.X, box.Y2 - field.Bounds.Y - field.Bounds.Height, field.Bounds.Width, field.Bounds.Height)
+            End If
+            Return New DigitalSignatureOptions With {
+                .Reason = If(options.Reason, ""), .Location = If(options.Location, ""), .ContactInfo = If(options.ContactInfo, ""),
+                .AppearanceHandler = New SignatureAppearance(options, signer.CertificateName),
+                .PageIndex = If(field Is Nothing, 0, _pages.IndexOf(field.Page)), .Rectangle = rectangle}
+        End Function
 
         ''' <summary>Unencrypted bytes of the document as it is now.</summary>
         Friend Function CurrentBytes() As Byte()
@@ -842,6 +929,11 @@ Namespace BitMiracle.Docotic.Pdf
             Next
             Return objects
         End Function
+
+        ''' <summary>A field for SignAndSave's visible signature, x, y points from the page's top left corner.</summary>
+        Public Function AddSignatureField(x As Double, y As Double, width As Double, height As Double) As PdfSignatureField
+            Return New PdfSignatureField(Me, New PdfRectangle(x, y, width, height))
+        End Function
     End Class
 
     ''' <summary>A bookmark, or the outline root (the document's bookmark list).</summary>
@@ -901,6 +993,18 @@ Namespace BitMiracle.Docotic.Pdf
             DejaVuFontResolver.Install()
             Using gfx = XGraphics.FromPdfPage(_page.Inner, XGraphicsPdfPageOptions.Append)
                 gfx.DrawString(text, New XFont("DejaVu Sans", 12), XBrushes.Black, x, y, XStringFormats.TopLeft)
+            End Using
+            _page.Owner.MarkChanged()
+        End Sub
+
+        ''' <summary>
+        ''' Draws the form into the box whose top left corner is x, y, turned angle degrees clockwise
+        ''' about that corner; under the page's content when xObject.DrawOnBackground is set.
+        ''' </summary>
+        Public Sub DrawXObject(xObject As PdfXObject, x As Double, y As Double, width As Double, height As Double, angle As Double)
+            Using gfx = XGraphics.FromPdfPage(_page.Inner, If(xObject.DrawOnBackground, XGraphicsPdfPageOptions.Prepend, XGraphicsPdfPageOptions.Append))
+                If angle <> 0 Then gfx.RotateAtTransform(angle, New XPoint(x, y))
+                gfx.DrawImage(xObject.Form, x, y, width, height)
             End Using
             _page.Owner.MarkChanged()
         End Sub
@@ -1400,6 +1504,198 @@ Namespace BitMiracle.Docotic.Pdf
         Inherits PdfPathSegment
         Friend Sub New()
             MyBase.New(PdfPathSegmentType.Close)
+        End Sub
+    End Class
+
+#End Region
+
+#Region "Encryption, watermarks and signatures"
+
+    Public NotInheritable Class PdfPublicKeyDecryptionHandler
+        Public Sub New(keyStore As String, password As String)
+        End Sub
+
+        ''' <summary>The handler to open path with when it needs no certificate.</summary>
+        Friend Shared Function Check(path As String) As PdfStandardDecryptionHandler
+            Dim dictionary = PdfDocument.EncryptDictionary(File.ReadAllBytes(path))
+            If dictionary IsNot Nothing AndAlso Not Regex.IsMatch(dictionary, "/Filter\s*/Standard\b") Then
+                Throw New NotSupportedException("The file is encrypted for a certificate, which the stand-in cannot decrypt: " & path)
+            End If
+            Return New PdfStandardDecryptionHandler("")
+        End Function
+    End Class
+
+    ''' <summary>Password encryption for PdfSaveOptions; UserPermissions.Flags is written as the /P entry.</summary>
+    Public NotInheritable Class PdfStandardEncryptionHandler
+        Private ReadOnly _ownerPassword, _userPassword As String
+        Public Sub New(ownerPassword As String, userPassword As String)
+            _ownerPassword = If(ownerPassword, "")
+            _userPassword = If(userPassword, "")
+        End Sub
+        Public Property Algorithm As PdfEncryptionAlgorithm = PdfEncryptionAlgorithm.Aes_256
+        Public ReadOnly Property UserPermissions As New PdfPermissions(PdfPermissionFlags.All, False)
+
+        ''' <summary>Has doc encrypted when it is saved.</summary>
+        Friend Sub Apply(doc As PS.PdfDocument)
+            Dim security = doc.SecurityHandler
+            security.OwnerPassword = _ownerPassword
+            security.UserPassword = _userPassword
+            Select Case Algorithm
+                Case PdfEncryptionAlgorithm.Rc4_40
+                    security.SetEncryptionToV1()
+                Case PdfEncryptionAlgorithm.Rc4_128
+                    security.SetEncryptionToV2With128Bits()
+                Case PdfEncryptionAlgorithm.Aes_128
+                    security.SetEncryptionToV4UsingAES(True)
+                Case Else
+                    security.SetEncryptionToV5(True)
+            End Select
+            security.Elements.SetInteger("/P", CInt(UserPermissions.Flags))
+        End Sub
+    End Class
+
+    ''' <summary>A page of some document as a form, made by PdfDocument.CreateXObject.</summary>
+    Public NotInheritable Class PdfXObject
+        Friend Sub New(form As XPdfForm)
+            Me.Form = form
+        End Sub
+        Friend ReadOnly Property Form As XPdfForm
+        Public Property DrawOnBackground As Boolean
+    End Class
+
+    Public Enum PdfDigestAlgorithm
+        Sha256
+    End Enum
+
+    Public Enum PdfSignatureFormat
+        Pkcs7Detached
+    End Enum
+
+    ''' <summary>Where a visible signature goes: a page and a box from its top left corner.</summary>
+    Public NotInheritable Class PdfSignatureField
+        Friend Sub New(page As PdfPage, bounds As PdfRectangle)
+            Me.Page = page
+            Me.Bounds = bounds
+        End Sub
+        Friend ReadOnly Property Page As PdfPage
+        Friend ReadOnly Property Bounds As PdfRectangle
+    End Class
+
+    ''' <summary>The lines a visible signature shows.</summary>
+    Public NotInheritable Class PdfSignatureAppearanceOptions
+        Friend Sub New()
+        End Sub
+        Public Property IncludeName As Boolean
+        Public Property IncludeReason As Boolean
+        Public Property IncludeDate As Boolean
+    End Class
+
+    ''' <summary>Signing with the key and certificate of a PKCS#12 (.pfx) file; Field Nothing signs invisibly.</summary>
+    Public NotInheritable Class PdfSigningOptions
+        Public Sub New(certificatePath As String, password As String)
+            Me.CertificatePath = certificatePath
+            Me.Password = If(password, "")
+        End Sub
+        Friend ReadOnly Property CertificatePath As String
+        Friend ReadOnly Property Password As String
+        Public Property DigestAlgorithm As PdfDigestAlgorithm
+        Public Property Format As PdfSignatureFormat
+        Public Property Reason As String
+        Public Property Location As String
+        Public Property ContactInfo As String
+        Public Property Field As PdfSignatureField
+        Public ReadOnly Property Appearance As New PdfSignatureAppearanceOptions()
+    End Class
+
+    ''' <summary>The certificate cannot be read: wrong password, or not a PKCS#12 file with a private key.</summary>
+    Public Class DigitalSignatureException
+        Inherits Exception
+        Public Sub New(message As String, Optional inner As Exception = Nothing)
+            MyBase.New(message, inner)
+        End Sub
+    End Class
+
+    ''' <summary>Signs with BouncyCastle: a detached CMS SignedData with SHA-256 and the certificate chain.</summary>
+    Friend NotInheritable Class PfxSigner
+        Implements IDigitalSigner
+
+        Private ReadOnly _key As AsymmetricKeyParameter
+        Private ReadOnly _chain As IList(Of X509Certificate)
+        Private ReadOnly _size As Integer
+
+        Friend Sub New(path As String, password As String)
+            If Not File.Exists(path) Then Throw New FileNotFoundException("The certificate file was not found: " & path, path)
+            Dim store = New Pkcs12StoreBuilder().Build()
+            Try
+                Using stream = File.OpenRead(path)
+                    store.Load(stream, password.ToCharArray())
+                End Using
+            Catch ex As Exception
+                Throw New DigitalSignatureException("Cannot read the certificate " & path & " (wrong password or not a PKCS#12 file): " & ex.Message, ex)
+            End Try
+            Dim keyAlias = store.Aliases.FirstOrDefault(Function(a) store.IsKeyEntry(a))
+            If keyAlias Is Nothing Then Throw New DigitalSignatureException("The certificate file " & path & " holds no private key.")
+            _key = store.GetKey(keyAlias).Key
+            _chain = store.GetCertificateChain(keyAlias).Select(Function(e) e.Certificate).ToList()
+            Dim names = _chain(0).SubjectDN.GetValueList(X509Name.CN)
+            CertificateName = If(names.Count > 0, names(0), _chain(0).SubjectDN.ToString())
+            ' Room for the signature: one made now, with some to spare.
+            _size = Sign(New Byte() {}).Length + 256
+        End Sub
+
+        ''' <summary>Called just before the written bytes are read for signing.</summary>
+        Friend Property BeforeSigning As Action
+
+        Public ReadOnly Property CertificateName As String Implements IDigitalSigner.CertificateName
+
+        Public Function GetSignatureSizeAsync() As Task(Of Integer) Implements IDigitalSigner.GetSignatureSizeAsync
+            Return Task.FromResult(_size)
+        End Function
+
+        Public Function GetSignatureAsync(stream As Stream) As Task(Of Byte()) Implements IDigitalSigner.GetSignatureAsync
+            If BeforeSigning IsNot Nothing Then BeforeSigning.Invoke()
+            ' PDFsharp hands the stream over at its end. It cannot seek, but takes a new Position.
+            stream.Position = 0
+            Dim buffer(81919) As Byte, count As Integer
+            Using data As New MemoryStream()
+                Do
+                    count = stream.Read(buffer, 0, buffer.Length)
+                    data.Write(buffer, 0, count)
+                Loop While count > 0
+                Return Task.FromResult(Sign(data.ToArray()))
+            End Using
+        End Function
+
+        Private Function Sign(data As Byte()) As Byte()
+            Dim generator As New CmsSignedDataGenerator()
+            generator.AddSigner(_key, _chain(0), CmsSignedGenerator.DigestSha256)
+            generator.AddCertificates(CollectionUtilities.CreateStore(_chain))
+            Return generator.Generate(New CmsProcessableByteArray(data), False).GetEncoded()
+        End Function
+    End Class
+
+    ''' <summary>Draws a visible signature: the signer's name, the reason and the date, as the options include them.</summary>
+    Friend NotInheritable Class SignatureAppearance
+        Implements IAnnotationAppearanceHandler
+
+        Private ReadOnly _lines As New List(Of String)
+
+        Friend Sub New(options As PdfSigningOptions, signerName As String)
+            If options.Field Is Nothing Then Return
+            If options.Appearance.IncludeName Then _lines.Add("Digitally signed by " & signerName)
+            If options.Appearance.IncludeReason AndAlso Not String.IsNullOrEmpty(options.Reason) Then _lines.Add("Reason: " & options.Reason)
+            If options.Appearance.IncludeDate Then _lines.Add("Date: " & Date.Now.ToString("yyyy.MM.dd HH:mm:ss zzz"))
+        End Sub
+
+        ''' <summary>rect is the field's on the page; gfx draws in the field, from its top left corner.</summary>
+        Public Sub DrawAppearance(gfx As XGraphics, rect As XRect) Implements IAnnotationAppearanceHandler.DrawAppearance
+            If _lines.Count = 0 OrElse rect.Width <= 0 OrElse rect.Height <= 0 Then Return
+            DejaVuFontResolver.Install()
+            Dim size = Math.Min(10, rect.Height / _lines.Count / 1.2)
+            Dim font As New XFont("DejaVu Sans", size)
+            For i As Integer = 0 To _lines.Count - 1
+                gfx.DrawString(_lines(i), font, XBrushes.Black, 2, i * size * 1.2, XStringFormats.TopLeft)
+            Next
         End Sub
     End Class
 
