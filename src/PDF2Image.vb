@@ -143,7 +143,7 @@ Public Class PDF2Image
                             ' Each page gets its 1-based number before the extension, for example
                             ' out.jpg becomes out.1.jpg, out.2.jpg.
                             For i As Integer = 1 To pdf.PageCount
-                                destfilename = String.Concat(path, "\\", basename, ".", i.ToString, ext)
+                                destfilename = IO.Path.Combine(path, String.Concat(basename, ".", i.ToString, ext))
                                 pdf.Pages(i - 1).Save(destfilename, drawOptions)
                             Next
                         End If

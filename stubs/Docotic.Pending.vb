@@ -10,18 +10,6 @@ Namespace BitMiracle.Docotic.Pdf
         Public Const Conversions As String = "Document conversions: office, web, XPS, OCR"
     End Module
 
-    Partial Public NotInheritable Class PdfDocument
-        Public Sub SaveAsTiff(path As String, options As PdfDrawOptions)
-            Throw New NotImplementedException(PendingIssue.Images)
-        End Sub
-    End Class
-
-    Partial Public NotInheritable Class PdfPage
-        Public Sub Save(path As String, options As PdfDrawOptions)
-            Throw New NotImplementedException(PendingIssue.Images)
-        End Sub
-    End Class
-
 #Region "Canvas"
 
     Partial Public NotInheritable Class PdfCanvas
@@ -34,11 +22,6 @@ Namespace BitMiracle.Docotic.Pdf
         End Sub
         Public Sub DrawImage(image As PdfImage, x As Double, y As Double, angle As Double)
             Throw Pending()
-        End Sub
-    End Class
-
-    Public NotInheritable Class PdfImage
-        Friend Sub New()
         End Sub
     End Class
 
@@ -61,51 +44,6 @@ Namespace BitMiracle.Docotic.Pdf
     Partial Public NotInheritable Class PdfTextData
         Public Function GetCharCodes() As Integer()
             Throw New NotImplementedException(PendingIssue.Text)
-        End Function
-    End Class
-
-#End Region
-
-#Region "Pages to images"
-
-    Public NotInheritable Class PdfDrawOptions
-        Private Sub New()
-        End Sub
-        Public Shared Function Create() As PdfDrawOptions
-            Return New PdfDrawOptions()
-        End Function
-        Public Property BackgroundColor As PdfColor
-        Public Property HorizontalResolution As Double = 72
-        Public Property VerticalResolution As Double = 72
-        Public Property Compression As ImageCompressionOptions = ImageCompressionOptions.CreatePng()
-    End Class
-
-    ''' <summary>Image format (JPEG, PNG or TIFF) and colour depth of rendered pages.</summary>
-    Public NotInheritable Class ImageCompressionOptions
-        Private ReadOnly _format As String
-        Private _grayscale, _bitonal As Boolean
-
-        Private Sub New(format As String)
-            _format = format
-        End Sub
-
-        Public Shared Function CreateJpeg() As ImageCompressionOptions
-            Return New ImageCompressionOptions("jpeg")
-        End Function
-        Public Shared Function CreatePng() As ImageCompressionOptions
-            Return New ImageCompressionOptions("png")
-        End Function
-        Public Shared Function CreateTiff() As ImageCompressionOptions
-            Return New ImageCompressionOptions("tiff")
-        End Function
-
-        Public Function SetGrayscale() As ImageCompressionOptions
-            _grayscale = True
-            Return Me
-        End Function
-        Public Function SetBitonal() As ImageCompressionOptions
-            _bitonal = True
-            Return Me
         End Function
     End Class
 

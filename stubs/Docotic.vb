@@ -1182,7 +1182,7 @@ Namespace BitMiracle.Docotic.Pdf
         End Function
     End Class
 
-    Public NotInheritable Class PdfRgbColor
+    Partial Public NotInheritable Class PdfRgbColor
         Inherits PdfColor
         Private ReadOnly _red, _green, _blue As Integer
         Public Sub New(red As Integer, green As Integer, blue As Integer)

@@ -50,11 +50,11 @@ Public MustInherit Class ProgramTest
         Return Path.Combine(dir, name)
     End Function
 
-    ''' <summary>Runs the program as a user does and returns its exit code; its console output goes to output.</summary>
+    ''' <summary>Runs the program as a user does, in the test's folder, and returns its exit code; its console output goes to output.</summary>
     Protected Function RunOutput(ByRef output As String, ParamArray args As String()) As Integer
         Dim exe = New Uri(GetType(DesktopModule).Assembly.CodeBase).LocalPath
         Dim psi As New ProcessStartInfo("mono", """" & exe & """ " & String.Join(" ", args.Select(Function(a) """" & a & """"))) With {
-            .UseShellExecute = False, .RedirectStandardOutput = True}
+            .UseShellExecute = False, .RedirectStandardOutput = True, .WorkingDirectory = dir}
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
         Using p = Process.Start(psi)
             Dim text = p.StandardOutput.ReadToEndAsync()
