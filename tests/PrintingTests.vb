@@ -1,0 +1,54 @@
+''' <summary>
+''' Printing to the stand-in PDF printer (stubs/win2pdf-printer.sh, started by .ci/run). As with the
+''' real driver, the PDFFileName setting names the file the next printed PDF goes to.
+''' </summary>
+Public Class PrintingTests
+    Inherits ProgramTest
+
+    Private Function PrintTo(name As String) As String
+        Interaction.SaveSetting("BriviRex", "Win2PDF", "PDFFileName", Out(name))
+        Return Out(name)
+    End Function
+
+    Private Shared Function Arrived(file As String) As Boolean
+        Dim watch = Stopwatch.StartNew()
+        Do Until IO.File.Exists(file) OrElse watch.ElapsedMilliseconds > 60000
+            Threading.Thread.Sleep(200)
+        Loop
+        Return IO.File.Exists(file)
+    End Function
+
+    <Fact>
+    Public Sub PrintPdf_ThePagesAsked_ArriveAsAPdf()
+        Dim a = MakePdf("a.pdf", "page one", "page two", "page three")
+        Dim printed = PrintTo("printed.pdf")
+        Assert.Equal(0, Run("PrInTpDf", a, "Win2PDF", "2", "3"))
+        Assert.True(Arrived(printed))
+        Using doc = UglyToad.PdfPig.PdfDocument.Open(printed)
+            Assert.Equal(2, doc.NumberOfPages)
+            Assert.Single(doc.GetPage(1).GetImages())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PrintPdf_UnknownPrinter_RangeBeyondTheDocument_OrPrintingForbidden_Fail()
+        Dim a = MakePdf("a.pdf", "page one", "page two")
+        Assert.Equal(5, Run("PrInTpDf", a, "No Such Printer"))
+        Assert.Equal(5, Run("PrInTpDf", a, "Win2PDF", "5", "9"))
+        Assert.Equal(0, Run("EnCrYpT", a, Out("noprint.pdf"), "fffffff8", "128aes", "owner", ""))
+        Dim output As String = Nothing
+        Assert.Equal(5, RunOutput(output, "PrInTpDf", Out("noprint.pdf"), "Win2PDF"))
+        Assert.Contains("Document permissions don't allow printing", output)
+    End Sub
+
+    <Fact>
+    Public Sub RawPrint_SendsTheFileAsOneJob()
+        Dim a = MakePdf("a.pdf", "raw page")
+        Assert.Equal(5, Run("PRINTPDFDIRECT", a, "Win2PDF"))
+        Dim printed = PrintTo("raw.pdf")
+        Assert.True(RawPrinterHelper.SendFileToPrinter("Win2PDF", a, "raw job"))
+        Assert.True(Arrived(printed))
+        Assert.Contains("raw page", Pages(printed)(0))
+        Assert.False(RawPrinterHelper.SendFileToPrinter("No Such Printer", a, Nothing))
+    End Sub
+End Class
