@@ -1,3 +1,5 @@
+Imports System.IO
+
 ''' <summary>
 ''' Converts files between formats, one at a time, a folder at a time, or as they arrive in a
 ''' watched folder.
@@ -9,12 +11,99 @@ Public Class frmConvertFolder
         Throw New NotImplementedException("Convert verbs and the batch/watch folder window")
     End Sub
 
+    ''' <summary>
+    ''' True for the target formats ConvertFile handles: pdf, textformatted, textunformatted,
+    ''' docx, doc, rtf, odt and txt (any case). "xps" is not handled yet.
+    ''' </summary>
     Public Shared Function ValidConvertFormat(fmt As String) As Boolean
-        Throw New NotImplementedException("Convert verbs and the batch/watch folder window")
+        If String.IsNullOrEmpty(fmt) Then Return False
+        Select Case fmt.ToLowerInvariant()
+            Case "pdf", "textformatted", "textunformatted", "docx", "doc", "rtf", "odt", "txt"
+                Return True
+            Case Else
+                Return False
+        End Select
     End Function
 
+    ''' <summary>
+    ''' Converts one file to fmt. "pdf" takes every kind directconvert_format_supported names;
+    ''' the text and word-processing targets take a PDF, other inputs being made into a
+    ''' temporary PDF first. Returns True only on success; failures are reported and give False.
+    ''' </summary>
     Public Shared Function ConvertFile(src As String, dest As String, fmt As String, landscape As Boolean) As Boolean
-        Throw New NotImplementedException("Convert verbs and the batch/watch folder window")
+        Try
+            If String.IsNullOrEmpty(src) OrElse String.IsNullOrEmpty(dest) OrElse String.IsNullOrEmpty(fmt) Then Return False
+            If Not File.Exists(src) Then
+                DisplayError("input file not found: " & src, False)
+                Return False
+            End If
+            Dim ext As String = Path.GetExtension(src).ToUpperInvariant()
+            Dim target As String = fmt.ToLowerInvariant()
+
+            If target = "pdf" Then
+                If directconvert_image_format_supported(ext) Then
+                    Return Win2PDFDesktop.TiffToPdf.convert(src, dest, False, 0, 0)
+                End If
+                Select Case ext
+                    Case ".PDF"
+                        If Not String.Equals(Path.GetFullPath(src), Path.GetFullPath(dest), StringComparison.OrdinalIgnoreCase) Then
+                            File.Copy(src, dest, True)
+                        End If
+                        Return File.Exists(dest)
+                    Case ".DOCX", ".DOC", ".ODT", ".TXT", ".RTF"
+                        Return GemboxDOCX2PDF.GemboxDOCX2PDF.Convert(src, dest, "pdf", landscape)
+                    Case ".XPS", ".OXPS"
+                        Return XPS2PDF(src, dest)
+                    Case ".HTML", ".HTM", ".MHTML", ".JS", ".SVG"
+                        Return PrintHTMLPage(Path.GetFullPath(src), dest, False, If(landscape, "letter-landscape", "letter"))
+                    Case Else
+                        Return False
+                End Select
+            End If
+
+            Select Case target
+                Case "textformatted", "textunformatted", "docx", "doc", "rtf", "odt", "txt"
+                Case Else
+                    ' "xps" (and anything else) is not handled: making XPS from a PDF has no
+                    ' plain tool here short of printing to an XPS printer; it comes later.
+                    Return False
+            End Select
+
+            ' The remaining targets read a PDF; any other input is made into one first.
+            Dim pdf As String = src
+            Dim tempPdf As String = Nothing
+            Try
+                If ext <> ".PDF" Then
+                    If Not directconvert_format_supported(ext) Then Return False
+                    tempPdf = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".pdf")
+                    If Not ConvertFile(src, tempPdf, "pdf", landscape) Then Return False
+                    pdf = tempPdf
+                End If
+
+                Select Case target
+                    Case "textformatted"
+                        Return CBool(DocoticExtractText(pdf, dest, 1))
+                    Case "textunformatted"
+                        Return CBool(DocoticExtractText(pdf, dest, 0))
+                    Case Else
+                        ' GemboxPDF2DOCX takes the format from dest's extension, so a dest named
+                        ' otherwise is written under a temporary name and moved.
+                        If Path.GetExtension(dest).TrimStart("."c).ToLowerInvariant() = target Then
+                            Return GemboxPDF2DOCX.GemboxPDF2DOCX.Convert(pdf, dest, "")
+                        End If
+                        Dim tmp As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & "." & target)
+                        If Not GemboxPDF2DOCX.GemboxPDF2DOCX.Convert(pdf, tmp, "") Then Return False
+                        If File.Exists(dest) Then File.Delete(dest)
+                        File.Move(tmp, dest)
+                        Return True
+                End Select
+            Finally
+                If tempPdf IsNot Nothing AndAlso File.Exists(tempPdf) Then File.Delete(tempPdf)
+            End Try
+        Catch ex As Exception
+            DisplayException(ex)
+            Return False
+        End Try
     End Function
 
     Public Shared Function ConvertFolder(owner As Form, srcDir As String, dstDir As String, fmt As String, saveType As Integer, outDir As String) As Integer
