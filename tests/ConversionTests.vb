@@ -11,8 +11,11 @@ Public Class ConversionTests
     Private Shared ReadOnly BoxXps As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "box.xps")
 
     <Fact>
-    Public Sub Xps_IsConvertedByTheDriversConverter()
+    Public Sub Xps_IsConvertedByTheDriversConverter_AndMadeFromAPdf()
         Assert.Equal(2, Run("PAGECOUNT", BoxXps))
+        Assert.True(frmConvertFolder.ValidConvertFormat("xps"))
+        Assert.True(frmConvertFolder.ConvertFile(MakePdf("a.pdf", "one", "two", "three"), Out("a.xps"), "xps", False))
+        Assert.Equal(3, Run("PAGECOUNT", Out("a.xps")))
     End Sub
 
     <Fact>
