@@ -508,7 +508,7 @@ Public Class MailHelper
 
                 If Not File.Exists(thunderbirdAppPath) Then
                     Dim strCurThunderbirdPath As String = String.Empty
-                    Dim openDialog As New OpenFileDialog() With {
+                    Dim openDialog As New System.Windows.Forms.OpenFileDialog() With {
                         .Title = "Browse Thunderbird Program Location",
                         .InitialDirectory = Path.GetDirectoryName(thunderbirdAppPath),
                         .Filter = "Application (*.exe)|*.exe",

@@ -1,5 +1,17 @@
-' Stand-in for the mail program's automation library (NetOffice.OutlookApi): the members the
-' program calls. Its behaviour comes with the issue "Mail".
+' Stand-in for NetOffice.OutlookApi, the automation library through which Win2PDF Mail hands a
+' message to Microsoft Outlook (over COM, not to be had here) when MailHelperEnabled is 2. It
+' opens nothing: it records what the program hands it, one line for each call, appended to the
+' file named by the environment variable WIN2PDF_OUTLOOK_RECORD, or else to
+' win2pdf-outlook.record.txt in the temp folder. The lines are
+'     CreateItem olMailItem
+'     Subject=<text>
+'     To=<text>
+'     Attachment=<source>|<display name>
+'     Display modal=<True/False>
+' The address book holds no contacts: AddressLists is empty, so the Select Names dialog is never
+' reached, and its members return empty results.
+Imports System.IO
+
 Namespace NetOffice.OutlookApi
     Namespace Enums
         Public Enum OlItemType
@@ -18,44 +30,74 @@ Namespace NetOffice.OutlookApi
         End Enum
     End Namespace
 
-    Public Class Application
-        Public Sub New()
-            Throw New NotImplementedException("Mail")
-        End Sub
-        Public Function CreateItem(type As Enums.OlItemType) As Object
-            Throw New NotImplementedException("Mail")
+    ''' <summary>Where the stand-in writes what it is handed.</summary>
+    Friend Module OutlookRecord
+        Public Function RecordPath() As String
+            Dim file = Environment.GetEnvironmentVariable("WIN2PDF_OUTLOOK_RECORD")
+            If String.IsNullOrEmpty(file) Then file = Path.Combine(Path.GetTempPath(), "win2pdf-outlook.record.txt")
+            Return file
         End Function
-        Public ReadOnly Property Session As _NameSpace
+
+        Public Sub Record(line As String)
+            IO.File.AppendAllText(RecordPath(), line & Environment.NewLine)
+        End Sub
+    End Module
+
+    Public Class Application
+        Public Function CreateItem(type As Enums.OlItemType) As Object
+            Record("CreateItem " & type.ToString())
+            Return New _MailItem
+        End Function
+        Public ReadOnly Property Session As New _NameSpace
     End Class
 
     Public Class _MailItem
+        Private _subject As String = ""
+        Private _to As String = ""
         Public Property Subject As String
+            Get
+                Return _subject
+            End Get
+            Set(value As String)
+                _subject = value
+                Record("Subject=" & value)
+            End Set
+        End Property
         Public Property [To] As String
+            Get
+                Return _to
+            End Get
+            Set(value As String)
+                _to = value
+                Record("To=" & value)
+            End Set
+        End Property
         Public ReadOnly Property Attachments As New Attachments
         Public Sub Display(modal As Object)
-            Throw New NotImplementedException("Mail")
+            Record("Display modal=" & Convert.ToString(modal))
         End Sub
     End Class
 
     Public Class Attachments
         Public Function Add(source As Object, type As Object, position As Object, displayName As Object) As Object
-            Throw New NotImplementedException("Mail")
+            Record("Attachment=" & Convert.ToString(source) & "|" & Convert.ToString(displayName))
+            Return Nothing
         End Function
     End Class
 
     Public Class _NameSpace
-        Public ReadOnly Property AddressLists As AddressLists
+        Public ReadOnly Property AddressLists As New AddressLists
         Public Function GetDefaultFolder(folder As Enums.OlDefaultFolders) As Folder
-            Throw New NotImplementedException("Mail")
+            Return New Folder With {.EntryID = folder.ToString()}
         End Function
         Public Function CompareEntryIDs(first As String, second As String) As Boolean
-            Throw New NotImplementedException("Mail")
+            Return String.Equals(first, second)
         End Function
         Public Function GetSelectNamesDialog() As SelectNamesDialog
-            Throw New NotImplementedException("Mail")
+            Return New SelectNamesDialog
         End Function
         Public Function GetAddressEntryFromID(id As String) As AddressEntry
-            Throw New NotImplementedException("Mail")
+            Return New AddressEntry
         End Function
     End Class
 
@@ -65,7 +107,7 @@ Namespace NetOffice.OutlookApi
 
     Public Class AddressList
         Public Function GetContactsFolder() As Folder
-            Throw New NotImplementedException("Mail")
+            Return Nothing
         End Function
     End Class
 
@@ -77,7 +119,6 @@ Namespace NetOffice.OutlookApi
         Public Property InitialAddressList As AddressList
         Public ReadOnly Property Recipients As New List(Of Recipient)
         Public Sub Display()
-            Throw New NotImplementedException("Mail")
         End Sub
     End Class
 
@@ -88,7 +129,7 @@ Namespace NetOffice.OutlookApi
 
     Public Class AddressEntry
         Public Function GetContact() As ContactItem
-            Throw New NotImplementedException("Mail")
+            Return New ContactItem With {.Email1Address = ""}
         End Function
     End Class
 
