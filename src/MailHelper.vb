@@ -118,7 +118,7 @@ Public Class MailHelper
         sentState = True
         Console.WriteLine("The message was sent!")
         WriteToEventLog("Received OnMessageSent event", EventLogEntryType.Information, APPNAME, "Application")
-        If AutoSend = False Then
+        If AutoSend = False AndAlso Not NoInteraction Then
             MessageBox.Show("      Mail Sent!      ", "Win2PDF Mail", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
     End Sub

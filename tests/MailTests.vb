@@ -18,9 +18,6 @@ Public Class MailTests
         Interaction.SaveSetting("BriviRex", printer, "PDFMailFrom", "sender@mailer.test")
         Interaction.SaveSetting("BriviRex", printer, "PDFMailUserName", "user")
         Interaction.SaveSetting("BriviRex", printer, "PDFMailPassword", "secret")
-        ' Without auto send a QUIET run still shows the "Mail Sent!" box once the message is
-        ' sent, and waits there for a click.
-        Interaction.SaveSetting("BriviRex", printer, "PDFMailAutoSend", "1")
     End Sub
 
     ''' <summary>Stops the server and removes the printer's settings, then the base removes the folder.</summary>
