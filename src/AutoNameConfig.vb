@@ -12,8 +12,23 @@ Public Class AutoNameConfig
         Throw New NotImplementedException("Settings export/import, auto-naming and licence removal")
     End Sub
 
+    ''' <summary>
+    ''' s with every character that a file name cannot hold replaced by "-", the convention of
+    ''' CopyPageObjects.ReplaceInvalidChars: "a/b:c*d?.pdf" gives "a-b-c-d-.pdf". Nothing gives "".
+    ''' The %...% tokens of a template survive, because % is a valid file name character.
+    ''' </summary>
     Public Shared Function validFilename(s As String) As String
-        Throw New NotImplementedException("Settings export/import, auto-naming and licence removal")
+        If s Is Nothing Then Return ""
+        Dim invalid = New HashSet(Of Char)(IO.Path.GetInvalidFileNameChars())
+        ' Windows' own list, so a name made here is valid there too even when run elsewhere.
+        For Each c In "<>:""/\|?*"
+            invalid.Add(c)
+        Next
+        Dim sb As New System.Text.StringBuilder(s.Length)
+        For Each c In s
+            sb.Append(If(invalid.Contains(c) OrElse Char.IsControl(c), "-"c, c))
+        Next
+        Return sb.ToString()
     End Function
 
     ''' <summary>
@@ -51,15 +66,78 @@ Public Class AutoNameConfig
         Return String.Join(" ", found)
     End Function
 
+    ''' <summary>
+    ''' Expands a naming template into a file name. %PDFAutoNameContentField% takes content,
+    ''' %PDFAutoNameContentSearch%, %PDFAutoNameContentSearch2% and %PDFAutoNameContentSearch3%
+    ''' take the three search fields, and the current date and time tokens (%PDFYear%, %PDFMonth%,
+    ''' %PDFMonthName%, %PDFDay%, %PDFDayName%, %PDFHour%, %PDFHour24%, %PDFMinute%, %PDFSecond%,
+    ''' %PDFMillisecond%, %PDFTimeMarker%) take the time of the call. Every other %NAME% is an
+    ''' environment variable, such as the PDFSourceFile, PDFTitle or PDFText1 that the callers set,
+    ''' or USERNAME; one that is not set is left as written, as ExpandEnvironmentVariables does.
+    ''' Each inserted value is made valid with validFilename, so "Inv-%PDFAutoNameContentField%.pdf"
+    ''' with "12/34" gives "Inv-12-34.pdf".
+    ''' </summary>
     Public Shared Function BuildSampleFileName(template As String, content As String, search1 As String, search2 As String, search3 As String) As String
-        Throw New NotImplementedException("Settings export/import, auto-naming and licence removal")
+        If template Is Nothing Then Return ""
+        Dim now = Date.Now
+        Dim inv = Globalization.CultureInfo.InvariantCulture
+        Dim tokens As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
+            {"PDFAutoNameContentField", If(content, "")},
+            {"PDFAutoNameContentSearch", If(search1, "")},
+            {"PDFAutoNameContentSearch2", If(search2, "")},
+            {"PDFAutoNameContentSearch3", If(search3, "")},
+            {"PDFYear", now.ToString("yyyy", inv)},
+            {"PDFMonth", now.ToString("MM", inv)},
+            {"PDFMonthName", now.ToString("MMM", inv)},
+            {"PDFDay", now.ToString("dd", inv)},
+            {"PDFDayName", now.ToString("ddd", inv)},
+            {"PDFHour", now.ToString("hh", inv)},
+            {"PDFHour24", now.ToString("HH", inv)},
+            {"PDFMinute", now.ToString("mm", inv)},
+            {"PDFSecond", now.ToString("ss", inv)},
+            {"PDFMillisecond", now.ToString("fff", inv)},
+            {"PDFTimeMarker", now.ToString("tt", inv)}}
+        ' USERNAME and COMPUTERNAME are Windows variables; elsewhere they are supplied here.
+        If Environment.GetEnvironmentVariable("USERNAME") Is Nothing Then tokens("USERNAME") = Environment.UserName
+        If Environment.GetEnvironmentVariable("COMPUTERNAME") Is Nothing Then tokens("COMPUTERNAME") = Environment.MachineName
+
+        Return System.Text.RegularExpressions.Regex.Replace(template, "%([^%]+)%",
+            Function(m)
+                Dim name = m.Groups(1).Value
+                Dim value As String = Nothing
+                If Not tokens.TryGetValue(name, value) Then value = Environment.GetEnvironmentVariable(name)
+                If value Is Nothing Then Return m.Value
+                Return validFilename(value)
+            End Function)
     End Function
 
+    ''' <summary>
+    ''' The value name under HKEY_CURRENT_USER\Software\BriviRex\section, or defaultValue when the
+    ''' key or the value is missing or cannot be read.
+    ''' </summary>
     Public Shared Function MyGetValue(section As String, name As String, defaultValue As Object) As Object
-        Throw New NotImplementedException("Settings export/import, auto-naming and licence removal")
+        Try
+            Using key = Registry.CurrentUser.OpenSubKey("Software\" & WIN2PDF_COMPANY & "\" & section)
+                If key Is Nothing Then Return defaultValue
+                Return key.GetValue(name, defaultValue)
+            End Using
+        Catch ex As Exception
+            WriteExceptionToEventLog("win2pdf desktop registry read exception", ex)
+            Return defaultValue
+        End Try
     End Function
 
+    ''' <summary>
+    ''' Writes value as name under HKEY_CURRENT_USER\Software\BriviRex\section with the given kind,
+    ''' creating the key when needed. A failure is logged, not raised.
+    ''' </summary>
     Public Shared Sub MySetValue(section As String, name As String, value As Object, kind As RegistryValueKind)
-        Throw New NotImplementedException("Settings export/import, auto-naming and licence removal")
+        Try
+            Using key = Registry.CurrentUser.CreateSubKey("Software\" & WIN2PDF_COMPANY & "\" & section)
+                key.SetValue(name, If(value, ""), kind)
+            End Using
+        Catch ex As Exception
+            WriteExceptionToEventLog("win2pdf desktop registry write exception", ex)
+        End Try
     End Sub
 End Class
