@@ -12,10 +12,6 @@ Public Class PageVerbTests
         End Using
     End Function
 
-    Private Shared Function CallPrivate(name As String, ParamArray args As Object()) As Object
-        Return GetType(DesktopModule).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, args)
-    End Function
-
     <Fact>
     Public Sub Version_PrintsTheFileVersion()
         Dim output As String = Nothing

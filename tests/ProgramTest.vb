@@ -71,6 +71,11 @@ Public MustInherit Class ProgramTest
         Return RunOutput(output, args)
     End Function
 
+    ''' <summary>Calls a Private Shared function of DesktopModule: one a verb ends in behind its licence check.</summary>
+    Protected Shared Function CallPrivate(name As String, ParamArray args As Object()) As Object
+        Return GetType(DesktopModule).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, args)
+    End Function
+
     Protected Shared Function Pages(file As String) As String()
         Using doc = UglyToad.PdfPig.PdfDocument.Open(file)
             Return doc.GetPages().Select(Function(p) p.Text).ToArray()

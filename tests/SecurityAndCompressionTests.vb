@@ -12,7 +12,7 @@ Public Class SecurityAndCompressionTests
 
     Private Shared Function Sign(ParamArray args As String()) As Integer
         Dim all = args.Concat(Enumerable.Repeat("", 12 - args.Length)).ToArray()
-        Return GetType(DesktopModule).GetMethod("DocoticSignPDF", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, all)
+        Return CallPrivate("DocoticSignPDF", all)
     End Function
 
     ''' <summary>The lines pdfsig (poppler-utils) prints for file.</summary>
