@@ -153,7 +153,12 @@ Public Class txt2pdf
             pd.PrinterSettings.DefaultPageSettings.PaperSize.RawKind = 0
             pd.PrinterSettings.DefaultPageSettings.PaperSize = pageSize
 
+            ' The PDF printer writes the PDF to this name after Print returns, then clears it.
+            SaveSetting(WIN2PDF_COMPANY, WIN2PDF_PRODUCT, REGSTR_PDFPOSTFILENAME, pdffilename)
             pd.Print()
+            Do While GetSetting(WIN2PDF_COMPANY, WIN2PDF_PRODUCT, REGSTR_PDFPOSTFILENAME) <> ""
+                Threading.Thread.Sleep(100)
+            Loop
             printOK = File.Exists(pdffilename) AndAlso My.Computer.FileSystem.GetFileInfo(pdffilename).Length > 0
         Catch ex As Exception
             DisplayException(ex)

@@ -1,5 +1,7 @@
 ' Stand-in for the Windows scripting network object (WScript.Network), for CreateObject. There is
-' no COM here: Mono's CreateObject looks for a class carrying this ProgId in the program's folder.
+' no COM here: Mono's CreateObject looks for a class carrying this ProgId in the calling assembly,
+' then in the program's folder, whose WebDriverBiDi.dll crashes Mono's type loader; so
+' Win2PDFDesktop.vbproj compiles this file into the program, where the search finds it first.
 ' Only SetDefaultPrinter is given, making a CUPS queue the default printer.
 Imports System.Diagnostics
 Imports System.Runtime.InteropServices

@@ -8,7 +8,8 @@
 # ~/.mono/registry/CurrentUser/software/vb and vba program settings/brivirex/win2pdf/values.xml):
 #   PDFPostFileName (else PDFFileName) names where the PDF goes; the PDF is moved there and
 #   then the value is deleted. The program's wait loop watches PDFPostFileName disappear.
-#   With neither value the PDF stays in the Out folder.
+#   With neither value the PDF stays in the Out folder. A print-to-file copy named like the
+#   target with the extension .pdfs is removed.
 set -u
 umask 022
 pdf=${1:-}
@@ -62,6 +63,8 @@ mkdir -p "$dir" 2>/dev/null
 tmp="$dir/.$(basename "$target").win2pdf-tmp.$$"
 if cp -f "$pdf" "$tmp" && mv -f "$tmp" "$target"; then
     rm -f "$pdf"
+    # A program that printed to file as TARGET.pdfs asked for this PDF; Mono wrote PostScript there.
+    rm -f "${target%.*}.pdfs"
     log "$pdf -> $target ($name)"
 else
     rm -f "$tmp"

@@ -51,4 +51,19 @@ Public Class PrintingTests
         Assert.Contains("raw page", Pages(printed)(0))
         Assert.False(RawPrinterHelper.SendFileToPrinter("No Such Printer", a, Nothing))
     End Sub
+
+    <Fact>
+    Public Sub TextToPdf_PrintsEachPageInThePaperAsked()
+        Dim txt = Out("notes.txt")
+        IO.File.WriteAllText(txt, "first page text" & vbLf & vbTab & "indented" & vbFormFeed & "second page text")
+        Assert.Equal(5, Run("FIXEDTXT2PDF", txt, Out("notes.pdf")))
+        Assert.True(New txt2pdf().convert(txt, Out("notes.pdf"), "A4-LANDSCAPE"))
+        Using doc = UglyToad.PdfPig.PdfDocument.Open(Out("notes.pdf"))
+            Assert.Equal(2, doc.NumberOfPages)
+            Assert.InRange(doc.GetPage(1).Width, 840, 843)
+            Assert.InRange(doc.GetPage(1).Height, 594, 596)
+        End Using
+        Assert.Contains("first page text", Pages(Out("notes.pdf"))(0))
+        Assert.Contains("second page text", Pages(Out("notes.pdf"))(1))
+    End Sub
 End Class
