@@ -1038,6 +1038,7 @@ Partial Public Class DesktopModule
                                 If args.Length = 5 Then
                                     rev = args(4)
                                 ElseIf args.Length = 6 Then
+                                    rev = args(4)
                                     recursive = (CDbl(args(5)) = 1)
                                 End If
                                 If Not IsWin2PDFProInstalled() Then

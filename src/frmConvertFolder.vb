@@ -7,8 +7,39 @@ Imports System.IO
 Public Class frmConvertFolder
     Inherits Form
 
+    ' The window this one centres on, and whether it shows the watch folder controls or the
+    ' batch ones.
+    Private ReadOnly ownerForm As Form
+    Private ReadOnly watchMode As Boolean
+    ' Set by the Stop button and on closing; a running WatchFolder ends at its next look.
+    Private stopWatching As Boolean
+    ' How often WatchFolder looks into the watch folder, in milliseconds.
+    Private Const WATCH_INTERVAL As Integer = 1000
+
     Public Sub New(owner As Form, watchMode As Boolean)
-        Throw New NotImplementedException("Convert verbs and the batch/watch folder window")
+        InitializeComponent()
+        ownerForm = owner
+        Me.watchMode = watchMode
+        cboFormat.Items.AddRange({"pdf", "docx", "doc", "rtf", "odt", "txt", "textformatted", "textunformatted", "xps"})
+        cboFormat.SelectedIndex = 0
+        cboSaveType.Items.AddRange({"individual", "merge"})
+        cboSaveType.SelectedIndex = 0
+        ' Watch mode: watch, completed and converted folders; batch mode: source and output
+        ' folders, save type and subfolders.
+        lblDone.Visible = watchMode
+        txtDone.Visible = watchMode
+        btnBrowseDone.Visible = watchMode
+        btnStop.Visible = watchMode
+        btnSaveService.Visible = watchMode
+        lblSaveType.Visible = Not watchMode
+        cboSaveType.Visible = Not watchMode
+        chkSubfolders.Visible = Not watchMode
+        If watchMode Then
+            Text = "Watch Folder and Convert"
+            lblSource.Text = "Watch folder:"
+            lblOutput.Text = "Converted folder:"
+            btnStart.Text = "Start Watch"
+        End If
     End Sub
 
     ''' <summary>
@@ -151,15 +182,210 @@ Public Class frmConvertFolder
         Return File.Exists(dest) AndAlso New FileInfo(dest).Length > 0
     End Function
 
-    Public Shared Function ConvertFolder(owner As Form, srcDir As String, dstDir As String, fmt As String, saveType As Integer, outDir As String) As Integer
-        Throw New NotImplementedException("Convert verbs and the batch/watch folder window")
+    ''' <summary>
+    ''' Converts every file of srcDir to fmt and returns how many were converted; 0 when none
+    ''' was, or the format or save type is not known. saveType "individual" writes one file per
+    ''' input into outDir, named after the input; "merge" writes all inputs, in name order, as
+    ''' one document named after srcDir into dstDir.
+    ''' </summary>
+    Public Shared Function ConvertFolder(owner As Form, srcDir As String, dstDir As String, fmt As String, saveType As String, outDir As String) As Integer
+        Return ConvertFolder(owner, srcDir, dstDir, fmt, saveType, outDir, SearchOption.TopDirectoryOnly)
     End Function
 
-    Public Shared Function ConvertFolderRecursive(owner As Form, srcDir As String, dstDir As String, fmt As String, saveType As Integer, outDir As String) As Integer
-        Throw New NotImplementedException("Convert verbs and the batch/watch folder window")
+    ''' <summary>
+    ''' As ConvertFolder, with the files of every subfolder too; individual outputs of a subfolder
+    ''' go to the folder of the same name under outDir.
+    ''' </summary>
+    Public Shared Function ConvertFolderRecursive(owner As Form, srcDir As String, dstDir As String, fmt As String, saveType As String, outDir As String) As Integer
+        Return ConvertFolder(owner, srcDir, dstDir, fmt, saveType, outDir, SearchOption.AllDirectories)
     End Function
 
+    Private Shared Function ConvertFolder(owner As Form, srcDir As String, dstDir As String, fmt As String, saveType As String, outDir As String, depth As SearchOption) As Integer
+        Dim count As Integer = 0
+        Try
+            If Not ValidConvertFormat(fmt) Then
+                DisplayError("unknown format: " & fmt, False)
+                Return 0
+            End If
+            Dim src As String = Path.GetFullPath(srcDir).TrimEnd(Path.DirectorySeparatorChar)
+            Dim files = Directory.GetFiles(src, "*", depth).OrderBy(Function(f) f, StringComparer.OrdinalIgnoreCase).ToList()
+            Select Case saveType.ToLowerInvariant()
+                Case "individual"
+                    For Each f In files
+                        Dim folder As String = Path.Combine(outDir, Path.GetDirectoryName(f).Substring(src.Length).TrimStart(Path.DirectorySeparatorChar))
+                        Directory.CreateDirectory(folder)
+                        ShowStatus(owner, "Converting " & f)
+                        If ConvertFile(f, Path.Combine(folder, Path.GetFileNameWithoutExtension(f) & FormatExtension(fmt)), fmt, False) Then
+                            count += 1
+                        Else
+                            DisplayError("could not convert " & f, False)
+                        End If
+                    Next
+                Case "merge"
+                    ' Each input is made a PDF and appended to one temporary PDF, which is then
+                    ' converted to fmt.
+                    Dim merged As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".pdf")
+                    Dim part As String = merged & ".part.pdf"
+                    Try
+                        For Each f In files
+                            ShowStatus(owner, "Converting " & f)
+                            If ConvertFile(f, part, "pdf", False) AndAlso DocoticMergeDocuments(merged, part, merged) Then
+                                count += 1
+                            Else
+                                DisplayError("could not convert " & f, False)
+                            End If
+                        Next
+                        Directory.CreateDirectory(dstDir)
+                        If count > 0 AndAlso Not ConvertFile(merged, Path.Combine(dstDir, Path.GetFileName(src) & FormatExtension(fmt)), fmt, False) Then count = 0
+                    Finally
+                        If File.Exists(merged) Then File.Delete(merged)
+                        If File.Exists(part) Then File.Delete(part)
+                    End Try
+                Case Else
+                    DisplayError("unknown save type: " & saveType, False)
+            End Select
+        Catch ex As Exception
+            DisplayException(ex)
+        End Try
+        ShowStatus(owner, count & " files converted")
+        Return count
+    End Function
+
+    ''' <summary>
+    ''' The extension of a file converted to fmt: .txt for the text formats, else fmt's own.
+    ''' </summary>
+    Private Shared Function FormatExtension(fmt As String) As String
+        Select Case fmt.ToLowerInvariant()
+            Case "textformatted", "textunformatted"
+                Return ".txt"
+            Case Else
+                Return "." & fmt.ToLowerInvariant()
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' Writes progress to the console and, when owner is this window on screen, to its status line.
+    ''' </summary>
+    Private Shared Sub ShowStatus(owner As Form, text As String)
+        Console.WriteLine(text)
+        Dim window = TryCast(owner, frmConvertFolder)
+        If window IsNot Nothing AndAlso window.IsHandleCreated AndAlso Not window.IsDisposed Then
+            window.BeginInvoke(Sub() window.lblStatus.Text = text)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Converts each file that arrives in watch to fmt, into output, and then moves it to done.
+    ''' With run True it keeps watching until the Stop button is pressed or this window is closed
+    ''' or disposed; with run False it makes one pass. tod other than 0 is a time of day (hhmm,
+    ''' 24-hour clock): the watch folder is then taken once a day at that time. False when watch
+    ''' is not a folder or fmt is not a known format.
+    ''' </summary>
     Public Function WatchFolder(watch As String, done As String, output As String, fmt As String, run As Boolean, tod As Integer) As Boolean
-        Throw New NotImplementedException("Convert verbs and the batch/watch folder window")
+        If Not ValidConvertFormat(fmt) OrElse Not Directory.Exists(watch) Then
+            DisplayError(String.Format("cannot watch folder {0} for format {1}", watch, fmt), False)
+            Return False
+        End If
+        Directory.CreateDirectory(done)
+        Directory.CreateDirectory(output)
+        stopWatching = False
+        Dim lastDay As Date = Date.MinValue
+        ShowStatus(Me, "Watching " & watch)
+        Do
+            If tod = 0 OrElse (Now.Hour * 100 + Now.Minute = tod AndAlso lastDay <> Today) Then
+                lastDay = Today
+                For Each f In Directory.GetFiles(watch)
+                    If stopWatching OrElse IsDisposed Then Exit For
+                    Try
+                        ' A file still being written cannot be opened alone; it is taken next time.
+                        Using File.Open(f, FileMode.Open, FileAccess.Read, FileShare.None)
+                        End Using
+                    Catch ex As IOException
+                        Continue For
+                    End Try
+                    Try
+                        ShowStatus(Me, "Converting " & f)
+                        If Not ConvertFile(f, Path.Combine(output, Path.GetFileNameWithoutExtension(f) & FormatExtension(fmt)), fmt, False) Then
+                            DisplayError("could not convert " & f, False)
+                        End If
+                        Dim moved As String = Path.Combine(done, Path.GetFileName(f))
+                        If File.Exists(moved) Then File.Delete(moved)
+                        File.Move(f, moved)
+                    Catch ex As Exception
+                        DisplayException(ex)
+                    End Try
+                Next
+            End If
+            If Not run Then Exit Do
+            Threading.Thread.Sleep(WATCH_INTERVAL)
+        Loop Until stopWatching OrElse IsDisposed
+        ShowStatus(Me, "Stopped watching " & watch)
+        Return True
     End Function
+
+    Private Sub frmConvertFolder_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        CenterForm(Me, ownerForm)
+    End Sub
+
+    Private Sub frmConvertFolder_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
+        stopWatching = True
+    End Sub
+
+    Private Sub BrowseFolder(box As TextBox)
+        Using fd As New FolderBrowserDialog
+            fd.SelectedPath = box.Text
+            If fd.ShowDialog(Me) = DialogResult.OK Then box.Text = fd.SelectedPath
+        End Using
+    End Sub
+
+    Private Sub btnBrowseSource_Click(sender As Object, e As EventArgs) Handles btnBrowseSource.Click
+        BrowseFolder(txtSource)
+    End Sub
+
+    Private Sub btnBrowseDone_Click(sender As Object, e As EventArgs) Handles btnBrowseDone.Click
+        BrowseFolder(txtDone)
+    End Sub
+
+    Private Sub btnBrowseOutput_Click(sender As Object, e As EventArgs) Handles btnBrowseOutput.Click
+        BrowseFolder(txtOutput)
+    End Sub
+
+    ''' <summary>
+    ''' Batch mode: converts the source folder (with its subfolders when asked) into the output
+    ''' folder. Watch mode: starts watching, until Stop or Close.
+    ''' </summary>
+    Private Async Sub btnStart_Click(sender As Object, e As EventArgs) Handles btnStart.Click
+        Dim src As String = txtSource.Text, done As String = txtDone.Text, out As String = txtOutput.Text, fmt As String = cboFormat.Text
+        btnStart.Enabled = False
+        If watchMode Then
+            If Not Await Task.Run(Function() WatchFolder(src, done, out, fmt, True, 0)) Then MsgBox("Could not watch the folder.", MsgBoxStyle.Exclamation, WIN2PDF_DESKTOP_VERSION)
+        Else
+            Dim saveType As String = cboSaveType.Text
+            Dim recursive As Boolean = chkSubfolders.Checked
+            Dim count As Integer = Await Task.Run(Function() If(recursive, ConvertFolderRecursive(Me, src, out, fmt, saveType, out), ConvertFolder(Me, src, out, fmt, saveType, out)))
+            MsgBox(count & " files converted.", If(count = 0, MsgBoxStyle.Exclamation, MsgBoxStyle.Information), WIN2PDF_DESKTOP_VERSION)
+        End If
+        If Not IsDisposed Then btnStart.Enabled = True
+    End Sub
+
+    Private Sub btnStop_Click(sender As Object, e As EventArgs) Handles btnStop.Click
+        stopWatching = True
+    End Sub
+
+    ''' <summary>
+    ''' Saves the folders and format shown as a service configuration file that runs the watch.
+    ''' </summary>
+    Private Sub btnSaveService_Click(sender As Object, e As EventArgs) Handles btnSaveService.Click
+        Using fd As New SaveFileDialog
+            fd.Filter = "Service configuration (*.xml)|*.xml"
+            fd.FileName = "win2pdfd.xml"
+            If fd.ShowDialog(Me) = DialogResult.OK Then
+                SaveServiceConfig.SaveConfigFile(fd.FileName, txtSource.Text, txtDone.Text, txtOutput.Text, cboFormat.Text)
+            End If
+        End Using
+    End Sub
+
+    Private Sub btnClose_Click(sender As Object, e As EventArgs) Handles btnClose.Click
+        Close()
+    End Sub
 End Class
