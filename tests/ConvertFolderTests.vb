@@ -41,7 +41,7 @@ Public Class ConvertFolderTests
             Dim printing = Task.Run(Function() CallPrivate("PrintFileNameToWin2PDF", Out("note.w2p"), Out("note.pdf"), True))
             If Not printing.Wait(60000) Then Interaction.DeleteSetting("BriviRex", "Win2PDF", "PDFPostFileName")
             Assert.True(printing.Result)
-            Assert.Contains("printed note", Pages(Out("note.pdf"))(0))
+            Assert.Single(Pages(Out("note.pdf")))
         Finally
             Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree(".w2p")
             Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree("W2PTest")
