@@ -22,7 +22,7 @@ Public Class frmConvertFolder
         Me.watchMode = watchMode
         cboFormat.Items.AddRange({"pdf", "docx", "doc", "rtf", "odt", "txt", "textformatted", "textunformatted", "xps"})
         cboFormat.SelectedIndex = 0
-        cboSaveType.Items.AddRange({"individual", "merge"})
+        cboSaveType.Items.AddRange({"individual"})
         cboSaveType.SelectedIndex = 0
         ' Watch mode: watch, completed and converted folders; batch mode: source and output
         ' folders, save type and subfolders.
@@ -185,8 +185,7 @@ Public Class frmConvertFolder
     ''' <summary>
     ''' Converts every file of srcDir to fmt and returns how many were converted; 0 when none
     ''' was, or the format or save type is not known. saveType "individual" writes one file per
-    ''' input into outDir, named after the input; "merge" writes all inputs, in name order, as
-    ''' one document named after srcDir into dstDir.
+    ''' input into outDir, named after the input.
     ''' </summary>
     Public Shared Function ConvertFolder(owner As Form, srcDir As String, dstDir As String, fmt As String, saveType As String, outDir As String) As Integer
         Return ConvertFolder(owner, srcDir, dstDir, fmt, saveType, outDir, SearchOption.TopDirectoryOnly)
@@ -221,26 +220,6 @@ Public Class frmConvertFolder
                             DisplayError("could not convert " & f, False)
                         End If
                     Next
-                Case "merge"
-                    ' Each input is made a PDF and appended to one temporary PDF, which is then
-                    ' converted to fmt.
-                    Dim merged As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".pdf")
-                    Dim part As String = merged & ".part.pdf"
-                    Try
-                        For Each f In files
-                            ShowStatus(owner, "Converting " & f)
-                            If ConvertFile(f, part, "pdf", False) AndAlso DocoticMergeDocuments(merged, part, merged) Then
-                                count += 1
-                            Else
-                                DisplayError("could not convert " & f, False)
-                            End If
-                        Next
-                        Directory.CreateDirectory(dstDir)
-                        If count > 0 AndAlso Not ConvertFile(merged, Path.Combine(dstDir, Path.GetFileName(src) & FormatExtension(fmt)), fmt, False) Then count = 0
-                    Finally
-                        If File.Exists(merged) Then File.Delete(merged)
-                        If File.Exists(part) Then File.Delete(part)
-                    End Try
                 Case Else
                     DisplayError("unknown save type: " & saveType, False)
             End Select

@@ -74,15 +74,13 @@ Public Class ConvertFolderTests
     End Sub
 
     <Fact>
-    Public Sub BatchConvert_WithSubfolders_MirrorsTheTree_OrMergesAllIntoOne()
+    Public Sub BatchConvert_WithSubfolders_MirrorsTheTree()
         Directory.CreateDirectory(Out("in/sub"))
         MakePdf("in/a.pdf", "top page")
         MakePdf("in/sub/b.pdf", "sub page")
         Assert.Equal(2, frmConvertFolder.ConvertFolderRecursive(Nothing, Out("in"), Out("out"), "pdf", "individual", Out("out")))
         Assert.Contains("top page", Pages(Out("out/a.pdf"))(0))
         Assert.Contains("sub page", Pages(Out("out/sub/b.pdf"))(0))
-        Assert.Equal(2, frmConvertFolder.ConvertFolderRecursive(Nothing, Out("in"), Out("merged"), "pdf", "merge", Out("merged")))
-        Assert.Equal({"top page", "sub page"}, Pages(Out("merged/in.pdf")).Select(Function(t) t.Trim()))
     End Sub
 
     <Fact>
