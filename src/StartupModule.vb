@@ -285,7 +285,7 @@ Module StartupModule
                         CmdOffset = 0
                 End Select
                 If CmdArgs.Length = 2 Then
-                    PrinterName = CmdArgs(CmdOffset + 1)
+                    PrinterName = CmdArgs(CmdOffset)
                 ElseIf CmdArgs.Length = CmdOffset + 7 Then
                     PrinterName = CmdArgs(CmdOffset + 0)
                     MailAttachment = CmdArgs(CmdOffset + 1)

@@ -76,48 +76,48 @@ Public Class mailsettings
         ' per-printer value, then the encrypted Win2PDF-wide default. An empty string at any step
         ' falls through to the next.
         If (txtSMTPFrom.Text = "") Then
-            txtSMTPFrom.Text = Decrypt(MyGetSetting("BriviRex", PrinterName, "SMTPFromEncrypted", ""), "ENCRYPTION_KEY_PLACEHOLDER")
+            txtSMTPFrom.Text = Decrypt(MyGetSetting("BriviRex", PrinterName, "SMTPFromEncrypted", ""), EncryptKey)
             If (txtSMTPFrom.Text = "") Then
-                txtSMTPFrom.Text = Decrypt(MyGetSetting("BriviRex", "Win2PDF", "SMTPDefaultFromEncrypted", ""), "ENCRYPTION_KEY_PLACEHOLDER")
+                txtSMTPFrom.Text = Decrypt(MyGetSetting("BriviRex", "Win2PDF", "SMTPDefaultFromEncrypted", ""), EncryptKey)
             End If
         End If
 
         ' Reply-To is read only from the Win2PDF-wide default, with no per-printer step.
-        txtReplyTo.Text = Decrypt(MyGetSetting("BriviRex", "Win2PDF", "SMTPDefaultReplyToEncrypted", ""), "ENCRYPTION_KEY_PLACEHOLDER")
+        txtReplyTo.Text = Decrypt(MyGetSetting("BriviRex", "Win2PDF", "SMTPDefaultReplyToEncrypted", ""), EncryptKey)
 
         ' see if admin has set the global servername or it's been set at the printer level
         txtSMTPServerName.Text = MyGetSetting("BriviRex", PrinterName, "PDFMailServerName", "")
         If (txtSMTPServerName.Text = "") Then
-            txtSMTPServerName.Text = Decrypt(MyGetSetting("BriviRex", PrinterName, "SMTPServerNameEncrypted", ""), "ENCRYPTION_KEY_PLACEHOLDER")
+            txtSMTPServerName.Text = Decrypt(MyGetSetting("BriviRex", PrinterName, "SMTPServerNameEncrypted", ""), EncryptKey)
             If (txtSMTPServerName.Text = "") Then
-                txtSMTPServerName.Text = Decrypt(MyGetSetting("BriviRex", "Win2PDF", "SMTPDefaultServerNameEncrypted", ""), "ENCRYPTION_KEY_PLACEHOLDER")
+                txtSMTPServerName.Text = Decrypt(MyGetSetting("BriviRex", "Win2PDF", "SMTPDefaultServerNameEncrypted", ""), EncryptKey)
             End If
         End If
 
         ' see if admin has set global username
         txtSMTPUserName.Text = MyGetSetting("BriviRex", PrinterName, "PDFMailUserName", "")
         If (txtSMTPUserName.Text = "") Then
-            txtSMTPUserName.Text = Decrypt(MyGetSetting("BriviRex", PrinterName, "SMTPUserNameEncrypted", ""), "ENCRYPTION_KEY_PLACEHOLDER")
+            txtSMTPUserName.Text = Decrypt(MyGetSetting("BriviRex", PrinterName, "SMTPUserNameEncrypted", ""), EncryptKey)
             If (txtSMTPUserName.Text = "") Then
-                txtSMTPUserName.Text = Decrypt(MyGetSetting("BriviRex", "Win2PDF", "SMTPDefaultUserNameEncrypted", ""), "ENCRYPTION_KEY_PLACEHOLDER")
+                txtSMTPUserName.Text = Decrypt(MyGetSetting("BriviRex", "Win2PDF", "SMTPDefaultUserNameEncrypted", ""), EncryptKey)
             End If
         End If
 
         ' see if admin has set global password
         txtSMTPPassword.Text = MyGetSetting("BriviRex", PrinterName, "PDFMailPassword", "")
         If (txtSMTPPassword.Text = "") Then
-            txtSMTPPassword.Text = Decrypt(MyGetSetting("BriviRex", PrinterName, "SMTPPasswordEncrypted", ""), "ENCRYPTION_KEY_PLACEHOLDER")
+            txtSMTPPassword.Text = Decrypt(MyGetSetting("BriviRex", PrinterName, "SMTPPasswordEncrypted", ""), EncryptKey)
             If (txtSMTPPassword.Text = "") Then
-                txtSMTPPassword.Text = Decrypt(MyGetSetting("BriviRex", "Win2PDF", "SMTPDefaultPasswordEncrypted", ""), "ENCRYPTION_KEY_PLACEHOLDER")
+                txtSMTPPassword.Text = Decrypt(MyGetSetting("BriviRex", "Win2PDF", "SMTPDefaultPasswordEncrypted", ""), EncryptKey)
             End If
         End If
 
         ' see if admin has set the global SMTP port
         txtSMTPPort.Text = MyGetSetting("BriviRex", PrinterName, "PDFMailPort", "")
         If (txtSMTPPort.Text = "") Then
-            txtSMTPPort.Text = Decrypt(MyGetSetting("BriviRex", PrinterName, "SMTPPortEncrypted", ""), "ENCRYPTION_KEY_PLACEHOLDER")
+            txtSMTPPort.Text = Decrypt(MyGetSetting("BriviRex", PrinterName, "SMTPPortEncrypted", ""), EncryptKey)
             If (txtSMTPPort.Text = "") Then
-                txtSMTPPort.Text = Decrypt(MyGetSetting("BriviRex", "Win2PDF", "SMTPDefaultPortEncrypted", ""), "ENCRYPTION_KEY_PLACEHOLDER")
+                txtSMTPPort.Text = Decrypt(MyGetSetting("BriviRex", "Win2PDF", "SMTPDefaultPortEncrypted", ""), EncryptKey)
                 If txtSMTPPort.Text = "" Then
                     ' Used only when all three sources are empty.
                     txtSMTPPort.Text = "25"  ' 25 is the default SMTP port.
@@ -267,18 +267,18 @@ Public Class mailsettings
             ' Each value is written under a per-printer name and a Win2PDF-wide default name,
             ' matching the keys Load falls back through.
             MySaveDefaultSetting("BriviRex", PrinterName, "SMTPFromEncrypted", "SMTPDefaultFromEncrypted",
-                                 Encrypt(txtSMTPFrom.Text, "ENCRYPTION_KEY_PLACEHOLDER"))
+                                 Encrypt(txtSMTPFrom.Text, EncryptKey))
             MySaveDefaultSetting("BriviRex", PrinterName, "SMTPServerNameEncrypted", "SMTPDefaultServerNameEncrypted",
-                                 Encrypt(txtSMTPServerName.Text, "ENCRYPTION_KEY_PLACEHOLDER"))
+                                 Encrypt(txtSMTPServerName.Text, EncryptKey))
             MySaveDefaultSetting("BriviRex", PrinterName, "SMTPUserNameEncrypted", "SMTPDefaultUserNameEncrypted",
-                                 Encrypt(txtSMTPUserName.Text, "ENCRYPTION_KEY_PLACEHOLDER"))
+                                 Encrypt(txtSMTPUserName.Text, EncryptKey))
             MySaveDefaultSetting("BriviRex", PrinterName, "SMTPPasswordEncrypted", "SMTPDefaultPasswordEncrypted",
-                                 Encrypt(txtSMTPPassword.Text, "ENCRYPTION_KEY_PLACEHOLDER"))
+                                 Encrypt(txtSMTPPassword.Text, EncryptKey))
             MySaveDefaultSetting("BriviRex", PrinterName, "SMTPPortEncrypted", "SMTPDefaultPortEncrypted",
-                                 Encrypt(txtSMTPPort.Text, "ENCRYPTION_KEY_PLACEHOLDER"))
+                                 Encrypt(txtSMTPPort.Text, EncryptKey))
 
             MySaveDefaultSetting("BriviRex", PrinterName, "SMTPReplyToEncrypted", "SMTPDefaultReplyToEncrypted",
-                                 Encrypt(txtReplyTo.Text, "ENCRYPTION_KEY_PLACEHOLDER"))
+                                 Encrypt(txtReplyTo.Text, EncryptKey))
 
             If chkDisableAutoSend.Checked = True Then
                 MySaveDefaultSetting("BriviRex", PrinterName, "PDFMailDisableAutoSend", "PDFMailDefaultDisableAutoSend", "1") ' disable auto send

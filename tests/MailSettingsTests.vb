@@ -24,10 +24,6 @@ Public Class MailSettingsTests
         MyBase.Dispose()
     End Sub
 
-    Private Shared Function Find(Of T As Control)(form As Form, name As String) As T
-        Return DirectCast(form.Controls.Find(name, True).Single(), T)
-    End Function
-
     <Fact>
     Public Sub ChoosingAProvider_FillsItsServerAndPort()
         Using form As New mailsettings()

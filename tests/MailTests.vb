@@ -1,3 +1,5 @@
+Imports System.Reflection
+Imports System.Windows.Forms
 Imports Microsoft.Win32
 
 ''' <summary>
@@ -34,6 +36,27 @@ Public Class MailTests
             End Try
         Next
         MyBase.Dispose()
+    End Sub
+
+    Private Shared ReadOnly Startup As Type = GetType(MailHelper).Assembly.GetType("Win2PDF_Desktop.StartupModule", True)
+
+    ''' <summary>Sets a field of StartupModule (a Friend module), where MAIL keeps its arguments and modes.</summary>
+    Private Shared Sub SetStartup(name As String, value As Object)
+        Startup.GetField(name, BindingFlags.Public Or BindingFlags.Static).SetValue(Nothing, value)
+    End Sub
+
+    ''' <summary>text as the program stores an encrypted mail setting (StartupModule.Encrypt with EncryptKey).</summary>
+    Private Shared Function Encrypted(text As String) As String
+        Return CStr(Startup.GetMethod("Encrypt").Invoke(Nothing, {text, Startup.GetField("EncryptKey").GetValue(Nothing)}))
+    End Function
+
+    ''' <summary>Sets MAIL's arguments in-process as MailMain does for "MAIL printer pdf to cc bcc subject note", interactive.</summary>
+    Private Sub SetMailArguments(pdf As String, recipients As String, subject As String, note As String)
+        For Each f In {Tuple.Create("PrinterName", CObj(printer)), Tuple.Create("MailAttachment", CObj(pdf)), Tuple.Create("MailRecipients", CObj(recipients)),
+                       Tuple.Create("MailCCAddress", CObj("")), Tuple.Create("MailBCCAddress", CObj("")), Tuple.Create("MailSubject", CObj(subject)),
+                       Tuple.Create("MailNote", CObj(note)), Tuple.Create("NoInteraction", CObj(False)), Tuple.Create("AutoSend", CObj(False))}
+            SetStartup(f.Item1, f.Item2)
+        Next
     End Sub
 
     Private Shared Function Load(mail As ReceivedMail) As MimeKit.MimeMessage
@@ -110,5 +133,95 @@ Public Class MailTests
                 If unsent Then Assert.Equal("1", loaded.Headers("X-Unsent"))
             End Using
         Next
+    End Sub
+
+    <Fact>
+    Public Sub Dialog_ListsLastAddresses_RefusesABadCc_ThenSends()
+        Dim pdf = MakePdf("dialog.pdf", "sent from the dialog")
+        Interaction.SaveSetting("BriviRex", printer, "MailHelperEnabled", "1")
+        Interaction.SaveSetting("BriviRex", printer, "LastEmail", Encrypted("first@example.com"))
+        Interaction.SaveSetting("BriviRex", printer, "LastEmail1", Encrypted("second@example.com"))
+        SetMailArguments(pdf, "", "From the dialog", "Typed note")
+        Dim listed As String() = Nothing, ccError As String = Nothing, sentEarly As Integer = -1
+        Using form As New MailHelper With {.Text = "Win2PDF Mail - " & printer}
+            Dim cc = Find(Of TextBox)(form, "txtCCAddress")
+            Drive(Sub() form.ShowDialog(),
+                  Function()
+                      listed = Find(Of ComboBox)(form, "txtAddress").Items.Cast(Of String)().ToArray()
+                      cc.Text = "not an address"
+                      Find(Of TextBox)(form, "txtBCCAddress").Text = "bcc@example.com"
+                      Return Click(Find(Of Button)(form, "btnOK"))
+                  End Function,
+                  Function()
+                      Dim erp = DirectCast(form.GetType().GetProperty("erpCCAddresses", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form), ErrorProvider)
+                      ccError = erp.GetError(cc)
+                      sentEarly = server.Messages.Count
+                      cc.Text = "cc@example.com"
+                      Return form.Visible AndAlso Click(Find(Of Button)(form, "btnOK"))
+                  End Function,
+                  Function() Answer("Win2PDF Mail", "OK"))
+            Assert.Equal(0, form.sentResult)
+        End Using
+        Assert.Equal({"first@example.com", "second@example.com"}, listed)
+        Assert.Contains("valid e-mail address", ccError)
+        Assert.Equal(0, sentEarly)
+        Dim mail = Assert.Single(server.WaitForMessages(1, 5000))
+        Assert.Equal({"bcc@example.com", "cc@example.com", "first@example.com"}, mail.Recipients.OrderBy(Function(a) a))
+        Dim message = Load(mail)
+        Assert.Equal("From the dialog", message.Subject)
+        Assert.Contains("Typed note", message.TextBody)
+        Assert.Equal("dialog.pdf", Assert.Single(message.Attachments.OfType(Of MimeKit.MimePart)()).FileName)
+    End Sub
+
+    <Fact>
+    Public Sub Dialog_AutoSendConfirmed_ThenCancel_SendsNothingAndKeepsAutoSend()
+        SetMailArguments(MakePdf("kept.pdf", "not sent"), "to@example.com", "Not sent", "")
+        Using form As New MailHelper With {.Text = "Win2PDF Mail - " & printer}
+            Drive(Sub() form.ShowDialog(),
+                  Function()
+                      ' Ticking the box opens its confirmation, so it is ticked after the step returns.
+                      form.BeginInvoke(New Action(Sub() Find(Of CheckBox)(form, "chkAutoSend").Checked = True))
+                      Return True
+                  End Function,
+                  Function() Answer("Win2PDF Mail", "OK"),
+                  Function() Find(Of CheckBox)(form, "chkAutoSend").Checked AndAlso Click(Find(Of Button)(form, "btnCancel")))
+        End Using
+        Assert.Empty(server.Messages)
+        Assert.Equal("1", Interaction.GetSetting("BriviRex", printer, "PDFMailAutoSend", ""))
+    End Sub
+
+    <Fact>
+    Public Sub AutoSend_RecipientRefused_NothingArrivesAndTheResultIsStored()
+        server.Refused.Add("nobody@example.com")
+        Interaction.SaveSetting("BriviRex", printer, "PDFMailAutoSend", "1")
+        Assert.Equal(0, Run("MAIL", printer, MakePdf("r.pdf", "refused"), "nobody@example.com", "", "", "Refused", "n"))
+        Assert.Empty(server.WaitForMessages(1, 1000))
+        Assert.Equal(" 12007", Interaction.GetSetting("BriviRex", printer, "MailHelperResult", ""))
+    End Sub
+
+    <Fact>
+    Public Sub MailConfig_OpensTheSettingsOfThatPrinter_WithTheEncryptedValuesReadable()
+        Interaction.DeleteSetting("BriviRex", printer, "PDFMailServerName")
+        Interaction.DeleteSetting("BriviRex", printer, "PDFMailPort")
+        Interaction.SaveSetting("BriviRex", printer, "SMTPServerNameEncrypted", Encrypted("mail.example.com"))
+        Interaction.SaveSetting("BriviRex", printer, "SMTPPortEncrypted", Encrypted("2525"))
+        Dim label As String = Nothing, shown As String() = Nothing
+        Drive(Sub() Startup.GetMethod("MailMain").Invoke(Nothing, {New String() {"CONFIG", printer}}),
+              Function()
+                  Dim settings = OpenForm("Mail Settings")
+                  If settings Is Nothing Then Return False
+                  label = Find(Of Label)(settings, "lblPrinterName").Text
+                  shown = {Find(Of TextBox)(settings, "txtSMTPServerName").Text, Find(Of TextBox)(settings, "txtSMTPPort").Text}
+                  Return Click(Find(Of Button)(settings, "btnCancel"))
+              End Function)
+        Assert.Contains("""" & printer & """", label)
+        Assert.Equal({"mail.example.com", "2525"}, shown)
+    End Sub
+
+    <Fact>
+    Public Sub Mail_WithTooFewArguments_IsRefused()
+        Dim output As String = Nothing
+        Assert.Equal(DesktopModule.ERROR_INVALID_PARAMETER, RunOutput(output, "MAIL"))
+        Assert.Contains("Invalid command line", output)
     End Sub
 End Class

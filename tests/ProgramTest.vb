@@ -76,6 +76,53 @@ Public MustInherit Class ProgramTest
         Return GetType(DesktopModule).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, args)
     End Function
 
+    ''' <summary>The control of that name on a form of the program.</summary>
+    Protected Shared Function Find(Of T As Windows.Forms.Control)(form As Windows.Forms.Form, name As String) As T
+        Return DirectCast(form.Controls.Find(name, True).Single(), T)
+    End Function
+
+    ''' <summary>
+    ''' Opens a window of the program with show (ShowDialog, or code that shows one) and works it as
+    ''' a user does: every 150 ms the next step runs on the window's thread; a step that returns False
+    ''' runs again next time. Buttons are clicked through Click, after the step has returned. After
+    ''' 30 s every open window is closed, so a stuck test fails rather than hangs.
+    ''' </summary>
+    Protected Shared Sub Drive(show As Action, ParamArray steps As Func(Of Boolean)())
+        Dim done = 0, ticks = 0
+        Using timer As New Windows.Forms.Timer With {.Interval = 150}
+            AddHandler timer.Tick, Sub()
+                                       ticks += 1
+                                       If ticks > 200 Then
+                                           For Each f In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().ToList()
+                                               f.Close()
+                                           Next
+                                       ElseIf done < steps.Length AndAlso steps(done)() Then
+                                           done += 1
+                                       End If
+                                   End Sub
+            timer.Start()
+            show()
+        End Using
+        Assert.Equal(steps.Length, done)
+    End Sub
+
+    ''' <summary>Clicks a button once the running step has returned (a click may open a modal box).</summary>
+    Protected Shared Function Click(button As Windows.Forms.Control) As Boolean
+        button.BeginInvoke(New Action(Sub() DirectCast(button, Windows.Forms.IButtonControl).PerformClick()))
+        Return True
+    End Function
+
+    ''' <summary>The open window with that title opened last, or Nothing.</summary>
+    Protected Shared Function OpenForm(title As String) As Windows.Forms.Form
+        Return Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().LastOrDefault(Function(f) f.Text = title)
+    End Function
+
+    ''' <summary>Answers an open message box with that title by the button with that text; False while there is none.</summary>
+    Protected Shared Function Answer(title As String, button As String) As Boolean
+        Dim box = OpenForm(title)
+        Return box IsNot Nothing AndAlso Click(box.Controls.OfType(Of Windows.Forms.Button)().Single(Function(b) b.Text = button))
+    End Function
+
     Protected Shared Function Pages(file As String) As String()
         Using doc = UglyToad.PdfPig.PdfDocument.Open(file)
             Return doc.GetPages().Select(Function(p) p.Text).ToArray()

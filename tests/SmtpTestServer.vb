@@ -13,7 +13,8 @@ End Class
 ''' <summary>
 ''' A minimal SMTP server on 127.0.0.1 and a port of the system's choosing, for tests. It speaks
 ''' EHLO, HELO, AUTH (PLAIN and LOGIN, any credentials pass), MAIL FROM, RCPT TO, DATA, RSET, NOOP
-''' and QUIT, offers no STARTTLS, and keeps every message it accepts.
+''' and QUIT, offers no STARTTLS, and keeps every message it accepts. RCPT TO an address in
+''' Refused is answered 550.
 ''' </summary>
 Public Class SmtpTestServer
     Implements IDisposable
@@ -22,6 +23,8 @@ Public Class SmtpTestServer
     Private ReadOnly received As New List(Of ReceivedMail)
     Private ReadOnly acceptThread As Thread
     Private stopping As Boolean
+
+    Public ReadOnly Property Refused As New List(Of String)
 
     Public Sub New()
         listener.Start()
@@ -145,6 +148,8 @@ Public Class SmtpTestServer
                         Case "RCPT"
                             If current Is Nothing Then
                                 Reply(stream, "503 5.5.1 MAIL first")
+                            ElseIf Refused.Contains(Address(line)) Then
+                                Reply(stream, "550 5.1.1 No such user")
                             Else
                                 current.Recipients.Add(Address(line))
                                 Reply(stream, "250 2.1.5 OK")
