@@ -8,8 +8,127 @@ Imports Microsoft.Win32
 Public Class AutoNameConfig
     Inherits Form
 
-    Public Sub New()
-        Throw New NotImplementedException("Settings export/import, auto-naming and licence removal")
+    ''' <summary>The value names of the three search fields, by row: the word, its length and its direction.</summary>
+    Private Shared ReadOnly SearchWordNames() As String = {REGSTR_AUTO_NAME_CONTENT_SEARCHWORD, REGSTR_AUTO_NAME_CONTENT_SEARCHWORD2, REGSTR_AUTO_NAME_CONTENT_SEARCHWORD3}
+    Private Shared ReadOnly LengthNames() As String = {REGSTR_AUTO_NAME_CONTENT_SEARCH_FIELD_LEN, REGSTR_AUTO_NAME_CONTENT_SEARCH_FIELD2_LEN, REGSTR_AUTO_NAME_CONTENT_SEARCH_FIELD3_LEN}
+    Private Shared ReadOnly DirectionNames() As String = {REGSTR_AUTO_NAME_CONTENT_SEARCH_FIELD_DIRECTION, REGSTR_AUTO_NAME_CONTENT_SEARCH_FIELD2_DIRECTION, REGSTR_AUTO_NAME_CONTENT_SEARCH_FIELD3_DIRECTION}
+
+    ''' <summary>The PDF the sample name is built from, and whose folder the rename dialogs work on.</summary>
+    Private _sample As PdfDocument
+
+    Private Function SearchWords() As TextBox()
+        Return {txtSearchWord1, txtSearchWord2, txtSearchWord3}
+    End Function
+    Private Function Lengths() As NumericUpDown()
+        Return {nudLength1, nudLength2, nudLength3}
+    End Function
+    Private Function Directions() As ComboBox()
+        Return {cboDirection1, cboDirection2, cboDirection3}
+    End Function
+
+    ''' <summary>
+    ''' Lists the printers, the program's own first, and shows its settings.
+    ''' </summary>
+    Private Sub AutoNameConfig_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        CenterForm(Me, Me.ParentForm)
+        cboPrinter.Items.Add(WIN2PDF_PRODUCT)
+        For Each printer As String In Drawing.Printing.PrinterSettings.InstalledPrinters
+            If Not cboPrinter.Items.Contains(printer) Then cboPrinter.Items.Add(printer)
+        Next
+        cboPrinter.Text = WIN2PDF_PRODUCT
+    End Sub
+
+    ''' <summary>
+    ''' The fields always show the settings of the printer named in the box; a name with none shows
+    ''' empty fields.
+    ''' </summary>
+    Private Sub cboPrinter_TextChanged(sender As Object, e As EventArgs) Handles cboPrinter.TextChanged
+        Dim printer = cboPrinter.Text
+        txtDefaultFileName.Text = CStr(MyGetValue(printer, REGSTR_DEFAULT_PDFFILENAME, ""))
+        txtContentField.Text = CStr(MyGetValue(printer, REGSTR_AUTO_NAME_CONTENT_FIELD, ""))
+        For i = 0 To 2
+            SearchWords()(i).Text = CStr(MyGetValue(printer, SearchWordNames(i), ""))
+            Lengths()(i).Value = Math.Max(0, Math.Min(Lengths()(i).Maximum, CInt(MyGetValue(printer, LengthNames(i), 0))))
+            ' 1 is below the word, anything else to its right.
+            Directions()(i).SelectedIndex = If(CInt(MyGetValue(printer, DirectionNames(i), 0)) = 1, 1, 0)
+        Next
+    End Sub
+
+    Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
+        Dim printer = cboPrinter.Text
+        MySetValue(printer, REGSTR_DEFAULT_PDFFILENAME, txtDefaultFileName.Text, RegistryValueKind.String)
+        MySetValue(printer, REGSTR_AUTO_NAME_CONTENT_FIELD, txtContentField.Text, RegistryValueKind.String)
+        For i = 0 To 2
+            MySetValue(printer, SearchWordNames(i), SearchWords()(i).Text, RegistryValueKind.String)
+            MySetValue(printer, LengthNames(i), CInt(Lengths()(i).Value), RegistryValueKind.DWord)
+            MySetValue(printer, DirectionNames(i), Directions()(i).SelectedIndex, RegistryValueKind.DWord)
+        Next
+        Close()
+    End Sub
+
+    Private Sub btnBrowse_Click(sender As Object, e As EventArgs) Handles btnBrowse.Click
+        Using dlg As New System.Windows.Forms.OpenFileDialog With {.Filter = PDF_FILTER}
+            If dlg.ShowDialog(Me) = DialogResult.OK Then txtSampleFile.Text = dlg.FileName
+        End Using
+    End Sub
+
+    Private Sub txtSampleFile_TextChanged(sender As Object, e As EventArgs) Handles txtSampleFile.TextChanged
+        If _sample IsNot Nothing Then _sample.Dispose()
+        _sample = Nothing
+        If IO.File.Exists(txtSampleFile.Text) Then
+            Try
+                _sample = New PdfDocument(txtSampleFile.Text)
+            Catch ex As Exception
+                WriteExceptionToEventLog("win2pdf desktop sample file exception", ex)
+            End Try
+        End If
+        ' %PDFSourceFile% is the name of the file being named, as the rename dialogs set it.
+        Environment.SetEnvironmentVariable("PDFSourceFile", IO.Path.GetFileNameWithoutExtension(txtSampleFile.Text))
+        UpdateSample()
+    End Sub
+
+    ''' <summary>The name the template gives the sample PDF with the fields as they stand.</summary>
+    Private Sub UpdateSample() Handles txtDefaultFileName.TextChanged, txtContentField.TextChanged, txtSearchWord1.TextChanged, txtSearchWord2.TextChanged, txtSearchWord3.TextChanged,
+            nudLength1.ValueChanged, nudLength2.ValueChanged, nudLength3.ValueChanged, cboDirection1.SelectedIndexChanged, cboDirection2.SelectedIndexChanged, cboDirection3.SelectedIndexChanged
+        Dim content = ""
+        Dim s() = {"", "", ""}
+        If _sample IsNot Nothing Then
+            Try
+                content = CopyPageObjects.GetTextFromField(_sample, txtContentField.Text)
+            Catch ex As Exception
+                ' Not yet a whole "page,x,y,width,height".
+            End Try
+            s = SearchWords().Select(Function(t) t.Text).ToArray()
+            GetSearchFields(_sample, s(0), s(1), s(2), cboDirection1.SelectedIndex, cboDirection2.SelectedIndex, cboDirection3.SelectedIndex,
+                            CInt(nudLength1.Value), CInt(nudLength2.Value), CInt(nudLength3.Value))
+        End If
+        lblSampleName.Text = BuildSampleFileName(txtDefaultFileName.Text, content, s(0), s(1), s(2))
+    End Sub
+
+    ''' <summary>
+    ''' Opens a rename dialog on the folder of the sample PDF (asked for first when there is none),
+    ''' with the content and search fields of this form as its defined fields.
+    ''' </summary>
+    Private Sub btnAutoRename_Click(sender As Object, e As EventArgs) Handles btnAutoRename.Click, btnAutoRename2.Click
+        If _sample Is Nothing Then btnBrowse.PerformClick()
+        If _sample Is Nothing Then Return
+        MySetValue(WIN2PDF_PRODUCT, "PDFAutoRenameDefinedContentField", txtContentField.Text, RegistryValueKind.String)
+        For i = 0 To 2
+            Dim n = If(i = 0, "", CStr(i + 1))
+            MySetValue(WIN2PDF_PRODUCT, "PDFAutoRenameDefinedSearchField" & n, SearchWords()(i).Text, RegistryValueKind.String)
+            MySetValue(WIN2PDF_PRODUCT, "PDFAutoRenameDefinedSearchField" & n & "Len", CInt(Lengths()(i).Value), RegistryValueKind.DWord)
+            MySetValue(WIN2PDF_PRODUCT, "PDFAutoRenameDefinedSearchField" & n & "Dir", Directions()(i).SelectedIndex, RegistryValueKind.DWord)
+        Next
+        ' The dialogs work on the folder of originalfile.
+        originalfile = txtSampleFile.Text
+        Using dlg As Form = If(sender Is btnAutoRename, CType(New AutoRename With {._pdf = _sample}, Form), New AutoRename2 With {._pdf = _sample})
+            dlg.ShowDialog(Me)
+        End Using
+    End Sub
+
+    Private Sub AutoNameConfig_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
+        If _sample IsNot Nothing Then _sample.Dispose()
+        _sample = Nothing
     End Sub
 
     ''' <summary>

@@ -88,9 +88,12 @@ Public MustInherit Class ProgramTest
     ''' 30 s every open window is closed, so a stuck test fails rather than hangs.
     ''' </summary>
     Protected Shared Sub Drive(show As Action, ParamArray steps As Func(Of Boolean)())
-        Dim done = 0, ticks = 0
+        Dim done = 0, ticks = 0, busy = False
         Using timer As New Windows.Forms.Timer With {.Interval = 150}
             AddHandler timer.Tick, Sub()
+                                       ' A step that lets events run (DoEvents) must not be entered again.
+                                       If busy Then Return
+                                       busy = True
                                        ticks += 1
                                        If ticks > 200 Then
                                            For Each f In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().ToList()
@@ -99,6 +102,7 @@ Public MustInherit Class ProgramTest
                                        ElseIf done < steps.Length AndAlso steps(done)() Then
                                            done += 1
                                        End If
+                                       busy = False
                                    End Sub
             timer.Start()
             show()

@@ -1,3 +1,4 @@
+Imports System.Windows.Forms
 Imports Microsoft.Win32
 
 ''' <summary>
@@ -129,5 +130,108 @@ Public Class SettingsTests
         Dim a = MakePdf("a.pdf", "first", "second")
         Assert.Equal(5, Run("ROTATEPAGES", a, "90", "1", Out("r.pdf")))
         Assert.False(File.Exists(Out("r.pdf")))
+    End Sub
+
+    ''' <summary>Removes what the rename dialogs and AutoNameConfig keep in the shared Win2PDF key.</summary>
+    Private Shared Sub RemoveRenameSettings()
+        Using key = Registry.CurrentUser.OpenSubKey("Software\BriviRex\Win2PDF", True)
+            If key Is Nothing Then Return
+            For Each name In key.GetValueNames().Where(Function(n) n.StartsWith("PDFAutoRename"))
+                key.DeleteValue(name)
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AutoNameConfig_SavesThePrinterSettingsThatGetContentFieldUses_AndShowsTheSampleName()
+        Dim pdf = MakePdf("invoice.pdf", "Invoice 4711" & vbLf & "Customer" & vbLf & "Jane Roe")
+        Dim sample As String = Nothing
+        Try
+            Using form As New AutoNameConfig()
+                Drive(Sub() form.ShowDialog(),
+                      Function()
+                          Find(Of ComboBox)(form, "cboPrinter").Text = section
+                          Find(Of TextBox)(form, "txtDefaultFileName").Text = "%PDFSourceFile%_%PDFAutoNameContentField%_%PDFAutoNameContentSearch%.pdf"
+                          Find(Of TextBox)(form, "txtContentField").Text = "0,60,70,300,25"
+                          Find(Of TextBox)(form, "txtSearchWord1").Text = "Customer"
+                          Find(Of NumericUpDown)(form, "nudLength1").Value = 4
+                          Find(Of ComboBox)(form, "cboDirection1").SelectedIndex = 1
+                          Find(Of TextBox)(form, "txtSampleFile").Text = pdf
+                          sample = Find(Of Label)(form, "lblSampleName").Text
+                          Return Click(Find(Of Button)(form, "btnOK"))
+                      End Function)
+            End Using
+            Assert.Equal("invoice_Invoice 4711_Jane.pdf", sample)
+            Assert.Equal("Customer", AutoNameConfig.MyGetValue(section, DesktopModule.REGSTR_AUTO_NAME_CONTENT_SEARCHWORD, Nothing))
+            Assert.Equal(4, AutoNameConfig.MyGetValue(section, DesktopModule.REGSTR_AUTO_NAME_CONTENT_SEARCH_FIELD_LEN, Nothing))
+            Assert.Equal(1, AutoNameConfig.MyGetValue(section, DesktopModule.REGSTR_AUTO_NAME_CONTENT_SEARCH_FIELD_DIRECTION, Nothing))
+            Assert.Equal("%PDFSourceFile%_%PDFAutoNameContentField%_%PDFAutoNameContentSearch%.pdf", DesktopModule.Get_infosetting(section, DesktopModule.REGSTR_DEFAULT_PDFFILENAME))
+            Dim output As String = Nothing
+            Assert.Equal(0, RunOutput(output, "GETCONTENTFIELD", section, pdf, ""))
+            Assert.Equal("Invoice 4711", output)
+        Finally
+            CleanUp()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AutoRename_PreviewsTheNewNames_AndOkIsRefusedWithoutALicence()
+        Dim a = MakePdf("a.pdf", "Invoice 111")
+        Dim b = MakePdf("b.pdf", "Invoice 222")
+        Dim preview As String() = Nothing
+        Try
+            Using form As New AutoNameConfig()
+                Drive(Sub() form.ShowDialog(),
+                      Function()
+                          Find(Of ComboBox)(form, "cboPrinter").Text = section
+                          Find(Of TextBox)(form, "txtSearchWord1").Text = "Invoice"
+                          Find(Of TextBox)(form, "txtSampleFile").Text = a
+                          Return Click(Find(Of Button)(form, "btnAutoRename"))
+                      End Function,
+                      Function()
+                          Dim rename = OpenForm("AutoRename")
+                          If rename Is Nothing Then Return False
+                          Dim include = Find(Of CheckBox)(rename, "chkIncludeSearchField1")
+                          ' Ticked afresh, so the preview is built now that the folder is set.
+                          include.BeginInvoke(New Action(Sub()
+                                                             include.Checked = False
+                                                             include.Checked = True
+                                                         End Sub))
+                          Return True
+                      End Function,
+                      Function()
+                          Dim rename = OpenForm("AutoRename")
+                          Dim list = Find(Of ListView)(rename, "RenamePreview")
+                          If list.Items.Count < 2 OrElse Not Find(Of Button)(rename, "OK_Button").Enabled Then Return False
+                          preview = list.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text & ">" & i.SubItems(1).Text).OrderBy(Function(t) t).ToArray()
+                          Return Click(Find(Of Button)(rename, "OK_Button"))
+                      End Function,
+                      Function() Answer("Win2PDF Desktop", "OK"),
+                      Function() OpenForm("AutoRename") Is Nothing AndAlso Click(Find(Of Button)(form, "btnCancel")))
+            End Using
+        Finally
+            RemoveRenameSettings()
+            CleanUp()
+        End Try
+        Assert.Equal({"a.pdf>111.pdf", "b.pdf>222.pdf"}, preview)
+        Assert.True(File.Exists(a) AndAlso File.Exists(b), "the files keep their names")
+        Assert.False(File.Exists(Out("111.pdf")))
+    End Sub
+
+    <Fact>
+    Public Sub SettingsFileWithNoVerb_ImportsAfterTheConfirmation()
+        Try
+            AutoNameConfig.MySetValue(section, "Kept", "exported", RegistryValueKind.String)
+            Dim file = Out("saved.win2pdfsettings")
+            Assert.True(ExportImportSettings.ExportSettings(file))
+            AutoNameConfig.MySetValue(section, "Kept", "changed", RegistryValueKind.String)
+            Dim result = -1
+            Drive(Sub() result = DesktopModule.Main({file}),
+                  Function() Answer("Win2PDF Desktop - Import Settings", "OK"))
+            Assert.Equal(0, result)
+            Assert.Equal("exported", AutoNameConfig.MyGetValue(section, "Kept", Nothing))
+        Finally
+            CleanUp()
+        End Try
     End Sub
 End Class
