@@ -261,7 +261,7 @@ Public Class mailsettings
         Try
 
             Dim path As String
-            path = New Uri(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().CodeBase)).LocalPath
+            path = System.IO.Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly().CodeBase).LocalPath)
             path = path + "\"
 
             ' Each value is written under a per-printer name and a Win2PDF-wide default name,

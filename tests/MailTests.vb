@@ -200,7 +200,7 @@ Public Class MailTests
     End Sub
 
     <Fact>
-    Public Sub MailConfig_OpensTheSettingsOfThatPrinter_WithTheEncryptedValuesReadable()
+    Public Sub MailConfig_OpensTheSettingsOfThatPrinter_AndMailSendsWithWhatOkSaved()
         Interaction.DeleteSetting("BriviRex", printer, "PDFMailServerName")
         Interaction.DeleteSetting("BriviRex", printer, "PDFMailPort")
         Interaction.SaveSetting("BriviRex", printer, "SMTPServerNameEncrypted", Encrypted("mail.example.com"))
@@ -212,10 +212,15 @@ Public Class MailTests
                   If settings Is Nothing Then Return False
                   label = Find(Of Label)(settings, "lblPrinterName").Text
                   shown = {Find(Of TextBox)(settings, "txtSMTPServerName").Text, Find(Of TextBox)(settings, "txtSMTPPort").Text}
-                  Return Click(Find(Of Button)(settings, "btnCancel"))
+                  Find(Of TextBox)(settings, "txtSMTPServerName").Text = "127.0.0.1"
+                  Find(Of TextBox)(settings, "txtSMTPPort").Text = server.Port.ToString()
+                  Return Click(Find(Of Button)(settings, "btnOK"))
               End Function)
         Assert.Contains("""" & printer & """", label)
         Assert.Equal({"mail.example.com", "2525"}, shown)
+        ' MAIL reads what OK saved, and sends there.
+        Assert.Equal(0, Run("MAIL", "QUIET", printer, MakePdf("c.pdf", "configured"), "to@mailer.test", "", "", "Configured", "n"))
+        Assert.Single(server.WaitForMessages(1, 30000))
     End Sub
 
     <Fact>
