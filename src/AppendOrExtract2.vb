@@ -168,9 +168,9 @@ Public Class AppendOrExtract2
                 pdfOperation = PDFOperationTypes.[PDFextract]
             End If
         End If
-        ' For multi-page files any other stored value selects Extract. Otherwise only Prepend and
-        ' Extract Text are restored and everything else falls back to Append.
-        If PagesTo > 1 Then
+        ' For multi-page files the stored choice is restored and any other value selects Extract.
+        ' Otherwise only Prepend and Extract Text are restored and everything else falls back to Append.
+        If NumPages > 1 Then
             Select Case pdfOperation
                 Case PDFOperationTypes.[PDFprepend]
                     rdoPrepend.Checked = True

@@ -565,7 +565,7 @@ Partial Public Class DesktopModule
     ''' Lets the user pick a file. PDFs open in preview; anything else is converted or printed.
     ''' Returns False when the dialog is cancelled.
     ''' </summary>
-    Private Shared Function OpenPrintFile() As Boolean
+    Friend Shared Function OpenPrintFile() As Boolean
         Dim filename As String = ""
         Dim OP As New System.Windows.Forms.OpenFileDialog
         OP.InitialDirectory = GetSetting(WIN2PDF_COMPANY, WIN2PDF_DESKTOP_VERSION, LASTOPENPATH, "")
