@@ -14,13 +14,15 @@ Public Class SaveChanges
 
     ''' <summary>
     ''' Asks only when there is something to save: a working copy that was changed, or one that was
-    ''' converted from another kind of file. Otherwise it returns No without showing.
+    ''' converted from another kind of file. Otherwise it returns No without showing. Any answer
+    ''' but Abort settles the changes.
     ''' </summary>
     Public Shadows Function ShowDialog() As DialogResult
         If String.IsNullOrEmpty(activefile) OrElse Not IO.File.Exists(activefile) OrElse (Not activefile_modified AndAlso Target = originalfile) Then
             Return DialogResult.No
         End If
-        Return MyBase.ShowDialog()
+        ShowDialog = MyBase.ShowDialog()
+        If ShowDialog <> DialogResult.Abort Then activefile_modified = False
     End Function
 
     Private Sub SaveChanges_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -48,7 +50,6 @@ Public Class SaveChanges
     Private Function SaveTo(file As String) As Boolean
         Try
             IO.File.Copy(activefile, file, True)
-            activefile_modified = False
             Return True
         Catch ex As Exception
             DisplayException(ex)
