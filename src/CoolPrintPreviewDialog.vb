@@ -119,7 +119,17 @@ Public Class CoolPrintPreviewDialog
                 Document.PrinterSettings.MaximumPage = NumPages
                 Document.PrinterSettings.FromPage = 1
                 Document.PrinterSettings.ToPage = NumPages
-                If pd.ShowDialog(Me) = DialogResult.OK Then Document.Print()
+                If pd.ShowDialog(Me) = DialogResult.OK Then
+                    ' The preview leaves its own controller on the document (Mono), which prints
+                    ' nothing; the standard one prints without a progress window.
+                    Dim preview = Document.PrintController
+                    Document.PrintController = New StandardPrintController
+                    Try
+                        Document.Print()
+                    Finally
+                        Document.PrintController = preview
+                    End Try
+                End If
                 ' The preview draws the whole document again when it needs to.
                 Document.PrinterSettings.PrintRange = PrintRange.AllPages
             End Using
