@@ -28,7 +28,6 @@ Partial Class CoolPrintPreviewDialog
         Me.ToolStripSeparator1 = New System.Windows.Forms.ToolStripSeparator()
         Me.btnFirst = New System.Windows.Forms.ToolStripButton()
         Me.btnPrev = New System.Windows.Forms.ToolStripButton()
-        Me.txtPage = New System.Windows.Forms.ToolStripTextBox()
         Me.lblPageCount = New System.Windows.Forms.ToolStripLabel()
         Me.btnNext = New System.Windows.Forms.ToolStripButton()
         Me.btnLast = New System.Windows.Forms.ToolStripButton()
@@ -49,7 +48,7 @@ Partial Class CoolPrintPreviewDialog
         '
         'ToolStrip1
         '
-        Me.ToolStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.btnOpen, Me.btnPrint, Me.ToolStripSeparator1, Me.btnFirst, Me.btnPrev, Me.txtPage, Me.lblPageCount, Me.btnNext, Me.btnLast, Me.ToolStripSeparator2, Me.cboZoom, Me.ToolStripSeparator3, Me.btnRotatePage, Me.btnRotate, Me.btnSplit, Me.btnExtract, Me.btnDelete, Me.btnAppendExtract, Me.ToolStripSeparator4, Me.btnClose})
+        Me.ToolStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.btnOpen, Me.btnPrint, Me.ToolStripSeparator1, Me.btnFirst, Me.btnPrev, Me.lblPageCount, Me.btnNext, Me.btnLast, Me.ToolStripSeparator2, Me.cboZoom, Me.ToolStripSeparator3, Me.btnRotatePage, Me.btnRotate, Me.btnSplit, Me.btnExtract, Me.btnDelete, Me.btnAppendExtract, Me.ToolStripSeparator4, Me.btnClose})
         Me.ToolStrip1.Location = New System.Drawing.Point(0, 0)
         Me.ToolStrip1.Name = "ToolStrip1"
         Me.ToolStrip1.Size = New System.Drawing.Size(984, 25)
@@ -82,17 +81,10 @@ Partial Class CoolPrintPreviewDialog
         Me.btnPrev.Text = "<"
         Me.btnPrev.ToolTipText = "Previous page"
         '
-        'txtPage
-        '
-        Me.txtPage.AutoSize = False
-        Me.txtPage.Name = "txtPage"
-        Me.txtPage.Size = New System.Drawing.Size(40, 25)
-        Me.txtPage.TextBoxTextAlign = System.Windows.Forms.HorizontalAlignment.Center
-        '
         'lblPageCount
         '
         Me.lblPageCount.Name = "lblPageCount"
-        Me.lblPageCount.Text = "of 0"
+        Me.lblPageCount.Text = "Page 0 of 0"
         '
         'btnNext
         '
@@ -197,7 +189,6 @@ Partial Class CoolPrintPreviewDialog
     Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents btnFirst As System.Windows.Forms.ToolStripButton
     Friend WithEvents btnPrev As System.Windows.Forms.ToolStripButton
-    Friend WithEvents txtPage As System.Windows.Forms.ToolStripTextBox
     Friend WithEvents lblPageCount As System.Windows.Forms.ToolStripLabel
     Friend WithEvents btnNext As System.Windows.Forms.ToolStripButton
     Friend WithEvents btnLast As System.Windows.Forms.ToolStripButton

@@ -61,7 +61,6 @@ Public Class CoolPrintPreviewDialog
         For Each b In {btnFirst, btnPrev, btnNext, btnLast}
             b.Enabled = NumPages > 1
         Next
-        txtPage.Enabled = NumPages > 0
         For Each b In {btnRotatePage, btnRotate, btnSplit, btnExtract, btnDelete, btnAppendExtract}
             b.Enabled = NumPages > 0 AndAlso Not DisableModify
         Next
@@ -79,12 +78,11 @@ Public Class CoolPrintPreviewDialog
     Private Sub ShowPage(page As Integer)
         page = Math.Max(1, Math.Min(page, NumPages))
         PrintPreviewControl1.StartPage = page - 1
-        txtPage.Text = If(NumPages > 0, page.ToString, "")
-        lblPageCount.Text = "of " & NumPages
+        ShowPageNumber()
     End Sub
 
-    Private Sub PrintPreviewControl1_StartPageChanged(sender As Object, e As EventArgs) Handles PrintPreviewControl1.StartPageChanged
-        If NumPages > 0 Then txtPage.Text = CurrentPage.ToString
+    Private Sub ShowPageNumber() Handles PrintPreviewControl1.StartPageChanged
+        lblPageCount.Text = "Page " & Math.Min(CurrentPage, NumPages) & " of " & NumPages
     End Sub
 
     Private Sub btnFirst_Click(sender As Object, e As EventArgs) Handles btnFirst.Click
@@ -101,11 +99,6 @@ Public Class CoolPrintPreviewDialog
 
     Private Sub btnLast_Click(sender As Object, e As EventArgs) Handles btnLast.Click
         ShowPage(NumPages)
-    End Sub
-
-    Private Sub txtPage_KeyDown(sender As Object, e As KeyEventArgs) Handles txtPage.KeyDown
-        Dim page As Integer
-        If e.KeyCode = Keys.Enter AndAlso Integer.TryParse(txtPage.Text, page) Then ShowPage(page)
     End Sub
 
     ''' <summary>Fit Page and Two Pages fit the window; the percentages are of the page's own size.</summary>
