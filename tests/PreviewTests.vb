@@ -133,4 +133,20 @@ Public Class PreviewTests
         End Try
         Assert.Contains("File does not exist", output.ToString())
     End Sub
+
+    <Fact>
+    Public Sub AppendOrExtract2_RestoresASavedDelete_ForAManyPageDocument_WhateverTheRange()
+        Dim key = "HKEY_CURRENT_USER\Software\BriviRex\Win2PDF"
+        Microsoft.Win32.Registry.SetValue(key, "DesktopOperation", CInt(AppendOrExtract2.PDFOperationTypes.PDFdelete))
+        Try
+            Using dlg As New AppendOrExtract2 With {.NumPages = 5, .PagesFrom = 1, .PagesTo = 1}
+                dlg.Show()
+                ' Without a window manager no window is activated; the handler runs as activation runs it.
+                GetType(AppendOrExtract2).GetMethod("AppendOrExtract2_Activated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dlg, {dlg, EventArgs.Empty})
+                Assert.True(DirectCast(dlg.Controls.Find("rdoDelete", True)(0), RadioButton).Checked, "the saved Delete is chosen")
+            End Using
+        Finally
+            Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\BriviRex\Win2PDF", True).DeleteValue("DesktopOperation", False)
+        End Try
+    End Sub
 End Class
