@@ -6,8 +6,6 @@ Namespace BitMiracle.Docotic.Pdf
 
     Friend Module PendingIssue
         Public Const Text As String = "Text, search, content fields and bookmarks"
-        Public Const Images As String = "Pages to images and images to PDF"
-        Public Const Conversions As String = "Document conversions: office, web, XPS, OCR"
     End Module
 
 #Region "Canvas"

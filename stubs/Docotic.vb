@@ -965,10 +965,9 @@ Namespace BitMiracle.Docotic.Pdf
 #Region "Canvas"
 
     ''' <summary>
-    ''' Draws on a page in points from its top left corner. Apart from DrawString(x, y, text) it keeps
-    ''' state only: the transformation matrix, brush and pen (SaveState and RestoreState keep them on a
-    ''' stack), the text settings, and the path being built, which clipping, painting and ResetPath end
-    ''' without drawing anything.
+    ''' Draws on a page in points from its top left corner. Apart from DrawString(x, y, text) and
+    ''' DrawXObject it keeps state only: the transformation matrix, brush and pen (SaveState and
+    ''' RestoreState keep them on a stack).
     ''' </summary>
     Partial Public NotInheritable Class PdfCanvas
         Private ReadOnly _page As PdfPage
@@ -976,13 +975,6 @@ Namespace BitMiracle.Docotic.Pdf
         Private _brush As New PdfBrush()
         Private _pen As New PdfPen()
         Private ReadOnly _saved As New Stack(Of Tuple(Of PdfMatrix, PdfBrush, PdfPen))()
-        ' The path: each subpath starts with a point segment or is a rectangle segment.
-        Private ReadOnly _path As New List(Of PdfPathSegment)()
-        Private _position, _subpathStart, _textPosition As PdfPoint
-        Private _textRenderingMode As PdfTextRenderingMode
-        Private _font As PdfFont
-        Private _fontSize, _characterSpacing, _wordSpacing As Double
-        Private _textHorizontalScaling As Double = 100
 
         Friend Sub New(page As PdfPage)
             _page = page
@@ -1054,91 +1046,55 @@ Namespace BitMiracle.Docotic.Pdf
             End Get
         End Property
 
-        ''' <summary>Starts a new subpath, unless the path already ends at value.</summary>
+        ' Paths and text settings: nothing is drawn with them, so nothing is kept.
         Public WriteOnly Property CurrentPosition As PdfPoint
             Set(value As PdfPoint)
-                If _path.Count = 0 OrElse value.X <> _position.X OrElse value.Y <> _position.Y Then
-                    _path.Add(New PdfPointSegment(value))
-                    _subpathStart = value
-                End If
-                _position = value
             End Set
         End Property
-
         Public Sub AppendLineTo(point As PdfPoint)
-            _path.Add(New PdfLineSegment(_position, point))
-            _position = point
         End Sub
-
         Public Sub AppendCurveTo(firstControl As PdfPoint, secondControl As PdfPoint, [end] As PdfPoint)
-            _path.Add(New PdfBezierSegment(_position, firstControl, secondControl, [end]))
-            _position = [end]
         End Sub
-
         Public Sub AppendRectangle(rectangle As PdfRectangle)
-            _path.Add(New PdfRectangleSegment(rectangle))
-            _position = New PdfPoint With {.X = rectangle.X, .Y = rectangle.Y}
-            _subpathStart = _position
         End Sub
-
         Public Sub ClosePath()
-            _path.Add(New PdfCloseSegment())
-            _position = _subpathStart
         End Sub
-
         Public Sub SetClip(mode As PdfFillMode)
-            ResetPath()
         End Sub
-
         Public Sub FillPath(mode As PdfFillMode)
-            ResetPath()
         End Sub
-
         Public Sub FillAndStrokePath(mode As PdfFillMode)
-            ResetPath()
         End Sub
-
         Public Sub StrokePath()
-            ResetPath()
         End Sub
-
         Public Sub ResetPath()
-            _path.Clear()
         End Sub
-
         Public WriteOnly Property TextPosition As PdfPoint
             Set(value As PdfPoint)
-                _textPosition = value
             End Set
         End Property
         Public WriteOnly Property TextRenderingMode As PdfTextRenderingMode
             Set(value As PdfTextRenderingMode)
-                _textRenderingMode = value
             End Set
         End Property
         Public WriteOnly Property Font As PdfFont
             Set(value As PdfFont)
-                _font = value
             End Set
         End Property
         Public WriteOnly Property FontSize As Double
             Set(value As Double)
-                _fontSize = value
             End Set
         End Property
         Public WriteOnly Property CharacterSpacing As Double
             Set(value As Double)
-                _characterSpacing = value
             End Set
         End Property
         Public WriteOnly Property WordSpacing As Double
             Set(value As Double)
-                _wordSpacing = value
             End Set
         End Property
         Public WriteOnly Property TextHorizontalScaling As Double
             Set(value As Double)
-                _textHorizontalScaling = value
             End Set
         End Property
     End Class

@@ -62,13 +62,6 @@ Namespace BitMiracle.Docotic.Pdf
             End Get
         End Property
 
-        ''' <summary>The bytes stored in the file, filters still applied.</summary>
-        Public ReadOnly Property Length As Integer
-            Get
-                Return _dict.Stream.Value.Length
-            End Get
-        End Property
-
         ''' <summary>
         ''' Stores the image as JPEG at quality (1 to 100). Done for JPEG images, and for 8-bit RGB or
         ''' gray images, Flate-compressed or not, without /SMask, /Mask or /Decode; others, and images

@@ -22,10 +22,8 @@ Namespace BitMiracle.Docotic.Pdf
                 Finally
                     File.Delete(temp)
                 End Try
-            ElseIf _format = "jpeg" Then
-                bytes = Jpeg(image, _grayscale OrElse _bitonal)
             Else
-                bytes = Png(image, _grayscale OrElse _bitonal)
+                bytes = Encoded(image)
             End If
             stream.Write(bytes, 0, bytes.Length)
         End Sub

@@ -154,17 +154,20 @@ Namespace BitMiracle.Docotic.Pdf
         End Function
 
         Friend Sub Save(path As String, image As PageImage)
-            Select Case _format
-                Case "jpeg"
-                    File.WriteAllBytes(path, Jpeg(image, _grayscale OrElse _bitonal))
-                Case "png"
-                    File.WriteAllBytes(path, Png(image, _grayscale OrElse _bitonal))
-                Case Else
-                    Using writer = OpenTiff(path)
-                        WriteTiff(writer, image, 0, 1)
-                    End Using
-            End Select
+            If _format = "tiff" Then
+                Using writer = OpenTiff(path)
+                    WriteTiff(writer, image, 0, 1)
+                End Using
+            Else
+                File.WriteAllBytes(path, Encoded(image))
+            End If
         End Sub
+
+        ''' <summary>The page as JPEG or PNG bytes, grey when grayscale or bitonal.</summary>
+        Friend Function Encoded(image As PageImage) As Byte()
+            Dim gray = _grayscale OrElse _bitonal
+            Return If(_format = "jpeg", Jpeg(image, gray), Png(image, gray))
+        End Function
 
         Private Shared Function Jpeg(image As PageImage, gray As Boolean) As Byte()
             Dim samples = image.Samples(gray, False)
