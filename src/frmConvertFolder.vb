@@ -15,12 +15,14 @@ Public Class frmConvertFolder
     Private stopWatching As Boolean
     ' How often WatchFolder looks into the watch folder, in milliseconds.
     Private Const WATCH_INTERVAL As Integer = 1000
+    ' The target formats ConvertFile handles.
+    Private Shared ReadOnly Formats As String() = {"pdf", "docx", "doc", "rtf", "odt", "txt", "textformatted", "textunformatted", "xps"}
 
     Public Sub New(owner As Form, watchMode As Boolean)
         InitializeComponent()
         ownerForm = owner
         Me.watchMode = watchMode
-        cboFormat.Items.AddRange({"pdf", "docx", "doc", "rtf", "odt", "txt", "textformatted", "textunformatted", "xps"})
+        cboFormat.Items.AddRange(Formats)
         cboFormat.SelectedIndex = 0
         cboSaveType.Items.AddRange({"individual"})
         cboSaveType.SelectedIndex = 0
@@ -47,13 +49,7 @@ Public Class frmConvertFolder
     ''' docx, doc, rtf, odt, txt and xps (any case).
     ''' </summary>
     Public Shared Function ValidConvertFormat(fmt As String) As Boolean
-        If String.IsNullOrEmpty(fmt) Then Return False
-        Select Case fmt.ToLowerInvariant()
-            Case "pdf", "textformatted", "textunformatted", "docx", "doc", "rtf", "odt", "txt", "xps"
-                Return True
-            Case Else
-                Return False
-        End Select
+        Return Not String.IsNullOrEmpty(fmt) AndAlso Formats.Contains(fmt.ToLowerInvariant())
     End Function
 
     ''' <summary>
@@ -92,11 +88,7 @@ Public Class frmConvertFolder
                 End Select
             End If
 
-            Select Case target
-                Case "textformatted", "textunformatted", "docx", "doc", "rtf", "odt", "txt", "xps"
-                Case Else
-                    Return False
-            End Select
+            If Not ValidConvertFormat(target) Then Return False
 
             ' The remaining targets read a PDF; any other input is made into one first.
             Dim pdf As String = src
@@ -164,12 +156,9 @@ Public Class frmConvertFolder
             add("FixedDocumentSequence.fdseq", "<FixedDocumentSequence " & ns & "><DocumentReference Source=""/Documents/1/FixedDocument.fdoc""/></FixedDocumentSequence>")
             Dim pages As New Text.StringBuilder
             For i As Integer = 1 To doc.PageCount
-                Dim png As String = Path.GetTempFileName()
-                doc.Pages(i - 1).Save(png, options)
-                Using image = zip.CreateEntry("Resources/" & i & ".png").Open(), source = File.OpenRead(png)
-                    source.CopyTo(image)
+                Using image = zip.CreateEntry("Resources/" & i & ".png").Open()
+                    doc.Pages(i - 1).Save(image, options)
                 End Using
-                File.Delete(png)
                 ' XPS measures in 1/96 inch, the PDF in points.
                 Dim box As String = String.Format(Globalization.CultureInfo.InvariantCulture, "0,0,{0:0.##},{1:0.##}", doc.Pages(i - 1).Width * 96 / 72, doc.Pages(i - 1).Height * 96 / 72)
                 Dim size = box.Split(","c)
