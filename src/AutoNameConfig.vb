@@ -156,9 +156,12 @@ Public Class AutoNameConfig
     ''' </summary>
     Public Shared Sub GetSearchFields(pdf As PdfDocument, ByRef search1 As String, ByRef search2 As String, ByRef search3 As String,
                                       dir1 As Integer, dir2 As Integer, dir3 As Integer, len1 As Integer, len2 As Integer, len3 As Integer)
-        If search1 <> "" Then search1 = GetSearchField(pdf, search1, len1, False, dir1 = 1)
-        If search2 <> "" Then search2 = GetSearchField(pdf, search2, len2, False, dir2 = 1)
-        If search3 <> "" Then search3 = GetSearchField(pdf, search3, len3, False, dir3 = 1)
+        If search1 = "" AndAlso search2 = "" AndAlso search3 = "" Then Return
+        ' The pages' text is read once for the three words.
+        Dim lines = PageLines(pdf).ToList()
+        If search1 <> "" Then search1 = FindField(lines, search1, len1, False, dir1 = 1)
+        If search2 <> "" Then search2 = FindField(lines, search2, len2, False, dir2 = 1)
+        If search3 <> "" Then search3 = FindField(lines, search3, len3, False, dir3 = 1)
     End Sub
 
     ''' <summary>
@@ -167,10 +170,19 @@ Public Class AutoNameConfig
     ''' joined by spaces. "" when the word is not found.
     ''' </summary>
     Public Shared Function GetSearchField(pdf As PdfDocument, word As String, len As Integer, multiple As Boolean, below As Boolean) As String
-        Dim found As New List(Of String)
         If word = "" Then Return ""
-        For Each page As PdfPage In pdf.Pages
-            Dim lines = page.GetTextWithFormatting().Split({vbCrLf, vbLf}, StringSplitOptions.None)
+        Return FindField(PageLines(pdf), word, len, multiple, below)
+    End Function
+
+    ''' <summary>The lines of each page's text, read as they are enumerated.</summary>
+    Private Shared Function PageLines(pdf As PdfDocument) As IEnumerable(Of String())
+        Return pdf.Pages.Cast(Of PdfPage)().Select(Function(page) page.GetTextWithFormatting().Split({vbCrLf, vbLf}, StringSplitOptions.None))
+    End Function
+
+    ''' <summary>GetSearchField over the pages' lines.</summary>
+    Private Shared Function FindField(pages As IEnumerable(Of String()), word As String, len As Integer, multiple As Boolean, below As Boolean) As String
+        Dim found As New List(Of String)
+        For Each lines In pages
             For i = 0 To lines.Length - 1
                 Dim at = lines(i).IndexOf(word, StringComparison.Ordinal)
                 If at < 0 Then Continue For
