@@ -8,26 +8,15 @@ Imports BitMiracle.Docotic.Pdf
 ''' </summary>
 Public Class CoolPrintPreviewDialog
     Private ReadOnly _pdf As PdfDocument
-    Private _document As PrintDocument
 
     Public Property Document As PrintDocument
         Get
-            Return _document
+            Return PrintPreviewControl1.Document
         End Get
         Set(value As PrintDocument)
-            _document = value
-            If value IsNot Nothing Then AddHandler value.QueryPageSettings, AddressOf Document_QueryPageSettings
             PrintPreviewControl1.Document = value
         End Set
     End Property
-
-    ''' <summary>
-    ''' Mono's preview draws every page on portrait paper, so a page turned to landscape for the
-    ''' printer would be turned back; the preview keeps it portrait and shows the page as it looks.
-    ''' </summary>
-    Private Sub Document_QueryPageSettings(sender As Object, e As QueryPageSettingsEventArgs)
-        If Document.PrintController IsNot Nothing AndAlso Document.PrintController.IsPreview Then e.PageSettings.Landscape = False
-    End Sub
     Public Property DisablePrint As Boolean
     Public Property DisableModify As Boolean
     Public Property EncryptionEnabled As Boolean

@@ -87,14 +87,16 @@ Public Class PdfPrintDocument
         If _next > _last Then e.Cancel = True
     End Sub
 
-    ' A page wider than tall, as shown (crop box, then rotation), prints landscape.
+    ' A page wider than tall, as shown (crop box, then rotation), prints landscape. Mono's preview
+    ' draws every page on portrait paper and would turn it back, so the preview keeps it portrait.
     Private Sub OnQueryPageSettings(sender As Object, e As QueryPageSettingsEventArgs)
         If _next > _last Then Return
         Dim page = _pdf.Pages(_next)
         Dim box = page.CropBox
         Dim turned = page.Rotation = PdfRotation.Rotate90 OrElse page.Rotation = PdfRotation.Rotate270
         Dim width = If(turned, box.Height, box.Width), height = If(turned, box.Width, box.Height)
-        e.PageSettings.Landscape = width > height
+        Dim controller = DirectCast(sender, PrintDocument).PrintController
+        e.PageSettings.Landscape = width > height AndAlso Not (controller IsNot Nothing AndAlso controller.IsPreview)
     End Sub
 
     Private Sub OnPrintPage(sender As Object, e As PrintPageEventArgs)
