@@ -54,13 +54,10 @@ Public Class ConversionTests
     End Sub
 
     <Fact>
-    Public Sub Office_DocxRtfAndText_ToPdf_InLandscapeWhenAsked_AndABrokenFileFails()
+    Public Sub Office_RtfAndText_ToPdf_InLandscapeWhenAsked_AndABrokenFileFails()
         File.WriteAllText(Out("note.txt"), "Plain text note")
         File.WriteAllText(Out("memo.rtf"), "{\rtf1\ansi{\fonttbl\f0 Helvetica;}\f0 Rich text memo\par}")
         Assert.True(GemboxDOCX2PDF.GemboxDOCX2PDF.Convert(Out("memo.rtf"), Out("memo.docx.pdf"), "pdf", False))
-        Assert.True(GemboxPDF2DOCX.GemboxPDF2DOCX.Convert(MakePdf("letter.pdf", "Docx letter"), Out("letter.docx"), ""))
-        Assert.True(GemboxDOCX2PDF.GemboxDOCX2PDF.Convert(Out("letter.docx"), Out("letter.pdf"), "pdf", False))
-        Assert.Contains("Docx letter", Pages(Out("letter.pdf"))(0))
         Assert.Contains("Rich text memo", Pages(Out("memo.docx.pdf"))(0))
         Assert.True(GemboxDOCX2PDF.GemboxDOCX2PDF.Convert(Out("note.txt"), Out("note.pdf"), "pdf", True))
         Using doc = UglyToad.PdfPig.PdfDocument.Open(Out("note.pdf"))

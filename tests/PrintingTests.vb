@@ -10,14 +10,6 @@ Public Class PrintingTests
         Return Out(name)
     End Function
 
-    Private Shared Function Arrived(file As String) As Boolean
-        Dim watch = Stopwatch.StartNew()
-        Do Until IO.File.Exists(file) OrElse watch.ElapsedMilliseconds > 60000
-            Threading.Thread.Sleep(200)
-        Loop
-        Return IO.File.Exists(file)
-    End Function
-
     <Fact>
     Public Sub PrintPdf_ThePagesAsked_ArriveAsAPdf()
         Dim a = MakePdf("a.pdf", "page one", "page two", "page three")

@@ -127,6 +127,15 @@ Public MustInherit Class ProgramTest
         Return box IsNot Nothing AndAlso Click(box.Controls.OfType(Of Windows.Forms.Button)().Single(Function(b) b.Text = button))
     End Function
 
+    ''' <summary>Waits up to a minute for file to appear; True when it has.</summary>
+    Protected Shared Function Arrived(file As String) As Boolean
+        Dim watch = Stopwatch.StartNew()
+        Do Until IO.File.Exists(file) OrElse watch.ElapsedMilliseconds > 60000
+            Threading.Thread.Sleep(200)
+        Loop
+        Return IO.File.Exists(file)
+    End Function
+
     Protected Shared Function Pages(file As String) As String()
         Using doc = UglyToad.PdfPig.PdfDocument.Open(file)
             Return doc.GetPages().Select(Function(p) p.Text).ToArray()

@@ -7,7 +7,6 @@ Public Class ReceivedMail
     Public Property MailFrom As String
     Public ReadOnly Property Recipients As New List(Of String)
     Public Property Data As Byte()
-    Public Property AuthUsed As Boolean
 End Class
 
 ''' <summary>
@@ -106,7 +105,6 @@ Public Class SmtpTestServer
             Try
                 Dim stream = client.GetStream()
                 Dim current As ReceivedMail = Nothing
-                Dim authed As Boolean = False
                 Reply(stream, "220 localhost test SMTP ready")
                 Do
                     Dim line = ReadLine(stream)
@@ -128,7 +126,6 @@ Public Class SmtpTestServer
                                     Reply(stream, "334 ")
                                     ReadLine(stream)
                                 End If
-                                authed = True
                                 Reply(stream, "235 2.7.0 Authentication successful")
                             ElseIf mech = "LOGIN" Then
                                 If parts.Length < 3 Then
@@ -137,13 +134,12 @@ Public Class SmtpTestServer
                                 End If
                                 Reply(stream, "334 UGFzc3dvcmQ6")
                                 ReadLine(stream)
-                                authed = True
                                 Reply(stream, "235 2.7.0 Authentication successful")
                             Else
                                 Reply(stream, "504 5.5.4 Unrecognized authentication type")
                             End If
                         Case "MAIL"
-                            current = New ReceivedMail With {.MailFrom = Address(line), .AuthUsed = authed}
+                            current = New ReceivedMail With {.MailFrom = Address(line)}
                             Reply(stream, "250 2.1.0 OK")
                         Case "RCPT"
                             If current Is Nothing Then
