@@ -994,9 +994,14 @@ Namespace BitMiracle.Docotic.Pdf
         ''' about that corner; under the page's content when xObject.DrawOnBackground is set.
         ''' </summary>
         Public Sub DrawXObject(xObject As PdfXObject, x As Double, y As Double, width As Double, height As Double, angle As Double)
-            Using gfx = XGraphics.FromPdfPage(_page.Inner, If(xObject.DrawOnBackground, XGraphicsPdfPageOptions.Prepend, XGraphicsPdfPageOptions.Append))
+            Draw(xObject.Form, x, y, width, height, angle, If(xObject.DrawOnBackground, XGraphicsPdfPageOptions.Prepend, XGraphicsPdfPageOptions.Append))
+        End Sub
+
+        ''' <summary>Draws image into the box at x, y, turned angle degrees about that corner, over or under the content.</summary>
+        Private Sub Draw(image As XImage, x As Double, y As Double, width As Double, height As Double, angle As Double, options As XGraphicsPdfPageOptions)
+            Using gfx = XGraphics.FromPdfPage(_page.Inner, options)
                 If angle <> 0 Then gfx.RotateAtTransform(angle, New XPoint(x, y))
-                gfx.DrawImage(xObject.Form, x, y, width, height)
+                gfx.DrawImage(image, x, y, width, height)
             End Using
             _page.Owner.MarkChanged()
         End Sub

@@ -81,11 +81,7 @@ Namespace BitMiracle.Docotic.Pdf
         ''' left), turned angle degrees clockwise about that corner.
         ''' </summary>
         Public Sub DrawImage(image As PdfImage, x As Double, y As Double, width As Double, height As Double, angle As Double)
-            Using gfx = XGraphics.FromPdfPage(_page.Inner, XGraphicsPdfPageOptions.Append)
-                If angle <> 0 Then gfx.RotateAtTransform(angle, New XPoint(x, y))
-                gfx.DrawImage(image.Image, x, y, width, height)
-            End Using
-            _page.Owner.MarkChanged()
+            Draw(image.Image, x, y, width, height, angle, XGraphicsPdfPageOptions.Append)
         End Sub
     End Class
 
