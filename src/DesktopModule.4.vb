@@ -528,7 +528,11 @@ Partial Public Class DesktopModule
 
     Public Shared Sub DisplayLicenseWindow()
         MsgBox(LICENSE_ERROR, vbExclamation, DesktopModule.WIN2PDF_DESKTOP_VERSION)
-        Process.Start("http://www.pdfvendor.example/purchase/purchase.htm")
+        Try
+            Process.Start("http://www.pdfvendor.example/purchase/purchase.htm")
+        Catch ex As ComponentModel.Win32Exception
+            ' No program on this machine opens the page; the refusal goes on.
+        End Try
     End Sub
 
 #End Region

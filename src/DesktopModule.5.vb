@@ -31,7 +31,10 @@ Partial Public Class DesktopModule
             ' before the file or the stored range is touched.
             If Not bIsLicensed Then
                 DisplayLicenseWindow()
-                Process.Start("http://www.vendor.example/purchase/purchase.htm")
+                Try
+                    Process.Start("http://www.vendor.example/purchase/purchase.htm")
+                Catch ex As ComponentModel.Win32Exception
+                End Try
                 Exit Sub
             ElseIf PagesFrom > 1 Or PagesTo < NumPages Then
                 If verb = "delete" Then

@@ -55,6 +55,10 @@ Partial Public Class DesktopModule
 
     Private Shared Sub StartAsAdmin(arguments As String)
 
+        ' A copy started here that is still no administrator could not be elevated: it ends, as a
+        ' declined elevation does, and starts no other.
+        If Environment.GetEnvironmentVariable("WIN2PDF_RESTARTED_AS_ADMIN") IsNot Nothing Then Return
+        Environment.SetEnvironmentVariable("WIN2PDF_RESTARTED_AS_ADMIN", "1")
         'start ourselves again as an administrator
         Dim startInfo As ProcessStartInfo = New System.Diagnostics.ProcessStartInfo(System.Reflection.Assembly.GetEntryAssembly().Location, arguments)
         ' The "runas" verb makes Windows ask for elevation before starting the new process.
@@ -105,7 +109,11 @@ Partial Public Class DesktopModule
                     ' Success is judged only by the output file existing.
                     Web2PDF = File.Exists(save_dialog.FileName)
                     If Web2PDF Then
-                        Process.Start(save_dialog.FileName)
+                        Try
+                            Process.Start(save_dialog.FileName)
+                        Catch ex As ComponentModel.Win32Exception
+                            ' No program on this machine opens the PDF; it is written all the same.
+                        End Try
                     End If
                 End If
             End If

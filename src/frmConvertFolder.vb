@@ -324,6 +324,19 @@ Public Class frmConvertFolder
     ''' </summary>
     Private Async Sub btnStart_Click(sender As Object, e As EventArgs) Handles btnStart.Click
         Dim src As String = txtSource.Text, done As String = txtDone.Text, out As String = txtOutput.Text, fmt As String = cboFormat.Text
+        ' The same checks and messages as the WATCHCONVERT and BATCHCONVERT verbs.
+        Dim refusal As String = Nothing
+        If watchMode Then
+            If Not IsWin2PDFProInstalled() OrElse Not CenterWindows() Then refusal = LICENSE_ERROR_PRO_SERVER
+        ElseIf Not IsWin2PDFProInstalled() Then
+            refusal = PRO_REQUIRED_ERROR
+        ElseIf Not CenterWindow() Then
+            refusal = LICENSE_ERROR_PRO
+        End If
+        If refusal IsNot Nothing Then
+            DisplayError(refusal, True)
+            Return
+        End If
         btnStart.Enabled = False
         If watchMode Then
             If Not Await Task.Run(Function() WatchFolder(src, done, out, fmt, True, 0)) Then MsgBox("Could not watch the folder.", MsgBoxStyle.Exclamation, WIN2PDF_DESKTOP_VERSION)

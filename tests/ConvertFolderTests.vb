@@ -90,6 +90,27 @@ Public Class ConvertFolderTests
     End Sub
 
     <Fact>
+    Public Sub TheFolderWindow_Unlicensed_RefusesAsTheVerbsDo_AndConvertsNothing()
+        Directory.CreateDirectory(Out("in"))
+        MakePdf("in/a.pdf", "page")
+        For Each watch In {False, True}
+            Using form As New frmConvertFolder(Nothing, watch)
+                Drive(Sub() form.ShowDialog(),
+                      Function()
+                          Find(Of Windows.Forms.TextBox)(form, "txtSource").Text = Out("in")
+                          Find(Of Windows.Forms.TextBox)(form, "txtDone").Text = Out("done")
+                          Find(Of Windows.Forms.TextBox)(form, "txtOutput").Text = Out("out")
+                          Return Click(Find(Of Windows.Forms.Button)(form, "btnStart"))
+                      End Function,
+                      Function() Answer("Win2PDF Desktop", "OK"),
+                      Function() Click(Find(Of Windows.Forms.Button)(form, "btnClose")))
+            End Using
+        Next
+        Assert.False(Directory.Exists(Out("out")) OrElse Directory.Exists(Out("done")))
+        Assert.True(File.Exists(Out("in/a.pdf")))
+    End Sub
+
+    <Fact>
     Public Sub WatchConvert_ConvertsADroppedFile_AndMovesIt_UntilStopped()
         Directory.CreateDirectory(Out("watch"))
         Dim fc As New frmConvertFolder(Nothing, False)
