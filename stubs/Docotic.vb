@@ -18,7 +18,6 @@ Imports PdfSharp.Pdf.Annotations
 Imports PdfSharp.Pdf.IO
 Imports PdfSharp.Pdf.Signatures
 Imports UglyToad.PdfPig.DocumentLayoutAnalysis.TextExtractor
-Imports UglyToad.PdfPig.DocumentLayoutAnalysis.WordExtractor
 Imports PS = PdfSharp.Pdf
 Imports Pig = UglyToad.PdfPig
 
@@ -162,6 +161,7 @@ Namespace BitMiracle.Docotic.Pdf
     End Class
 
     Public NotInheritable Class PdfSaveOptions
+        ''' <summary>When False, the Creator set in Info is written as it is (an empty one when none is set).</summary>
         Public Property UpdateCreator As Boolean = True
         ''' <summary>When False, the Producer set in Info is written as it is.</summary>
         Public Property UpdateProducer As Boolean = True
@@ -507,6 +507,8 @@ Namespace BitMiracle.Docotic.Pdf
                 _doc.Internals.Catalog.Elements.Remove("/OutputIntents")
                 _doc.SetPdfA()
             End If
+            ' PDFsharp writes its own Creator where the document has none.
+            If Not options.UpdateCreator AndAlso Not _doc.Info.Elements.ContainsKey("/Creator") Then _doc.Info.Elements.SetString("/Creator", "")
             Dim keepProducer = Not options.UpdateProducer
             Dim bytes = Snapshot(keepProducer)
             Dim encryption = options.EncryptionHandler
@@ -907,8 +909,8 @@ Namespace BitMiracle.Docotic.Pdf
         End Function
 
         ''' <summary>
-        ''' The painted paths in drawing order, then the words (blank ones left out) in content order,
-        ''' all in points from the top left corner of the page as displayed (after /Rotate). Each
+        ''' The painted paths in drawing order, then the text of each text-drawing operation (blank
+        ''' ones left out) in content order, all in points from the top left corner of the page as displayed (after /Rotate). Each
         ''' object's clip region holds the page's clipping paths whose bounds overlap its own. Images
         ''' are not included. Form XObjects and marked content always come flattened, whatever the
         ''' options say.
@@ -923,9 +925,11 @@ Namespace BitMiracle.Docotic.Pdf
             For Each path In page.Paths.Where(Function(p) Not p.IsClipping AndAlso (p.IsFilled OrElse p.IsStroked))
                 objects.Add(New PdfPath(path, height, regionOf(PdfPath.BoundsOf(path, height))))
             Next
-            For Each word In page.GetWords(NearestNeighbourWordExtractor.Instance).Where(Function(w) w.Text.Trim().Length > 0)
-                Dim bounds = PdfRectangle.FromPig(word.Letters.Select(Function(l) l.BoundingBox), height)
-                objects.Add(New PdfTextData(word, bounds, regionOf(bounds)))
+            ' PdfPig numbers the letters of each text-drawing operation with one TextSequence.
+            For Each piece In page.Letters.GroupBy(Function(l) l.TextSequence).Select(Function(g) g.ToList())
+                If String.Concat(piece.Select(Function(l) l.Value)).Trim().Length = 0 Then Continue For
+                Dim bounds = PdfRectangle.FromPig(piece.Select(Function(l) l.BoundingBox), height)
+                objects.Add(New PdfTextData(piece, bounds, regionOf(bounds)))
             Next
             Return objects
         End Function
@@ -954,11 +958,19 @@ Namespace BitMiracle.Docotic.Pdf
 
         ''' <summary>Adds a bookmark to the zero-based page pageIndex.</summary>
         Public Function AddChild(title As String, pageIndex As Integer) As PdfOutlineItem
-            Return New PdfOutlineItem(_owner, Children.Add(title, _owner.Pages(pageIndex).Inner, True))
+            If _outline IsNot Nothing Then Return New PdfOutlineItem(_owner, Children.Add(title, _owner.Pages(pageIndex).Inner, True))
+            ' PDFsharp's root /Count counts only the open bookmarks added since the file was read. So
+            ' these are added closed (the same for a bookmark with none under it), and the root
+            ' counts each bookmark and the open ones under it (their own /Count).
+            Dim child = Children.Add(title, _owner.Pages(pageIndex).Inner, False)
+            _owner.Inner.Internals.Catalog.Elements.GetDictionary("/Outlines").Elements.SetInteger("/Count", Children.Sum(Function(o) 1 + Math.Max(0, o.Elements.GetInteger("/Count"))))
+            Return New PdfOutlineItem(_owner, child)
         End Function
 
         Public Sub RemoveAllChildren()
             Children.Clear()
+            ' PDFsharp writes no empty outline root, so the catalog must not name it.
+            If _outline Is Nothing Then _owner.Inner.Internals.Catalog.Elements.Remove("/Outlines")
         End Sub
     End Class
 
@@ -1354,7 +1366,7 @@ Namespace BitMiracle.Docotic.Pdf
     End Class
 
     ''' <summary>
-    ''' One word as PdfPig's word extraction gives it, in points from the page's top left corner with
+    ''' The text that one text-drawing operation drew, in points from the page's top left corner with
     ''' y growing downward. Bounds is the upright box around its glyphs as drawn (descenders and side
     ''' bearings included); Position is the top left corner of Bounds (not the baseline start), and
     ''' its matrix is the identity.
@@ -1363,12 +1375,12 @@ Namespace BitMiracle.Docotic.Pdf
         Inherits PdfPageObject
         Private ReadOnly _text As String
 
-        Friend Sub New(word As Pig.Content.Word, bounds As PdfRectangle, clipRegion As PdfClipRegion)
+        Friend Sub New(letters As IList(Of Pig.Content.Letter), bounds As PdfRectangle, clipRegion As PdfClipRegion)
             MyBase.New(PdfPageObjectType.Text, clipRegion)
-            _text = word.Text
+            _text = String.Concat(letters.Select(Function(l) l.Value))
             Me.Bounds = bounds
             Position = New PdfPoint With {.X = bounds.X, .Y = bounds.Y}
-            Dim letter = word.Letters(0)
+            Dim letter = letters(0)
             FontSize = letter.PointSize
             Dim mode = CInt(letter.RenderingMode) Mod 4
             RenderingMode = If(mode = 1, PdfTextRenderingMode.Stroke, If(mode = 2, PdfTextRenderingMode.FillAndStroke, PdfTextRenderingMode.Fill))

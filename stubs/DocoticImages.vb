@@ -29,7 +29,20 @@ Namespace BitMiracle.Docotic.Pdf
                 Dim frames = If(source.FrameDimensionsList.Contains(FrameDimension.Page.Guid), source.GetFrameCount(FrameDimension.Page), 1)
                 ' libgdiplus gives a TIFF's resolution without heeding its unit; 3 is centimetres.
                 Dim unit = If(Type.GetType("Mono.Runtime") IsNot Nothing AndAlso source.PropertyIdList.Contains(&H128) AndAlso source.GetPropertyItem(&H128).Value(0) = 3, 2.54, 1)
-                Dim add = Sub(image As XImage) images.Add(New PdfImage(image, source.Width, source.Height, source.HorizontalResolution * unit, source.VerticalResolution * unit))
+                Dim dpiX = source.HorizontalResolution * unit, dpiY = source.VerticalResolution * unit
+                ' libgdiplus gives a BMP 96 dpi whatever it stores: the pixels per metre of its header
+                ' (BITMAPINFOHEADER or later, 40 bytes or more from byte 14) are read here.
+                If source.RawFormat.Guid = ImageFormat.Bmp.Guid Then
+                    Using reader As New BinaryReader(File.OpenRead(path))
+                        reader.BaseStream.Position = 14
+                        If reader.ReadInt32() >= 40 Then
+                            reader.BaseStream.Position = 38
+                            Dim x = reader.ReadInt32(), y = reader.ReadInt32()
+                            If x > 0 AndAlso y > 0 Then dpiX = x * 0.0254 : dpiY = y * 0.0254
+                        End If
+                    End Using
+                End If
+                Dim add = Sub(image As XImage) images.Add(New PdfImage(image, source.Width, source.Height, dpiX, dpiY))
                 If frames = 1 AndAlso source.RawFormat.Guid = ImageFormat.Jpeg.Guid Then
                     add(XImage.FromStream(New MemoryStream(File.ReadAllBytes(path))))
                     Return images

@@ -9,7 +9,8 @@
 # named Win2PDF on cups-pdf (the default printer), writing PDFs to $OUT, and sets cups-pdf's
 # PostProcessing to win2pdf-printer-hook.sh, which moves each PDF to the path stored in the
 # VB setting BriviRex\Win2PDF\PDFPostFileName (else PDFFileName) and deletes that setting,
-# as the real driver does. cupsd runs in the background (no systemd); its PID is kept in
+# as the real driver does. An XPS file sent raw (a ZIP package holding FixedDocumentSequence) is
+# turned into PostScript first by win2pdf-printer-xps.sh, a CUPS filter. cupsd runs in the background (no systemd); its PID is kept in
 # $PIDFILE for "stop". Both verbs can be repeated.
 set -euo pipefail
 
@@ -52,6 +53,9 @@ REG_HOME=$home
 LOG=/var/log/cups/win2pdf-hook.log
 EOF
     install -D -m 0755 "$HERE/win2pdf-printer-hook.sh" "$HOOK"
+    install -D -m 0755 "$HERE/win2pdf-printer-xps.sh" /usr/lib/cups/filter/win2pdf-xps
+    echo 'application/vnd.ms-xpsdocument xps oxps string(0,<504B0304>)+contains(0,4096,"FixedDocumentSequence")' >/etc/cups/win2pdf-xps.types
+    echo 'application/vnd.ms-xpsdocument application/postscript 33 win2pdf-xps' >/etc/cups/win2pdf-xps.convs
     mkdir -p "$OUT"
     chmod 1777 "$OUT"
 }

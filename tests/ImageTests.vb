@@ -85,7 +85,15 @@ Public Class ImageTests
                 g.Clear(Color.SteelBlue)
             End Using
             bmp.Save(png, ImageFormat.Png)
+            bmp.Save(Out("pic.bmp"), ImageFormat.Bmp)
         End Using
+        ' The BMP stores 150 dpi (5906 pixels per metre) in its header.
+        Dim header = File.ReadAllBytes(Out("pic.bmp"))
+        BitConverter.GetBytes(5906).CopyTo(header, 38)
+        BitConverter.GetBytes(5906).CopyTo(header, 42)
+        File.WriteAllBytes(Out("pic.bmp"), header)
+        Assert.True(Win2PDF_Desktop.Win2PDFDesktop.TiffToPdf.convert(Out("pic.bmp"), Out("bmp.pdf"), False, 0, 0))
+        Assert.Equal({"144x96"}, PageSizes(Out("bmp.pdf")))
         Assert.Equal(5, Run("PNG2PDF", png, Out("pic.pdf")))
         Assert.True(Win2PDF_Desktop.Win2PDFDesktop.TiffToPdf.convert(png, Out("pic.pdf"), False, 0, 0))
         Assert.Equal({"225x150"}, PageSizes(Out("pic.pdf")))

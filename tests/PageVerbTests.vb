@@ -133,6 +133,8 @@ Public Class PageVerbTests
         Assert.Equal(0, Run("DoCiNfO", a, Out("i.pdf"), "Jane Roe"))
         Using doc = UglyToad.PdfPig.PdfDocument.Open(Out("i.pdf"))
             Assert.Equal("Jane Roe", doc.Information.Author)
+            ' Saved with UpdateCreator False: the Creator is the document's (none here).
+            Assert.Equal("", If(doc.Information.Creator, ""))
         End Using
     End Sub
 

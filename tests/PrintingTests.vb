@@ -41,6 +41,11 @@ Public Class PrintingTests
         Assert.True(RawPrinterHelper.SendFileToPrinter("Win2PDF", a, "raw job"))
         Assert.True(Arrived(printed))
         Assert.Contains("raw page", Pages(printed)(0))
+        ' The real printer takes XPS sent raw.
+        printed = PrintTo("xps.pdf")
+        Assert.True(RawPrinterHelper.SendFileToPrinter("Win2PDF", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "box.xps"), Nothing))
+        Assert.True(Arrived(printed))
+        Assert.Equal(2, Pages(printed).Length)
         Assert.False(RawPrinterHelper.SendFileToPrinter("No Such Printer", a, Nothing))
     End Sub
 

@@ -21,18 +21,29 @@ Public Class TextAndBookmarkTests
         End Using
     End Function
 
+    ''' <summary>The /Count of the outline root that the catalog names; -1 when it names none.</summary>
+    Private Shared Function OutlineCount(file As String) As Integer
+        Using doc = UglyToad.PdfPig.PdfDocument.Open(file)
+            Dim root As UglyToad.PdfPig.Tokens.IToken = Nothing
+            If Not doc.Structure.Catalog.CatalogDictionary.TryGet(UglyToad.PdfPig.Tokens.NameToken.Outlines, root) Then Return -1
+            Dim outline = DirectCast(doc.Structure.GetObject(DirectCast(root, UglyToad.PdfPig.Tokens.IndirectReferenceToken).Data).Data, UglyToad.PdfPig.Tokens.DictionaryToken)
+            Return DirectCast(outline.Data("Count"), UglyToad.PdfPig.Tokens.NumericToken).Int
+        End Using
+    End Function
+
     <Fact>
     Public Sub ExtractText_FormattedTextObjects_AllPagesOrTheLastPage()
         Dim a = Invoice()
         Assert.Equal(0, Run("ExTrAcTtExT", a, Out("all.csv"), "2"))
         Dim rows = File.ReadAllLines(Out("all.csv"))
         Assert.Equal(1, rows.Count(Function(r) r = "PageNum,X,Y,Text"))
-        Assert.Equal(1, rows.Count(Function(r) r.StartsWith("1,") AndAlso r.EndsWith(",4711")))
+        Assert.Equal(1, rows.Count(Function(r) r.StartsWith("1,") AndAlso r.EndsWith(",Invoice 4711")))
         Assert.Equal(1, rows.Count(Function(r) r.StartsWith("2,") AndAlso r.EndsWith(",Terms")))
 
         Assert.Equal(0, Run("ExTrAcTtExT", a, Out("last.csv"), "2", "2"))
         rows = File.ReadAllLines(Out("last.csv"))
-        Assert.Equal({"Text", "Terms", "Total:", "12.00", "EUR"}, rows.Select(Function(r) r.Split(","c).Last()))
+        ' One row for each text-drawing operation (here one for each line).
+        Assert.Equal({"Text", "Terms", "Total: 12.00 EUR"}, rows.Select(Function(r) r.Split(","c).Last()))
         Assert.True(rows.Skip(1).All(Function(r) r.StartsWith("2,")))
     End Sub
 
@@ -88,10 +99,12 @@ Public Class TextAndBookmarkTests
 
         Assert.True(Outline.AddBookmarkAfterSearch(Out("b.pdf"), "Customer", "Jane", Out("s.pdf")))
         Assert.Equal({"Terms@2", "Customer@1"}, Bookmarks(Out("s.pdf")))
+        Assert.Equal(2, OutlineCount(Out("s.pdf")))
         Assert.False(Outline.AddBookmarkAfterSearch(a, "Discount", "Discount", Out("none.pdf")))
         Assert.False(File.Exists(Out("none.pdf")))
 
         Assert.True(Outline.DeleteBookmarks(Out("s.pdf"), Out("d.pdf")))
         Assert.Empty(Bookmarks(Out("d.pdf")))
+        Assert.Equal(-1, OutlineCount(Out("d.pdf")))
     End Sub
 End Class
