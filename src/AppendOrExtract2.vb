@@ -92,10 +92,10 @@ Public Class AppendOrExtract2
     End Sub
 
     ''' <summary>
-    ''' Activated fires each time the form regains focus, so this setup and the saved choice are
-    ''' reapplied then too.
+    ''' Runs when the form is shown, and Activated fires each time the form regains focus, so this
+    ''' setup and the saved choice are reapplied then too.
     ''' </summary>
-    Private Sub AppendOrExtract2_Activated(sender As Object, e As EventArgs) Handles Me.Activated
+    Private Sub AppendOrExtract2_Activated(sender As Object, e As EventArgs) Handles Me.Activated, Me.Shown
 
         ' PagesTo of 0 hides the range boxes and disables page operations.
         If PagesTo = 0 Then

@@ -477,16 +477,16 @@ Public Class AutoRename
             lblSearchSample3.Text = "Not defined"
         End If
         ' The folder is set last, so the previews triggered by the settings above find no folder.
-        ' The first real pass runs in Activated.
+        ' The first real pass runs when the form is shown (Shown, then Activated).
         CenterForm(Me, Me.ParentForm)
         lblAutoNameFolder.Text = Path.GetDirectoryName(originalfile)
     End Sub
 
     ''' <summary>
-    ''' Runs every time the dialog gets focus, and rebuilds the preview each time unless it is
-    ''' closing.
+    ''' Runs when the dialog is shown and every time it gets focus, and rebuilds the preview each
+    ''' time unless it is closing.
     ''' </summary>
-    Private Sub AutoRename_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
+    Private Sub AutoRename_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated, MyBase.Shown
         If _closing Then
             Exit Sub
         End If

@@ -566,7 +566,7 @@ Public Class AutoRename2
 
     ''' <summary>
     ''' The folder label is set last. Index changes fired earlier in Load see an empty folder and
-    ''' build an empty preview. The real preview is built on Activated.
+    ''' build an empty preview. The real preview is built on Shown and Activated.
     ''' </summary>
     Private Sub AutoRename_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.txtUserDefined.Text = AutoNameConfig.MyGetValue("Win2PDF", "PDFAutoRenameUserDefined", "")
@@ -700,9 +700,9 @@ Public Class AutoRename2
 
     ''' <summary>
     ''' Grows the form so the Cancel button is fully inside it. The preview is rebuilt each time the
-    ''' form is activated, e.g. after the text prompt closes.
+    ''' form is shown or activated, e.g. after the text prompt closes.
     ''' </summary>
-    Private Sub AutoRename_Activated(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Activated
+    Private Sub AutoRename_Activated(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Activated, MyBase.Shown
         If Not _closing Then
             If Me.Cancel_Button.Location.X + Me.Cancel_Button.Width > Me.Width Then
                 Me.Width = Me.Cancel_Button.Location.X + Me.Cancel_Button.Width + 20

@@ -64,7 +64,7 @@ Partial Public Class DesktopModule
     Public Const REGSTR_DEFAULT_PDFFILENAME As String = "PDFDefaultFileName"
 
     Public Const PASS As String = "YOUR_PASSWORD_HERE"
-    Public Const PDF_FILTER As String = "Portable Document Files (*.PDF)|*.PDF"
+    Public Const PDF_FILTER As String = "Portable Document Files (*.PDF)|*.PDF;*.pdf"
     Public Const LASTOPENPATH As String = "LastPath"
     Public Const LASTOPENSETTINGSPATH As String = "LastSettingsPath"
     Public Const LASTOPENSETTINGSNAME As String = "LastSettingsName"

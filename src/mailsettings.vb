@@ -211,6 +211,8 @@ Public Class mailsettings
 
         Dim addressTextbox As System.Windows.Forms.TextBox
         addressTextbox = CType(sender, System.Windows.Forms.TextBox)
+        ' Windows raises no Validating for a disabled box; Mono does.
+        If Not addressTextbox.Enabled Then Exit Sub
 
         ' ValidateEmailAddress throws on an invalid address. Its message goes to the error icon,
         ' and e.Cancel keeps focus in the box.
@@ -235,6 +237,7 @@ Public Class mailsettings
     End Sub
 
     Private Sub txtSMTPPort_Validating(sender As Object, e As CancelEventArgs) Handles txtSMTPPort.Validating
+        If Not txtSMTPPort.Enabled Then Exit Sub
         Try
             ' IsNumeric rejects only non-numbers. The designer's MaxLength of 4 limits the port to
             ' four characters.

@@ -173,6 +173,10 @@ Public Class txt2pdf
     Private Sub PrintDocument1_PrintPage(sender As System.Object, e As System.Drawing.Printing.PrintPageEventArgs)
         ' Print each page of the file until complete.
 
+        ' Mono's print graphics draws text one unit to a point, while the margins and the measuring
+        ' are in 1/100 inch; scaled, a unit is 1/100 inch there too.
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then e.Graphics.ScaleTransform(0.72F, 0.72F)
+
         ' Number of characters 
         Dim intReturn As Integer = 0
         Dim pageLine As Integer = 0

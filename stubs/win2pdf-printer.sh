@@ -47,6 +47,10 @@ EOF
     # Whose VB settings the hook reads: the user running "start" (the one who runs the tests).
     local home=$HOME
     if [ -n "${SUDO_USER:-}" ]; then home=$(getent passwd "$SUDO_USER" | cut -d: -f6); fi
+    # The printer's installation creates its key HKCU\Software\BriviRex\Win2PDF for that user
+    # (MAIL CONFIG writes its choices only into an existing key).
+    mkdir -p "$home/.mono/registry/CurrentUser/software/brivirex/win2pdf"
+    if [ -n "${SUDO_USER:-}" ]; then chown -R "$SUDO_USER": "$home/.mono"; fi
     cat >"$HOOK_CONF" <<EOF
 # Read by $HOOK (written by stubs/win2pdf-printer.sh start).
 REG_HOME=$home

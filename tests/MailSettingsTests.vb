@@ -46,4 +46,28 @@ Public Class MailSettingsTests
             Application.DoEvents()
         End Using
     End Sub
+
+    <Fact>
+    Public Sub AnotherMailProgram_WithFromEmpty_OkClosesTheWindow()
+        Dim ticks = 0, closedByOk = False
+        Using form As New mailsettings(), timer As New Timer With {.Interval = 300}
+            AddHandler timer.Tick, Sub()
+                                       ticks += 1
+                                       If ticks = 2 Then
+                                           Find(Of RadioButton)(form, "rboThunderbird").Checked = True
+                                           Find(Of TextBox)(form, "txtSMTPFrom").Text = ""
+                                           form.BeginInvoke(New Action(AddressOf Find(Of Button)(form, "btnOK").PerformClick))
+                                       ElseIf ticks = 40 Then
+                                           ' Still open: the boxes stop validating, so that the window can close.
+                                           Find(Of TextBox)(form, "txtSMTPFrom").CausesValidation = False
+                                           Find(Of TextBox)(form, "txtSMTPPort").CausesValidation = False
+                                           form.Close()
+                                       End If
+                                   End Sub
+            AddHandler form.FormClosed, Sub() closedByOk = ticks < 40
+            timer.Start()
+            form.ShowDialog()
+        End Using
+        Assert.True(closedByOk, "OK left the window open")
+    End Sub
 End Class

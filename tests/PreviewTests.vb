@@ -135,16 +135,28 @@ Public Class PreviewTests
     End Sub
 
     <Fact>
-    Public Sub AppendOrExtract2_RestoresASavedDelete_ForAManyPageDocument_WhateverTheRange()
+    Public Sub PageDialogs_AreSetUpWhenShown_AppendOrExtract2RestoresASavedDelete_WhateverTheRange()
         Dim key = "HKEY_CURRENT_USER\Software\BriviRex\Win2PDF"
         Microsoft.Win32.Registry.SetValue(key, "DesktopOperation", CInt(AppendOrExtract2.PDFOperationTypes.PDFdelete))
         Try
+            ' Shown as the preview shows them; no window is activated here.
+            Dim shown As String() = Nothing
             Using dlg As New AppendOrExtract2 With {.NumPages = 5, .PagesFrom = 1, .PagesTo = 1}
-                dlg.Show()
-                ' Without a window manager no window is activated; the handler runs as activation runs it.
-                GetType(AppendOrExtract2).GetMethod("AppendOrExtract2_Activated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dlg, {dlg, EventArgs.Empty})
-                Assert.True(DirectCast(dlg.Controls.Find("rdoDelete", True)(0), RadioButton).Checked, "the saved Delete is chosen")
+                Drive(Sub() dlg.ShowDialog(), Function()
+                                                  shown = {DirectCast(dlg.Controls.Find("rdoDelete", True)(0), RadioButton).Checked.ToString()}
+                                                  dlg.BeginInvoke(New Action(AddressOf dlg.Close))
+                                                  Return True
+                                              End Function)
             End Using
+            Assert.Equal({"True"}, shown)
+            Using dlg As New ExtractDeletePages With {.Caption = "Delete Pages", .NumPages = 5, .PagesFrom = 2, .PagesTo = 4}
+                Drive(Sub() dlg.ShowDialog(), Function()
+                                                  shown = {dlg.Text, dlg.Controls.Find("txtExtractStart", True)(0).Text, dlg.Controls.Find("txtExtractEnd", True)(0).Text, dlg.Controls.Find("lblNumExtractPages", True)(0).Text}
+                                                  dlg.BeginInvoke(New Action(AddressOf dlg.Close))
+                                                  Return True
+                                              End Function)
+            End Using
+            Assert.Equal({"Delete Pages", "2", "4", "of 5 pages"}, shown)
         Finally
             Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\BriviRex\Win2PDF", True).DeleteValue("DesktopOperation", False)
         End Try

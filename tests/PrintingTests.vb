@@ -62,5 +62,14 @@ Public Class PrintingTests
         End Using
         Assert.Contains("first page text", Pages(Out("notes.pdf"))(0))
         Assert.Contains("second page text", Pages(Out("notes.pdf"))(1))
+
+        ' Every line of a text longer than a page prints, from the one-inch margin.
+        IO.File.WriteAllText(Out("lines.txt"), String.Concat(Enumerable.Range(1, 120).Select(Function(i) "line " & i.ToString("000") & vbLf)))
+        Assert.True(New txt2pdf().convert(Out("lines.txt"), Out("lines.pdf")))
+        Dim printed = String.Join(" ", Pages(Out("lines.pdf")))
+        Assert.All(Enumerable.Range(1, 120), Sub(i) Assert.Contains("line " & i.ToString("000"), printed))
+        Using doc = UglyToad.PdfPig.PdfDocument.Open(Out("lines.pdf"))
+            Assert.InRange(doc.GetPage(1).Letters(0).StartBaseLine.X, 70, 75)
+        End Using
     End Sub
 End Class

@@ -189,10 +189,11 @@ Public Class SettingsTests
                           Return Click(Find(Of Button)(form, "btnAutoRename"))
                       End Function,
                       Function()
+                          ' The preview lists the folder's files as soon as the dialog is shown.
                           Dim rename = OpenForm("AutoRename")
-                          If rename Is Nothing Then Return False
+                          If rename Is Nothing OrElse Find(Of ListView)(rename, "RenamePreview").Items.Count < 2 Then Return False
+                          ' The search field is then put into the names (ticked afresh).
                           Dim include = Find(Of CheckBox)(rename, "chkIncludeSearchField1")
-                          ' Ticked afresh, so the preview is built now that the folder is set.
                           include.BeginInvoke(New Action(Sub()
                                                              include.Checked = False
                                                              include.Checked = True
