@@ -324,7 +324,7 @@ Partial Public Class DesktopModule
                     ' Fallback when no target is known or TiffToPdf fails: the image viewer prints
                     ' to the PDF printer.
                     MyShell(String.Format("rundll32.exe shimgvw.dll ImageView_PrintTo /pt {0}{1}{0} {0}{2}{0}", """", filename, GetPDFPrinterName))
-                    If File.Exists(filename) Then
+                    If File.Exists(pdffile) Then
                         ' Rotated output goes to a sibling name such as out.pdf90 and then
                         ' replaces the original. The delete comes first because File.Move does not
                         ' overwrite an existing file.
@@ -488,8 +488,8 @@ Partial Public Class DesktopModule
 
     End Function
     ''' <summary>
-    ''' Prints filename through its shell print or printto verb, without waiting for the started
-    ''' program.
+    ''' Prints filename through its shell print or printto verb. Only a print verb, which prints to
+    ''' the default printer, is waited for, so that the previous default is put back afterwards.
     ''' </summary>
     Private Shared Function PrintFileNameWithShell(filename As String, Optional bQuiet As Boolean = False) As Boolean
         Dim result As Boolean = True
@@ -527,7 +527,7 @@ Partial Public Class DesktopModule
                 pi.StartInfo = startInfo
 
                 Try
-                    pi.Start()
+                    If pi.Start() AndAlso defaultName IsNot Nothing Then pi.WaitForExit()
                 Catch x As System.ComponentModel.Win32Exception
                     result = False
                     WriteExceptionToEventLog("process start Win32 Exception", x)
@@ -535,8 +535,8 @@ Partial Public Class DesktopModule
                     result = False
                     WriteExceptionToEventLog(String.Format("process start exception for {0} {1}", filename, startInfo.Verb), x)
                 Finally
-                    ' Restored in Finally, so a failed Start still puts back the previous default
-                    ' printer.
+                    ' Restored in Finally, once the started program has ended, so a failed Start
+                    ' still puts back the previous default printer.
                     If defaultName IsNot Nothing Then SetDefaultPrinter(defaultName)
                 End Try
             Catch x As Exception

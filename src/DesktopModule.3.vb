@@ -463,8 +463,11 @@ Partial Public Class DesktopModule
                 End If
             End If
 
+            ' In the link modes the caller's file is filewatermark, and writing over it is the same
+            ' case as writing over file1.
             Dim destSameAsFirst As Boolean = False
-            If file1 = fileDest Then
+            Dim sourceDest As String = fileDest
+            If file1 = fileDest OrElse filewatermark = fileDest Then
                 destSameAsFirst = True
                 fileDest = fileDest & PDFTEMP_EXTENSION
             End If
@@ -593,22 +596,27 @@ Partial Public Class DesktopModule
                         myPdf.Info.Creator = WIN2PDF_DESKTOP_VERSION
                         myPdf.SyncMetadata(False)
                         myPdf.Save(fileDest, saveoptionsProtection)
+                        ' The output is opened with the owner password it was saved with, and saved
+                        ' again beside itself, then moved over it.
                         If background Then
-                            Using myPdf2 As New BitMiracle.Docotic.Pdf.PdfDocument(fileDest)
+                            Using myPdf2 As New BitMiracle.Docotic.Pdf.PdfDocument(fileDest, New PdfStandardDecryptionHandler(passwordOwner))
                                 myPdf2.Info.Author = myWatermarkPdf.Info.Author
                                 myPdf2.Info.Subject = myWatermarkPdf.Info.Subject
                                 myPdf2.Info.Title = myWatermarkPdf.Info.Title
                                 myPdf2.Info.Author = myWatermarkPdf.Info.Author
                                 myPdf2.Info.Keywords = myWatermarkPdf.Info.Keywords
+                                myPdf2.Save(fileDest & PDFTEMP_EXTENSION, saveoptionsProtection)
                             End Using
+                            File.Delete(fileDest)
+                            File.Move(fileDest & PDFTEMP_EXTENSION, fileDest)
                         End If
                     End Using
                 End If
             End Using
             If destSameAsFirst AndAlso File.Exists(fileDest) Then
-                File.Delete(file1)
-                File.Move(fileDest, file1)
-                fileDest = file1
+                File.Delete(sourceDest)
+                File.Move(fileDest, sourceDest)
+                fileDest = sourceDest
             End If
         Catch ex As Exception
             DisplayException(ex)

@@ -253,10 +253,10 @@ Partial Public Class DesktopModule
                     'Docotic.Pdf encryption will be used.
                     'encrypt output file here to save the encryption of all content in one step.
                     If EncInfo IsNot Nothing AndAlso TypeOf EncInfo Is PdfStandardEncryptionInfo AndAlso masterpass.Length > 0 Then
-                        'set new master password and build user's password based on supplied existing permissions
+                        'set new master password and build user's password based on the original's user permissions
                         Dim encryption = New PdfStandardEncryptionHandler(masterpass, "")
                         encryption.Algorithm = PdfEncryptionAlgorithm.Aes256Bit
-                        encryption.UserPermissions.Flags = doc.GrantedPermissions.Flags
+                        encryption.UserPermissions.Flags = DirectCast(EncInfo, PdfStandardEncryptionInfo).UserPermissions.Flags
 
                         'Try to save the file encrypted if it is encrypted
                         ' assign handler for encryption to save options

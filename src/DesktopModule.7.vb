@@ -704,6 +704,8 @@ Partial Public Class DesktopModule
                                             DisplayError("Error compressing PDF", False)
                                         End If
                                     End If
+                                Else
+                                    e = ERROR_ACCESS_DENIED
                                 End If
                                 DeleteWebTemp(fr)
                             Else

@@ -29,9 +29,10 @@ Partial Public Class DesktopModule
         If Not File.Exists(urlString) AndAlso Not urlString.StartsWith("http") Then urlString = "http://" & urlString
 
         Try
-            ' A string that is still not a valid address throws here and is handled by the general
-            ' Catch, which returns False.
-            Dim targetUri = New Uri(urlString)
+            ' A local file is given by its full path, so a relative one works too. A string that is
+            ' still not a valid address throws here and is handled by the general Catch, which
+            ' returns False.
+            Dim targetUri = New Uri(If(File.Exists(urlString), Path.GetFullPath(urlString), urlString))
 
             Using converter = Await HtmlConverter.CreateAsync(options)
 

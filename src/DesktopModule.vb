@@ -268,7 +268,7 @@ Partial Public Class DesktopModule
             ' Removes any copy in the 32-bit machine view so a stale value there cannot
             ' surface through the last fallback in MyGetSetting1.
             If Environment.Is64BitOperatingSystem Then
-                keyregistry = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32).CreateSubKey(strKeyPath, RegistryKeyPermissionCheck.ReadSubTree)
+                keyregistry = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32).CreateSubKey(strKeyPath, RegistryKeyPermissionCheck.ReadWriteSubTree)
                 If Not keyregistry Is Nothing Then
                     If keyregistry.GetValue(ValueName, Nothing) IsNot Nothing Then keyregistry.DeleteValue(ValueName)
                     keyregistry.Close()
@@ -305,7 +305,7 @@ Partial Public Class DesktopModule
             If Environment.Is64BitOperatingSystem Then
                 ' CreateSubKey here may create an empty 32-bit key even though nothing is
                 ' deleted.
-                keyregistry = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32).CreateSubKey(strKeyPath, RegistryKeyPermissionCheck.ReadSubTree)
+                keyregistry = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32).CreateSubKey(strKeyPath, RegistryKeyPermissionCheck.ReadWriteSubTree)
                 If Not keyregistry Is Nothing Then
                     If keyregistry.GetValue(ValueName, Nothing) IsNot Nothing Then keyregistry.DeleteValue(ValueName)
                     keyregistry.Close()

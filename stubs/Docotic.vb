@@ -150,9 +150,12 @@ Namespace BitMiracle.Docotic.Pdf
     ''' <summary>Encryption by passwords (the /Standard security handler).</summary>
     Public NotInheritable Class PdfStandardEncryptionInfo
         Inherits PdfEncryptionInfo
-        Friend Sub New(algorithm As PdfEncryptionAlgorithm)
+        Friend Sub New(algorithm As PdfEncryptionAlgorithm, userPermissions As PdfPermissions)
             MyBase.New(algorithm)
+            Me.UserPermissions = userPermissions
         End Sub
+        ''' <summary>What the user password grants (the /P entry), whichever password opens the file.</summary>
+        Public ReadOnly Property UserPermissions As PdfPermissions
     End Class
 
     Public NotInheritable Class PdfTextExtractionOptions
@@ -229,10 +232,7 @@ Namespace BitMiracle.Docotic.Pdf
                     If imported.Info.Elements.ContainsKey(key) Then _doc.Info.Elements(key) = imported.Info.Elements(key).Clone()
                 Next
                 _changed = True
-                Dim flags = CInt(DictionaryNumber(encrypt, "P", -1) And PdfPermissionFlags.All)
-                ' Revision 2 has no assembly bit: modifying covers it.
-                If DictionaryNumber(encrypt, "R", 2) = 2 AndAlso (flags And 8) <> 0 Then flags = flags Or 1024
-                _permissions = New PdfPermissions(flags, False)
+                _permissions = UserPermissions(encrypt)
             Catch ex As Exception When Not TypeOf ex Is IncorrectPasswordException
                 Throw New UnexpectedStructureException("Unexpected PDF structure: " & ex.Message, ex)
             End Try
@@ -306,6 +306,14 @@ Namespace BitMiracle.Docotic.Pdf
             Next
         End Sub
 
+        ''' <summary>What an /Encrypt dictionary's /P entry grants.</summary>
+        Private Shared Function UserPermissions(encrypt As String) As PdfPermissions
+            Dim flags = CInt(DictionaryNumber(encrypt, "P", -1) And PdfPermissionFlags.All)
+            ' Revision 2 has no assembly bit: modifying covers it.
+            If DictionaryNumber(encrypt, "R", 2) = 2 AndAlso (flags And 8) <> 0 Then flags = flags Or 1024
+            Return New PdfPermissions(flags, False)
+        End Function
+
         Private Shared Function DictionaryNumber(dictionary As String, key As String, fallback As Long) As Long
             Dim m = Regex.Match(dictionary, "/" & key & "\s*(-?\d+)")
             Return If(m.Success, CLng(m.Groups(1).Value), fallback)
@@ -330,7 +338,7 @@ Namespace BitMiracle.Docotic.Pdf
                 Case Else
                     algorithm = PdfEncryptionAlgorithm.Rc4_40
             End Select
-            If Regex.IsMatch(dictionary, "/Filter\s*/Standard\b") Then Return New PdfStandardEncryptionInfo(algorithm)
+            If Regex.IsMatch(dictionary, "/Filter\s*/Standard\b") Then Return New PdfStandardEncryptionInfo(algorithm, UserPermissions(dictionary))
             Return New PdfEncryptionInfo(algorithm)
         End Function
 

@@ -19,7 +19,7 @@ Public Class ConversionTests
     End Sub
 
     <Fact>
-    Public Sub Html_WithAHeader_OnThePaperAsked_AndAnUnreachableAddress()
+    Public Sub Html_WithAHeader_OnThePaperAsked_ARelativePath_AndAnUnreachableAddress()
         Dim html = Out("page.html")
         File.WriteAllText(html, "<html><body><p>Quarterly figures</p></body></html>")
         File.WriteAllText(Out("header.html"), "<span style='font-size:10px'>Report header</span>")
@@ -32,6 +32,14 @@ Public Class ConversionTests
         End Using
         Assert.False(DesktopModule.PrintHTMLPage("http://no-such-host.invalid/", Out("none.pdf"), False))
         Assert.False(File.Exists(Out("none.pdf")))
+
+        Dim cwd = Environment.CurrentDirectory
+        Environment.CurrentDirectory = dir
+        Try
+            Assert.True(DesktopModule.PrintHTMLPage("page.html", Out("relative.pdf"), False))
+        Finally
+            Environment.CurrentDirectory = cwd
+        End Try
     End Sub
 
     <Fact>

@@ -108,17 +108,25 @@ Public Class SecurityAndCompressionTests
     End Sub
 
     <Fact>
-    Public Sub Watermark_NineArguments_EncryptsWithTheOwnerPassword()
+    Public Sub Watermark_NineArguments_EncryptsWithTheOwnerPassword_ALinkModeInPlaceKeepsTheCallersFileAndInfo()
         Dim a = MakePdf("a.pdf", "page one")
         Assert.Equal(0, Run("WaTeRmArK", a, MakePdf("mark.pdf", "DRAFT"), Out("w.pdf"), "watermark", "0", "0", "", "owner"))
         Assert.NotNull(PdfDocument.GetEncryptionInfo(Out("w.pdf")))
         Using doc As New PdfDocument(Out("w.pdf"), New PdfStandardDecryptionHandler("owner"))
             Assert.True(doc.GrantedPermissions.IsOwner)
         End Using
+
+        Dim letter = MakePdf("letter.pdf", "letter text")
+        Assert.Equal(0, Run("DoCiNfO", letter, letter, "Jane Author"))
+        Assert.Equal(0, Run("WaTeRmArK", letter, MakePdf("head.pdf", "LETTERHEAD"), letter, "backgroundlink", "0", "0", "", "owner"))
+        Assert.Equal({"LETTERHEADletter text"}, Pages(letter))
+        Using doc As New PdfDocument(letter, New PdfStandardDecryptionHandler("owner"))
+            Assert.Equal("Jane Author", doc.Info.Author)
+        End Using
     End Sub
 
     <Fact>
-    Public Sub Sign_WritesAValidDetachedSignature_WithAStampWhenPlaced()
+    Public Sub Sign_WritesAValidDetachedSignature_WithAStampWhenPlaced_KeepingAnEncryptedFilesRestrictions()
         Dim a = MakePdf("a.pdf", "contract")
         Assert.Equal(5, Run("SIGN", a, Out("s.pdf"), Signer, "secret"))
         Assert.Equal(0, Sign(a, Out("s.pdf"), Signer, "secret", "", "Approval", "Office", "jane@example.org"))
@@ -133,6 +141,13 @@ Public Class SecurityAndCompressionTests
             Dim widget = doc.GetPage(1).GetAnnotations().Single()
             Assert.Equal(200, widget.Rectangle.Width, 1)
             Assert.Equal(50, widget.Rectangle.Height, 1)
+        End Using
+
+        Assert.Equal(0, Run("EnCrYpT", a, Out("noprint.pdf"), "fffffff8", "128aes", "owner", ""))
+        Assert.Equal(0, Sign(Out("noprint.pdf"), Out("locked.pdf"), Signer, "secret", "owner"))
+        Using doc As New PdfDocument(Out("locked.pdf"))
+            Assert.False(doc.GrantedPermissions.PrintDocument)
+            Assert.True(doc.GrantedPermissions.CopyContents)
         End Using
     End Sub
 
