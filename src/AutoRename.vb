@@ -202,7 +202,7 @@ Public Class AutoRename
                 If IsNothing(_content_cache) Then
                     i = 0
                 Else
-                    i = _content_cache.Length + 1
+                    i = _content_cache.Length
                 End If
                 ReDim Preserve _content_cache(i)
                 _content_cache(i).filename = filename
@@ -358,7 +358,14 @@ Public Class AutoRename
 
                         orname = Path.GetFileName(file)
                         item = New ListViewItem(orname)
-                        newname = renamed(Path.GetDirectoryName(file), Path.GetFileNameWithoutExtension(orname))
+                        ' A PDF that cannot be opened (damaged, or needing a password) cannot be
+                        ' named from its contents, so it is left out of the list.
+                        Try
+                            newname = renamed(Path.GetDirectoryName(file), Path.GetFileNameWithoutExtension(orname))
+                        Catch ex As Exception
+                            WriteToEventLog(String.Format("win2pdf desktop file exception, {0}, {1}", ex.Message, ex.ToString), EventLogEntryType.Error, "Win2PDF Desktop", "Application")
+                            Continue For
+                        End Try
                         reqname = newname
                         item.SubItems.Add(newname)
                         ' Files beyond the saved states start checked.
@@ -432,6 +439,11 @@ Public Class AutoRename
         End If
         ' Setting Checked raises CheckedChanged, which rebuilds _options and calls
         ' Refresh_Preview. The folder is still empty at this point, so those passes scan nothing.
+        If _options And 1 Then
+            chkIncludeTitle.Checked = True
+        Else
+            chkIncludeTitle.Checked = False
+        End If
         If _options And 64 Then
             chkIncludeContent.Checked = True
         Else
@@ -498,7 +510,12 @@ Public Class AutoRename
             Me.Height = Cancel_Button.Location.Y + Cancel_Button.Height + 20
         End If
         RefreshSearchPreview()
-        Refresh_Preview()
+        ' A pass already running (its DoEvents lets this event in) is restarted, not entered again.
+        If _preview_active Then
+            _preview_restart = True
+        Else
+            Refresh_Preview()
+        End If
     End Sub
     'end Autorename_Activated
     'Handles dialog resize after command buttons have been moved.
@@ -528,8 +545,9 @@ Public Class AutoRename
             ReDim fileinfo(RenamePreview.Items.Count)
             inx = 0
             For Each item As ListViewItem In RenamePreview.Items
-                ' Only checked rows with a non-empty new name are moved.
-                If item.Checked AndAlso (item.SubItems(1).Text.Length > 0) Then
+                ' Only checked rows with a non-empty new name are moved. A row that keeps its name is
+                ' left alone, so the file itself does not count as a clash.
+                If item.Checked AndAlso (item.SubItems(1).Text.Length > 0) AndAlso item.SubItems(1).Text <> item.SubItems(0).Text Then
                     newfile = CStr(lblAutoNameFolder.Text) + "\" + item.SubItems(1).Text
                     Dim filename As String = newfile
                     Dim i As Integer = 1
@@ -591,6 +609,8 @@ Public Class AutoRename
         dlgFolder.RootFolder = Environment.SpecialFolder.MyComputer
         If dlgFolder.ShowDialog() = Windows.Forms.DialogResult.OK Then
             lblAutoNameFolder.Text = dlgFolder.SelectedPath
+            ' The cache is keyed by base name only, so another folder's files must be read afresh.
+            _content_cache = Nothing
             Refresh_Preview()
         End If
     End Sub

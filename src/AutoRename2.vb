@@ -239,7 +239,7 @@ Public Class AutoRename2
     ''' <summary>
     ''' Builds the new name for one file. Document values are published as process environment
     ''' variables named like the template's %...% tokens, then the template is expanded. Errors come
-    ''' back as the name itself: INVALID_PDF_NAME, INCORRECT_PASSWORD, or the exception message.
+    ''' back as the name itself: INCORRECT_PASSWORD, else INVALID_PDF_NAME (the message is logged).
     ''' </summary>
     Private Function renamed(ByVal filepath As String, ByVal filename As String) As String
         Dim renamed_filename As String
@@ -280,7 +280,7 @@ Public Class AutoRename2
                     If IsNothing(_content_cache) Then
                         cache_index = 0
                     Else
-                        cache_index = _content_cache.Length + 1
+                        cache_index = _content_cache.Length
                     End If
 
                     ReDim Preserve _content_cache(cache_index)
@@ -380,7 +380,7 @@ Public Class AutoRename2
         Catch ex As BitMiracle.Docotic.Pdf.IncorrectPasswordException
             renamed_filename = INCORRECT_PASSWORD
         Catch ex As Exception
-            renamed_filename = ex.Message
+            renamed_filename = INVALID_PDF_NAME
 
             WriteToEventLog("win2pdf desktop file exception, " + ex.Message + ", " + ex.ToString, EventLogEntryType.Error, "Win2PDF Desktop", "Application")
         End Try
@@ -509,7 +509,7 @@ Public Class AutoRename2
                         ' "Report.pdf" becomes "Report(2).pdf", not "Report(1)(2).pdf". The
                         ' comparison is case-insensitive under Option Compare Text, as Windows
                         ' file names are.
-                        If renamed_filename <> INVALID_PDF_NAME Then
+                        If renamed_filename <> INVALID_PDF_NAME AndAlso renamed_filename <> INCORRECT_PASSWORD Then
                             Do While PreviewContainsSubItem(renamed_filename)
                                 Dim lvsii As System.Windows.Forms.ListViewItem.ListViewSubItem = lvi.SubItems.Item(1)
 
@@ -700,7 +700,8 @@ Public Class AutoRename2
 
     ''' <summary>
     ''' Grows the form so the Cancel button is fully inside it. The preview is rebuilt each time the
-    ''' form is shown or activated, e.g. after the text prompt closes.
+    ''' form is shown or activated, e.g. after the text prompt closes; a pass already running is
+    ''' restarted instead of entered again.
     ''' </summary>
     Private Sub AutoRename_Activated(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Activated, MyBase.Shown
         If Not _closing Then
@@ -712,7 +713,7 @@ Public Class AutoRename2
                 Me.Height = Me.Cancel_Button.Location.Y + Me.Cancel_Button.Height + 20
             End If
 
-            Refresh_Preview()
+            Refresh_Preview_Active()
         End If
     End Sub
 
@@ -789,8 +790,10 @@ Public Class AutoRename2
                 Dim file_counter = 0
 
                 For Each item As System.Windows.Forms.ListViewItem In Me.RenamePreview.Items
-                    If item.Checked AndAlso item.SubItems(1).Text.Length > 0 Then
-                        If item.SubItems(1).Text <> INVALID_PDF_NAME Then
+                    ' A row that keeps its name is left alone, so the file itself does not count as
+                    ' a clash.
+                    If item.Checked AndAlso item.SubItems(1).Text.Length > 0 AndAlso item.SubItems(1).Text <> item.SubItems(0).Text Then
+                        If item.SubItems(1).Text <> INVALID_PDF_NAME AndAlso item.SubItems(1).Text <> INCORRECT_PASSWORD Then
                             Dim new_filename = Me.lblAutoNameFolder.Text + "\" + item.SubItems(1).Text
                             Dim new_filename_nocount = new_filename
 

@@ -11,10 +11,10 @@ Public Class ExtractDeletePages
     End Sub
 
     ''' <summary>
-    ''' This runs when the dialog is shown and on every activation, so the text boxes are reset from
-    ''' PagesFrom and PagesTo whenever the dialog regains focus.
+    ''' This runs once, when the dialog is shown, so a range the user typed is kept when the dialog
+    ''' regains focus, e.g. after the message about a bad range closes.
     ''' </summary>
-    Private Sub ExtractDeletePages_Activated(sender As Object, e As EventArgs) Handles MyBase.Activated, MyBase.Shown
+    Private Sub ExtractDeletePages_Activated(sender As Object, e As EventArgs) Handles MyBase.Shown
         ' PagesTo = 0 marks that the paid edition is required: the range inputs are hidden and
         ' Continue stays disabled, so the dialog can only be cancelled.
         If PagesTo = 0 Then

@@ -157,6 +157,26 @@ Public Class PreviewTests
                                               End Function)
             End Using
             Assert.Equal({"Delete Pages", "2", "4", "of 5 pages"}, shown)
+
+            ' A bad range is refused with a message; the dialog, activated again when it closes (as
+            ' Windows does; Xvfb without a window manager activates nothing), keeps what was typed.
+            Using dlg As New AppendOrExtract2 With {.NumPages = 5, .PagesFrom = 1, .PagesTo = 5}
+                Drive(Sub() dlg.ShowDialog(),
+                      Function()
+                          Find(Of TextBox)(dlg, "txtExtractStart").Text = "4"
+                          Find(Of TextBox)(dlg, "txtExtractEnd").Text = "2"
+                          Return ProgramTest.Click(Find(Of Button)(dlg, "OK_Button"))
+                      End Function,
+                      Function() Answer("Win2PDF Desktop", "OK"),
+                      Function()
+                          If OpenForm("Win2PDF Desktop") IsNot Nothing Then Return False
+                          GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dlg, {EventArgs.Empty})
+                          shown = {Find(Of TextBox)(dlg, "txtExtractStart").Text, Find(Of TextBox)(dlg, "txtExtractEnd").Text}
+                          dlg.BeginInvoke(New Action(AddressOf dlg.Close))
+                          Return True
+                      End Function)
+            End Using
+            Assert.Equal({"4", "2"}, shown)
         Finally
             Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\BriviRex\Win2PDF", True).DeleteValue("DesktopOperation", False)
         End Try

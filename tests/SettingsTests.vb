@@ -175,11 +175,14 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub AutoRename_PreviewsTheNewNames_AndOkIsRefusedWithoutALicence()
+    Public Sub AutoRename_PreviewsTheNewNames_WithTheSavedElements_PassingOverADamagedPdf_AndOkIsRefusedWithoutALicence()
         Dim a = MakePdf("a.pdf", "Invoice 111")
         Dim b = MakePdf("b.pdf", "Invoice 222")
+        File.WriteAllText(Out("c.pdf"), "not a PDF")
         Dim preview As String() = Nothing
         Try
+            ' Saved with the original name checked.
+            AutoNameConfig.MySetValue("Win2PDF", "PDFAutoRenameOptions", 1, RegistryValueKind.DWord)
             Using form As New AutoNameConfig()
                 Drive(Sub() form.ShowDialog(),
                       Function()
@@ -214,9 +217,9 @@ Public Class SettingsTests
             RemoveRenameSettings()
             CleanUp()
         End Try
-        Assert.Equal({"a.pdf>111.pdf", "b.pdf>222.pdf"}, preview)
+        Assert.Equal({"a.pdf>a-111.pdf", "b.pdf>b-222.pdf"}, preview)
         Assert.True(File.Exists(a) AndAlso File.Exists(b), "the files keep their names")
-        Assert.False(File.Exists(Out("111.pdf")))
+        Assert.False(File.Exists(Out("a-111.pdf")))
     End Sub
 
     <Fact>
