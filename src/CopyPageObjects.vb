@@ -124,49 +124,48 @@ Public NotInheritable Class CopyPageObjects
             tt = page - 1
             ps = 1
         End If
-        Dim file As StreamWriter
         ' The file is opened for appending, so every call writes another header line after any
-        ' existing content.
-        file = My.Computer.FileSystem.OpenTextFileWriter(DestFile, True)
-        file.WriteLine("PageNum,X,Y,Text")
-        ' Copies ps pages starting at fr, so count runs over source indexes, and count + 1 is the
-        ' 1-based page number written.
-        Using resultDoc As PdfDocument = pdf.CopyPages(fr, ps)
-            For count As Integer = fr To tt
-                ' We want to draw everything on page #1.
-                Dim sourcePage As PdfPage = resultDoc.Pages(0)
+        ' existing content. It is closed however the export ends.
+        Using file As StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(DestFile, True)
+            file.WriteLine("PageNum,X,Y,Text")
+            ' Copies ps pages starting at fr, so count runs over source indexes, and count + 1 is the
+            ' 1-based page number written.
+            Using resultDoc As PdfDocument = pdf.CopyPages(fr, ps)
+                For count As Integer = fr To tt
+                    ' We want to draw everything on page #1.
+                    Dim sourcePage As PdfPage = resultDoc.Pages(0)
 
-                Dim resultPage As PdfPage = resultDoc.AddPage()
-                resultPage.Rotation = sourcePage.Rotation
-                resultPage.MediaBox = sourcePage.MediaBox
+                    Dim resultPage As PdfPage = resultDoc.AddPage()
+                    resultPage.Rotation = sourcePage.Rotation
+                    resultPage.MediaBox = sourcePage.MediaBox
 
-                If sourcePage.CropBox <> sourcePage.MediaBox Then
-                    resultPage.CropBox = sourcePage.CropBox
-                End If
-
-                Dim resultCanvas As PdfCanvas = resultPage.Canvas
-                Dim oem As New PdfObjectExtractionOptions()
-                oem.FlattenMarkedContent = True
-                oem.FlattenXObjects = True
-                For Each obj As PdfPageObject In sourcePage.GetObjects(oem)
-                    resultCanvas.SaveState()
-
-                    'Set clipping region, if it exists
-                    setClipRegion(resultCanvas, obj.ClipRegion)
-
-                    If obj.Type = PdfPageObjectType.Text Then
-                        Dim td As PdfTextData = DirectCast(obj, PdfTextData)
-                        exportText(resultCanvas, td, resultDoc, file, count + 1)
-
+                    If sourcePage.CropBox <> sourcePage.MediaBox Then
+                        resultPage.CropBox = sourcePage.CropBox
                     End If
 
-                    resultCanvas.RestoreState()
-                Next
+                    Dim resultCanvas As PdfCanvas = resultPage.Canvas
+                    Dim oem As New PdfObjectExtractionOptions()
+                    oem.FlattenMarkedContent = True
+                    oem.FlattenXObjects = True
+                    For Each obj As PdfPageObject In sourcePage.GetObjects(oem)
+                        resultCanvas.SaveState()
 
-                resultDoc.RemovePage(0)
-            Next
+                        'Set clipping region, if it exists
+                        setClipRegion(resultCanvas, obj.ClipRegion)
+
+                        If obj.Type = PdfPageObjectType.Text Then
+                            Dim td As PdfTextData = DirectCast(obj, PdfTextData)
+                            exportText(resultCanvas, td, resultDoc, file, count + 1)
+
+                        End If
+
+                        resultCanvas.RestoreState()
+                    Next
+
+                    resultDoc.RemovePage(0)
+                Next
+            End Using
         End Using
-        file.Close()
     End Sub ' ExportTextObjects
     ''' <summary>
     ''' Each invalid file-name character becomes "-". For example, "a:b" becomes "a-b", and "a::b"
@@ -442,9 +441,12 @@ Public NotInheritable Class CopyPageObjects
 
     End Sub
     Private Shared Sub exportText(ByVal target As PdfCanvas, ByVal td As PdfTextData, ByVal pdf As PdfDocument, ByVal file As StreamWriter, ByVal pageindex As Integer)
-        ' Pieces of zero or one character are not written.
-        If td.GetText().Length > 1 Then
-            file.WriteLine(pageindex.ToString + "," + td.Position.X.ToString + "," + td.Position.Y.ToString + "," + td.GetText())
+        ' Pieces of zero or one character are not written. Coordinates use a point whatever the
+        ' culture, and text holding a comma, a quote or a line break is quoted as CSV quotes it.
+        Dim text = td.GetText()
+        If text.Length > 1 Then
+            If text.IndexOfAny({","c, """"c, ControlChars.Cr, ControlChars.Lf}) >= 0 Then text = """" + text.Replace("""", """""") + """"
+            file.WriteLine(pageindex.ToString + "," + td.Position.X.ToString(CultureInfo.InvariantCulture) + "," + td.Position.Y.ToString(CultureInfo.InvariantCulture) + "," + text)
         End If
 
     End Sub

@@ -224,8 +224,9 @@ Public Class MailHelper
                             ' CRLF pairs are replaced before the lone LF and CR passes, so each
                             ' pair becomes one <br> and not two. Example: "a" & vbCrLf & "b" &
                             ' vbLf & "c" becomes "a<br>b<br>c".
-                            Dim stringNoteHTML = txtMailNote.Text.Replace(vbCrLf, "<br>")
-                            Dim stringSignatureHTML = strSignature.Replace(vbCrLf, "<br>")
+                            ' The plain text is HTML-encoded first, so & and < read as text.
+                            Dim stringNoteHTML = System.Net.WebUtility.HtmlEncode(txtMailNote.Text).Replace(vbCrLf, "<br>")
+                            Dim stringSignatureHTML = System.Net.WebUtility.HtmlEncode(strSignature).Replace(vbCrLf, "<br>")
                             Dim newBodyHTML = stringNoteHTML.Replace(vbLf, "<br>").Replace(vbCr, "<br>")
                             stringSignatureHTML = stringSignatureHTML.Replace(vbLf, "<br>")
                             stringSignatureHTML = stringSignatureHTML.Replace(vbCr, "<br>")

@@ -172,9 +172,9 @@ Public Class PDF2Image
     Public Shared Function ImagePDF(sourcepdf As String, destpdf As String, format As String, bPDFA As Boolean) As Boolean
         Dim result As Boolean = False
 
+        ' make temp file name
+        Dim tmptif As String = MyGetTempFileName() & ".tif"
         Try
-            ' make temp file name
-            Dim tmptif As String = MyGetTempFileName() & ".tif"
 
 
             Dim tiffformat As PDF2Image.ImageFormat
@@ -218,10 +218,12 @@ Public Class PDF2Image
                 If Not tooRestricted AndAlso Win2PDFDesktop.TiffToPdf.convert(tmptif, destpdf, bPDFA, width_pts, height_pts) Then
                     result = True
                 End If
-                File.Delete(tmptif)
             End If
         Catch ex As Exception
             DisplayException(ex)
+        Finally
+            ' Also when reading the source or converting throws.
+            If File.Exists(tmptif) Then File.Delete(tmptif)
         End Try
         Return result
     End Function

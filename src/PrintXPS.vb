@@ -33,17 +33,21 @@ Class printxps
         Dim docName As String = Path.GetFileName(xpsFilePath)
 
         ' Only Nothing selects the default queue. An empty string is passed on as a queue name.
+        Dim server As New LocalPrintServer()
         If printerName Is Nothing Then
             '' Get the default user print queue on the local machine.
             pq = LocalPrintServer.GetDefaultPrintQueue()
         Else
-            pq = New PrintQueue(New LocalPrintServer(), printerName)
+            pq = New PrintQueue(server, printerName)
         End If
 
         Try
             pq.AddJob(docName, xpsFilePath, fastCopy)
         Catch ex As PrintJobException
             bRet = False
+        Finally
+            pq.Dispose()
+            server.Dispose()
         End Try
         Return bRet
     End Function
@@ -62,7 +66,10 @@ Class printxps
         Return bRet
     End Function
 
-    Public Shared Sub PrintXPSToDefaultPrinter(FilePath As String)
+    ''' <summary>
+    ''' False when the file could not be opened or printed; the reason is written to the console.
+    ''' </summary>
+    Public Shared Function PrintXPSToDefaultPrinter(FilePath As String) As Boolean
         Try
             'Creating a PrintDialog object
             Dim printDialog As New PrintDialog()
@@ -73,18 +80,20 @@ Class printxps
             'Creating a FileInfo object based on selected file 
             Dim fileInfo As New FileInfo(FilePath)
 
-            'Creating a XPS page from selected file
-            Dim xpsDoc = New XpsDocument(FilePath, FileAccess.ReadWrite)
-            Dim fixedDocSeq As FixedDocumentSequence
-            fixedDocSeq = xpsDoc.GetFixedDocumentSequence()
+            'Creating a XPS page from selected file; the package is closed once printed
+            Using xpsDoc = New XpsDocument(FilePath, FileAccess.ReadWrite)
+                Dim fixedDocSeq As FixedDocumentSequence
+                fixedDocSeq = xpsDoc.GetFixedDocumentSequence()
 
 
-            printDialog.PrintDocument(fixedDocSeq.DocumentPaginator, fileInfo.Name)
-
+                printDialog.PrintDocument(fixedDocSeq.DocumentPaginator, fileInfo.Name)
+            End Using
+            Return True
         Catch ex As IOException
             Console.WriteLine("The file is being used by some other process.")
         Catch ex As Exception 'general exception
             Console.WriteLine("Exception occured : {0}", ex.Message)
         End Try
-    End Sub
+        Return False
+    End Function
 End Class

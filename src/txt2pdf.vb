@@ -203,5 +203,7 @@ Public Class txt2pdf
         End If
         stringToPrint = stringToPrint.Substring(intReturn)
         e.HasMorePages = stringToPrint.Length > 0
+        printFont.Dispose()
+        sf.Dispose()
     End Sub
 End Class

@@ -45,6 +45,16 @@ Public Class TextAndBookmarkTests
         ' One row for each text-drawing operation (here one for each line).
         Assert.Equal({"Text", "Terms", "Total: 12.00 EUR"}, rows.Select(Function(r) r.Split(","c).Last()))
         Assert.True(rows.Skip(1).All(Function(r) r.StartsWith("2,")))
+
+        ' Under a culture with a decimal comma, and with a comma in the text, a row keeps its four columns.
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.True(CBool(DesktopModule.DocoticExtractText(MakePdf("comma.pdf", "Total, 12.00 EUR"), Out("comma.csv"), 2)))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        Assert.Matches("^1,\d+(\.\d+)?,\d+(\.\d+)?,""Total, 12\.00 EUR""$", File.ReadAllLines(Out("comma.csv"))(1))
     End Sub
 
     <Fact>
