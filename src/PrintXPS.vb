@@ -33,12 +33,11 @@ Class printxps
         Dim docName As String = Path.GetFileName(xpsFilePath)
 
         ' Only Nothing selects the default queue. An empty string is passed on as a queue name.
-        Dim server As New LocalPrintServer()
         If printerName Is Nothing Then
             '' Get the default user print queue on the local machine.
             pq = LocalPrintServer.GetDefaultPrintQueue()
         Else
-            pq = New PrintQueue(server, printerName)
+            pq = New PrintQueue(New LocalPrintServer(), printerName)
         End If
 
         Try
@@ -46,8 +45,9 @@ Class printxps
         Catch ex As PrintJobException
             bRet = False
         Finally
+            ' The server either branch made the queue on is released with it.
+            pq.HostingPrintServer.Dispose()
             pq.Dispose()
-            server.Dispose()
         End Try
         Return bRet
     End Function
