@@ -162,7 +162,7 @@ Partial Public Class DesktopModule
             Dim DdeHandle As RegistryKey = Registry.ClassesRoot.OpenSubKey(SubKeyName & "\shell\Printto\ddeexec")
             ' Verbs that have a ddeexec key are skipped; only plain command lines are run here.
             If IsNothing(DdeHandle) Then
-                value = KeyHandle.GetValue("")
+                value = KeyHandle.GetValue("", "")
                 If value.Length > 1 Then
                     ' %1 becomes the file and %2 the PDF printer name; %3 and %4 are emptied.
                     Dim printto = value.Replace("%1", filename) _
@@ -196,7 +196,7 @@ Partial Public Class DesktopModule
             If Not IsNothing(KeyHandle) Then
                 Dim DdeHandle As RegistryKey = Registry.ClassesRoot.OpenSubKey(SubKeyName & "\shell\Print\ddeexec")
                 If IsNothing(DdeHandle) Then
-                    value = KeyHandle.GetValue("")
+                    value = KeyHandle.GetValue("", "")
                     If value.Length > 1 Then
                         ' The print verb goes to the default printer, so the PDF printer is made
                         ' the default for this run. The previous default, returned here, is

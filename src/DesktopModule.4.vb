@@ -77,7 +77,7 @@ Partial Public Class DesktopModule
 
     Private Shared Function GetPDFVersion(ByVal pdffile As String) As PdfVersion
         Dim exsistingPDFVersion As PdfVersion = PdfVersion.Version10
-        Using doc As PdfDocument = New PdfDocument(pdffile)
+        Using doc As PdfDocument = New PdfDocument(pdffile, New PdfStandardDecryptionHandler(_password))
             exsistingPDFVersion = doc.Version
         End Using
         Return exsistingPDFVersion
@@ -134,6 +134,7 @@ Partial Public Class DesktopModule
                 samePDFversion = True
             ElseIf PDFVersionToDouble(desiredPDFVer) < PDFVersionToDouble(exsistingPDFVersion) Then
                 DisplayError(String.Format("can't lower existing PDF version"), False)
+                Return False
             Else
                 Using doc As PdfDocument = New PdfDocument(inputfile, New PdfStandardDecryptionHandler(_password))
                     Dim saveOptions As PdfSaveOptions = New PdfSaveOptions() With {

@@ -656,15 +656,14 @@ Partial Public Class DesktopModule
                                 If Not bypassLicense AndAlso Not CenterWindow() Then
                                     DisplayError(LICENSE_ERROR, False)
                                     e = 5
-                                ElseIf PDF2Image.DocoticPDFToImage(pdfReadyForConversion, args(2), CInt(args(3)), imageFormat, XRes, YRes) Then
-                                    ' The extension test ensures only the range file made above is
-                                    ' deleted. When no range was given, pdfReadyForConversion is
-                                    ' pdfname itself.
-                                    If pdfReadyForConversion.EndsWith(PDFTEMP_EXTENSION) AndAlso File.Exists(pdfReadyForConversion) Then
-                                        File.Delete(pdfReadyForConversion)
-                                    End If
-                                Else
+                                ElseIf Not PDF2Image.DocoticPDFToImage(pdfReadyForConversion, args(2), CInt(args(3)), imageFormat, XRes, YRes) Then
                                     e = ERROR_ACCESS_DENIED
+                                End If
+                                ' The extension test ensures only the range file made above is
+                                ' deleted, whatever the outcome. When no range was given,
+                                ' pdfReadyForConversion is pdfname itself.
+                                If pdfReadyForConversion.EndsWith(PDFTEMP_EXTENSION) AndAlso File.Exists(pdfReadyForConversion) Then
+                                    File.Delete(pdfReadyForConversion)
                                 End If
                                 DeleteWebTemp(pdfname)
                             Else
@@ -1259,20 +1258,22 @@ Partial Public Class DesktopModule
                         Case "SETPDFVERSION"
                             If args.Length = 4 Then
                                 ' Any exception, including a licence refusal path that throws,
-                                ' returns 0 with a "File not found" message rather than reaching
-                                ' the outer Catch.
+                                ' returns ERROR_FILE_NOT_FOUND with a "File not found" message
+                                ' rather than reaching the outer Catch.
+                                Dim tfile As String = ""
                                 Try
-                                    Dim tfile As String = GetWebTempFile(args(1), False, False)
+                                    tfile = GetWebTempFile(args(1), False, False)
                                     If Not CenterWindow() Then
                                         DisplayError(LICENSE_ERROR, False)
                                         e = 5
                                     ElseIf Not SetPDFVersion(tfile, args(2), args(3)) Then
                                         e = ERROR_BAD_FORMAT
                                     End If
-                                    DeleteWebTemp(tfile)
                                 Catch ex As Exception
                                     DisplayError("File not found", False)
-                                    e = 0
+                                    e = ERROR_FILE_NOT_FOUND
+                                Finally
+                                    DeleteWebTemp(tfile)
                                 End Try
                             Else
                                 DisplayError(COMMAND_LINE_ERROR & String.Join(" ", args), False)

@@ -190,11 +190,11 @@ Partial Public Class DesktopModule
     Public Shared Function MyGetSetting(AppName As String, section As String, KeyName As String, Optional DefValue As String = "", Optional expand As RegistryValueOptions = RegistryValueOptions.None) As String
         Dim KeyValue As String
 
-        KeyValue = MyGetSetting1(AppName, section, KeyName, DefValue, expand)
+        KeyValue = MyGetSetting1(AppName, section, KeyName, "", expand)
 
         ' The case-insensitive compare keeps the shared product section from being queried
         ' twice when it is already the requested section.
-        If KeyValue = "" And (String.Compare(section, WIN2PDF_PRODUCT, True) <> 0) Then KeyValue = MyGetSetting1(AppName, WIN2PDF_PRODUCT, KeyName, DefValue, expand)
+        If KeyValue = "" And (String.Compare(section, WIN2PDF_PRODUCT, True) <> 0) Then KeyValue = MyGetSetting1(AppName, WIN2PDF_PRODUCT, KeyName, "", expand)
         If KeyValue = "" Then KeyValue = GetSaveSetting(AppName, section, KeyName, DefValue, expand)
         If KeyValue = "" Then KeyValue = DefValue
         Return KeyValue
@@ -375,6 +375,8 @@ Partial Public Class DesktopModule
             Return True
         Catch ex As Exception
             Return False
+        Finally
+            EventLogger.Dispose()
         End Try
     End Function
 
@@ -489,7 +491,7 @@ Partial Public Class DesktopModule
 
         If picture_bounds.Width > margin_bounds.Width Or picture_bounds.Height > margin_bounds.Height Then
             FitPictureToMargins(ev.Graphics, picture_bounds, margin_bounds)
-            ev.Graphics.DrawImage(Print_Image, ScaleRect(picture_bounds, margin_bounds))
+            ev.Graphics.DrawImage(Print_Image, picture_bounds)
         Else
             Dim picture_x As Single = CSng(margin_bounds.X + (margin_bounds.Width / 2) - Print_Image.Width / 2)
             Dim picture_y As Single = CSng(margin_bounds.Top + (margin_bounds.Height / 2) - Print_Image.Height / 2)
@@ -632,11 +634,13 @@ Partial Public Class DesktopModule
             If FileExtension.Substring(0, 1) <> "." Then FileExtension = "." & FileExtension
             regKey = regKey.OpenSubKey(FileExtension.Trim())
             progIdValue = regKey.GetValue("").ToString()
+            regKey.Close()
             regProgram = regProgram.OpenSubKey(progIdValue & "\shell\open\command")
             ' Splitting on quotes handles both command forms. For "C:\a\b.exe" "%1", element 0
             ' is empty and element 1 is the path. For b.exe %1, element 0 becomes "b.exe "
             ' after removing %1, keeping the trailing space.
             getProgramPath = Split(regProgram.GetValue(Nothing).ToString, """")
+            regProgram.Close()
             If getProgramPath(0).Trim.Length > 0 Then
                 Return getProgramPath(0).Replace("%1", "")
             Else
@@ -652,11 +656,12 @@ Partial Public Class DesktopModule
     ''' </summary>
     Public Shared Sub LaunchSilentProcessAndWait(ByVal cmd As String, ByVal args As String)
         Dim pi As New ProcessStartInfo(cmd, args)
-        Dim p As New Process()
-        p.EnableRaisingEvents = True
-        p.StartInfo = pi
-        p.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
-        p.Start()
-        p.WaitForExit()
+        Using p As New Process()
+            p.EnableRaisingEvents = True
+            p.StartInfo = pi
+            p.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
+            p.Start()
+            p.WaitForExit()
+        End Using
     End Sub
 End Class

@@ -42,9 +42,21 @@ Public Class ConvertFolderTests
             If Not printing.Wait(60000) Then Interaction.DeleteSetting("BriviRex", "Win2PDF", "PDFPostFileName")
             Assert.True(printing.Result)
             Assert.Single(Pages(Out("note.pdf")))
+
+            ' A default kind whose printto command has no value passes on to the other kinds.
+            Using ext = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(".w2p"), others = ext.CreateSubKey("OpenWithProgids")
+                ext.SetValue("", "W2PEmpty")
+                others.SetValue("W2PTest", "")
+            End Using
+            Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("W2PEmpty\shell\Printto\command").Close()
+            printing = Task.Run(Function() CallPrivate("PrintFileNameToWin2PDF", Out("note.w2p"), Out("again.pdf"), True))
+            If Not printing.Wait(60000) Then Interaction.DeleteSetting("BriviRex", "Win2PDF", "PDFPostFileName")
+            Assert.True(printing.Result)
+            Assert.Single(Pages(Out("again.pdf")))
         Finally
             Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree(".w2p")
             Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree("W2PTest")
+            Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree("W2PEmpty", False)
         End Try
     End Sub
 

@@ -146,6 +146,11 @@ Public Class PageVerbTests
         Assert.False(CallPrivate("SetPDFVersion", Out("v.pdf"), "1.3", Out("low.pdf")))
         Assert.False(File.Exists(Out("low.pdf")))
         Assert.False(CallPrivate("SetPDFVersion", a, "2.5", Out("bad.pdf")))
+        ' A file that opens only with the password the program was given.
+        Assert.Equal(0, Run("EnCrYpT", a, Out("e.pdf"), "fffffffc", "128", "owner", "user"))
+        DesktopModule._password = "user"
+        Assert.True(CallPrivate("SetPDFVersion", Out("e.pdf"), "1.7", Out("e17.pdf")))
+        Assert.True(DesktopModule.CheckPDFVersion(Out("e17.pdf"), "1.7"))
     End Sub
 
     <Fact>

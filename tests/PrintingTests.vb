@@ -50,6 +50,26 @@ Public Class PrintingTests
     End Sub
 
     <Fact>
+    Public Sub ClipboardImage_LargerThanTheMargins_PrintsScaledToTheirWidthAndCentred()
+        Dim printImage = GetType(DesktopModule).GetField("Print_Image", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Using picture As New Drawing.Bitmap(1300, 900), page As New Drawing.Bitmap(850, 1100)
+            Using g = Drawing.Graphics.FromImage(picture)
+                g.Clear(Drawing.Color.Red)
+            End Using
+            printImage.SetValue(Nothing, picture)
+            Using g = Drawing.Graphics.FromImage(page)
+                g.Clear(Drawing.Color.White)
+                CallPrivate("Pd_PrintPage", Nothing, New Drawing.Printing.PrintPageEventArgs(g, New Drawing.Rectangle(100, 100, 650, 900), New Drawing.Rectangle(0, 0, 850, 1100), Nothing))
+            End Using
+            printImage.SetValue(Nothing, Nothing)
+            ' Half size, 650 x 450, from (100, 325).
+            Assert.Equal(Drawing.Color.Red.ToArgb(), page.GetPixel(110, 335).ToArgb())
+            Assert.Equal(Drawing.Color.Red.ToArgb(), page.GetPixel(740, 765).ToArgb())
+            Assert.Equal(Drawing.Color.White.ToArgb(), page.GetPixel(425, 315).ToArgb())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TextToPdf_PrintsEachPageInThePaperAsked()
         Dim txt = Out("notes.txt")
         IO.File.WriteAllText(txt, "first page text" & vbLf & vbTab & "indented" & vbFormFeed & "second page text")

@@ -98,6 +98,27 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
+    Public Sub MyGetSetting_WithADefault_StillReadsTheProductSectionAndTheSaveDialogKey()
+        Dim name = "SettingsTest" & Guid.NewGuid().ToString("N")
+        Try
+            Using key = Registry.CurrentUser.CreateSubKey("Software\BriviRex\Win2PDF")
+                key.SetValue(name, "from product")
+            End Using
+            Using key = Registry.CurrentUser.CreateSubKey(keyPath & "\SaveDialog")
+                key.SetValue(name & "Dialog", "from dialog")
+            End Using
+            Assert.Equal("from product", DesktopModule.MyGetSetting("BriviRex", section, name, "default"))
+            Assert.Equal("from dialog", DesktopModule.MyGetSetting("BriviRex", section, name & "Dialog", "default"))
+            Assert.Equal("default", DesktopModule.MyGetSetting("BriviRex", section, name & "None", "default"))
+        Finally
+            Using key = Registry.CurrentUser.OpenSubKey("Software\BriviRex\Win2PDF", True)
+                key.DeleteValue(name, False)
+            End Using
+            CleanUp()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ValidFilename_ReplacesInvalidCharacters()
         Assert.Equal("a-b-c-d-.pdf", AutoNameConfig.validFilename("a/b:c*d?.pdf"))
         Assert.Equal("%PDFTitle%-x.pdf", AutoNameConfig.validFilename("%PDFTitle%-x.pdf"))
