@@ -184,6 +184,9 @@ Public Class AppendOrExtract2
                 Case PDFOperationTypes.[PDFextracttext]
                     rdoExtractText.Checked = True
                     Exit Select
+                Case PDFOperationTypes.[PDFmakesearchable]
+                    rdoMakeSearchable.Checked = True
+                    Exit Select
                 Case Else
                     rdoExtract.Checked = True
                     Exit Select

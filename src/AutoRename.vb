@@ -159,7 +159,7 @@ Public Class AutoRename
 
         s = ""
         If source IsNot Nothing Then
-            s = s.ToString
+            s = source.ToString
         End If
         Environment.SetEnvironmentVariable(envvar, s)
 
@@ -577,10 +577,11 @@ Public Class AutoRename
             Dim newdlg As New AutoRenameConfirmation()
             ' inx is the number of files actually moved.
             newdlg._message = String.Format("Successfully renamed {0} files.", inx)
-            ' Cancel on the confirmation undoes the moves in the order they were made. A failed
-            ' undo is reported and the loop goes on.
+            ' Cancel on the confirmation undoes the moves last first, so a name that a later move
+            ' took is free again. A failed undo is reported and the loop goes on.
             If newdlg.ShowDialog = DialogResult.Cancel Then
-                For Each item As renamed_files In fileinfo
+                For k As Integer = inx - 1 To 0 Step -1
+                    Dim item As renamed_files = fileinfo(k)
                     If IsNothing(item.newfilename) = False AndAlso IsNothing(item.oldfilename) = False Then
                         Try
                             ForceWriteToEventLog(String.Format("undo - moving {0} to {1}", item.newfilename, item.oldfilename), EventLogEntryType.Information, "Win2PDF Desktop", "Application")

@@ -218,7 +218,7 @@ Public Class AutoRename2
         Dim s As String = ""
 
         If Not source Is Nothing Then
-            s = s.ToString
+            s = source.ToString
         End If
 
         Environment.SetEnvironmentVariable(envvar, s)
@@ -847,9 +847,10 @@ Public Class AutoRename2
                 arc._message = String.Format("Successfully renamed {0} files.", file_counter)
 
                 ' Cancel in the confirmation dialog moves every recorded file back to its original
-                ' name.
+                ' name, last first, so a name that a later move took is free again.
                 If arc.ShowDialog() = Windows.Forms.DialogResult.Cancel Then
-                    For Each undo_file As renamed_files In renamed_file
+                    For k = file_counter - 1 To 0 Step -1
+                        Dim undo_file As renamed_files = renamed_file(k)
                         ' Slots never filled keep Nothing in both names and are passed over.
                         If Not IsNothing(undo_file.newfilename) AndAlso Not IsNothing(undo_file.oldfilename) Then
                             Try

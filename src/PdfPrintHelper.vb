@@ -247,6 +247,7 @@ Module PdfPrintHelper
                         Dim rect As Rectangle = Screen.FromPoint(dlg.Location).WorkingArea
                         Dim w As Integer = CInt(Math.Max(CInt(GetSetting("BralaTor Systems", "Win2PDF Desktop", "LastWidth", rect.Width.ToString)), rect.Width / 4))
                         Dim h As Integer = CInt(Math.Max(CInt(GetSetting("BralaTor Systems", "Win2PDF Desktop", "LastHeight", rect.Height.ToString)), rect.Height / 4))
+                        dlg.SetDesktopBounds(0, 0, w, h)
                         dlg.Name = ""
                         dlg.ShowDialog()
                         SaveSetting("BralaTor Systems", "Win2PDF Desktop", "LastWidth", dlg.DesktopBounds.Width.ToString)

@@ -63,7 +63,7 @@ Public Class RotatePages
                 If i = CInt(txtRotateStart.Text) Then
                     result = DocoticRotatePage(activefile, deg, i, ofilename)
                 Else
-                    result = DocoticRotatePage(ofilename, deg, i, ofilename)
+                    result = result AndAlso DocoticRotatePage(ofilename, deg, i, ofilename)
                 End If
             Next
             ' The choices are saved before result is checked, so they are remembered even when

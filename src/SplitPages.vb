@@ -65,9 +65,8 @@ Public Class SplitPages
             odd = 1
             intv = 2
         ElseIf rdoEveryXPages.Checked Then
-            ' If parsing fails, TryParse sets intv to 0. A spinner value of 0 does the same.
-            ' Either way the branch below runs as a search split.
-            Integer.TryParse(nudXPages.Text.ToString, intv)
+            ' Text that does not parse, or a spinner value below 1, splits every page.
+            If Not Integer.TryParse(nudXPages.Text.ToString, intv) OrElse intv < 1 Then intv = 1
         ElseIf rdoAfterSearch.Checked Then
             intv = 0
             ' With Option Compare Text, this comparison ignores case.
@@ -123,13 +122,14 @@ Public Class SplitPages
 
 
     Private Sub btnChangeFolder_Click(sender As Object, e As EventArgs) Handles btnChangeFolder.Click
-        Dim browser As New FolderBrowserDialog
-        browser.RootFolder = Environment.SpecialFolder.MyComputer
-        Dim result = browser.ShowDialog
-        If result = Windows.Forms.DialogResult.OK Then
-            lblSplitFolderPath.Text = browser.SelectedPath
+        Using browser As New FolderBrowserDialog
+            browser.RootFolder = Environment.SpecialFolder.MyComputer
+            Dim result = browser.ShowDialog
+            If result = Windows.Forms.DialogResult.OK Then
+                lblSplitFolderPath.Text = browser.SelectedPath
 
-        End If
+            End If
+        End Using
 
     End Sub
     Private Sub btnHelp_Click(sender As Object, e As EventArgs) Handles btnHelp.Click
