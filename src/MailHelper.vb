@@ -308,7 +308,7 @@ Public Class MailHelper
                                             sentResult = 10040
                                             Console.WriteLine(vbTab + "Message not accepted.")
                                             If AutoSend = False Then
-                                                MessageBox.Show("Message not accepted: {0}", "Win2PDF Mail", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                                MessageBox.Show(String.Format("Message not accepted: {0}", smtpExp.Message), "Win2PDF Mail", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                             End If
                                         Case Else
                                             sentResult = smtpExp.StatusCode
@@ -332,7 +332,7 @@ Public Class MailHelper
                                 End Try
                             End Using
                         Else
-                            WriteToEventLog(String.Format("Missing attachment {0}", MailAttachment), EventLogEntryType.Error, APPNAME, "Application")
+                            WriteToEventLog(String.Format("Missing attachment {0}", smtpAttachment), EventLogEntryType.Error, APPNAME, "Application")
                         End If
                     End With
                 Loop While sentResult <> 0 And sentRetries < MAX_SENT_RETRIES
@@ -400,17 +400,18 @@ Public Class MailHelper
         'not being used but works. Win10 process based on user email being set up
         Try
             If txtAddress.Text.ToUpper() <> "NOREPLY@MAILER.EXAMPLE" Then
-                Dim message As New MailMessage
-                message.From = New MailAddress("sender@mailer.example")
-                message.Subject = txtSubject.Text
-                message.IsBodyHtml = False
-                message.Body = txtMailNote.Text
-                message.Attachments.Add(New Attachment(smtpAttachment))
-                ' Each call overwrites the same .eml file in the temp folder. Process.Start opens
-                ' it with the program registered for .eml.
-                Dim emlPath = Path.GetTempPath() + "/win2pdf.eml"
-                xMailHelper.Common.Mail.MailUtility.Save(message, emlPath, True)
-                Process.Start(emlPath)
+                Using message As New MailMessage
+                    message.From = New MailAddress("sender@mailer.example")
+                    message.Subject = txtSubject.Text
+                    message.IsBodyHtml = False
+                    message.Body = txtMailNote.Text
+                    message.Attachments.Add(New Attachment(smtpAttachment))
+                    ' Each call overwrites the same .eml file in the temp folder. Process.Start opens
+                    ' it with the program registered for .eml.
+                    Dim emlPath = Path.GetTempPath() + "/win2pdf.eml"
+                    xMailHelper.Common.Mail.MailUtility.Save(message, emlPath, True)
+                    Process.Start(emlPath)
+                End Using
             End If
         Catch exp As Exception
             Dim ObjAppEventLog As New EventLog("Application", System.Environment.MachineName, APPNAME)
@@ -901,7 +902,7 @@ Public Class MailHelper
                                         txtAddress.Text = txtAddress.Text + ","
                                     End If
                                     addressToCnt = addressToCnt + 1
-                                    txtAddress.Text = txtAddress.Text + objAddressEntry.GetContact().Email1Address.ToString()
+                                    txtAddress.Text = txtAddress.Text + objAddressEntry.GetContact()?.Email1Address
                                 ElseIf rcpnt.Type = NetOffice.OutlookApi.Enums.OlMailRecipientType.olCC Then
                                     If addressCcCnt = 0 Then
                                         txtCCAddress.Text = ""
@@ -909,7 +910,7 @@ Public Class MailHelper
                                         txtCCAddress.Text = txtCCAddress.Text + ","
                                     End If
                                     addressCcCnt = addressCcCnt + 1
-                                    txtCCAddress.Text = txtCCAddress.Text + objAddressEntry.GetContact().Email1Address.ToString()
+                                    txtCCAddress.Text = txtCCAddress.Text + objAddressEntry.GetContact()?.Email1Address
                                 ElseIf rcpnt.Type = NetOffice.OutlookApi.Enums.OlMailRecipientType.olBCC Then
                                     If addressBccCnt = 0 Then
                                         txtBCCAddress.Text = ""
@@ -917,7 +918,7 @@ Public Class MailHelper
                                         txtBCCAddress.Text = txtBCCAddress.Text + ","
                                     End If
                                     addressBccCnt = addressBccCnt + 1
-                                    txtBCCAddress.Text = txtBCCAddress.Text + objAddressEntry.GetContact().Email1Address.ToString()
+                                    txtBCCAddress.Text = txtBCCAddress.Text + objAddressEntry.GetContact()?.Email1Address
                                 End If
                             Next
                         End If
