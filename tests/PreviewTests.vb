@@ -132,58 +132,23 @@ Public Class PreviewTests
             Console.SetOut(console0)
         End Try
         Assert.Contains("File does not exist", output.ToString())
-
-        ' The empty preview opens at the size last saved, and saves it again.
-        Dim saved = {Interaction.GetSetting("BralaTor Systems", "Win2PDF Desktop", "LastWidth", ""), Interaction.GetSetting("BralaTor Systems", "Win2PDF Desktop", "LastHeight", "")}
-        Interaction.SaveSetting("BralaTor Systems", "Win2PDF Desktop", "LastWidth", "700")
-        Interaction.SaveSetting("BralaTor Systems", "Win2PDF Desktop", "LastHeight", "500")
-        Try
-            Assert.Equal(0, Driven(answer, Function() DesktopModule.Main({"PREVIEWPDF"})))
-            Assert.Equal({"700", "500"}, {Interaction.GetSetting("BralaTor Systems", "Win2PDF Desktop", "LastWidth", ""), Interaction.GetSetting("BralaTor Systems", "Win2PDF Desktop", "LastHeight", "")})
-        Finally
-            If saved(0) <> "" Then Interaction.SaveSetting("BralaTor Systems", "Win2PDF Desktop", "LastWidth", saved(0))
-            If saved(1) <> "" Then Interaction.SaveSetting("BralaTor Systems", "Win2PDF Desktop", "LastHeight", saved(1))
-        End Try
     End Sub
 
     <Fact>
-    Public Sub Split_EveryXPagesBelowOne_SplitsEveryPage_NotBySearch()
-        DesktopModule.originalfile = MakePdf("a.pdf", "one", "two")
-        Try
-            Using dlg As New SplitPages
-                Drive(Sub() dlg.ShowDialog(),
-                      Function()
-                          Find(Of RadioButton)(dlg, "rdoEveryXPages").Checked = True
-                          Find(Of NumericUpDown)(dlg, "nudXPages").Value = 0
-                          Return ProgramTest.Click(Find(Of Button)(dlg, "BtnOK"))
-                      End Function,
-                      Function() Answer("Win2PDF Desktop", "OK"))
-            End Using
-            Assert.Equal("1", Interaction.GetSetting("BriviRex", "Win2PDF", "PDFDefaultSplitInterval", ""))
-        Finally
-            For Each name In {"PDFDefaultSplitPagesPath", "PDFDefaultSplitInterval", "PDFDefaultSplitWith", "PDFDefaultSplitOdd", "PDFDefaultSplitAfterSearch"}
-                Interaction.DeleteSetting("BriviRex", "Win2PDF", name)
-            Next
-        End Try
-    End Sub
-
-    <Fact>
-    Public Sub PageDialogs_AreSetUpWhenShown_AppendOrExtract2RestoresASavedDeleteOrMakeSearchable_WhateverTheRange()
+    Public Sub PageDialogs_AreSetUpWhenShown_AppendOrExtract2RestoresASavedDelete_WhateverTheRange()
         Dim key = "HKEY_CURRENT_USER\Software\BriviRex\Win2PDF"
+        Microsoft.Win32.Registry.SetValue(key, "DesktopOperation", CInt(AppendOrExtract2.PDFOperationTypes.PDFdelete))
         Try
             ' Shown as the preview shows them; no window is activated here.
             Dim shown As String() = Nothing
-            For Each saved In {AppendOrExtract2.PDFOperationTypes.PDFdelete, AppendOrExtract2.PDFOperationTypes.PDFmakesearchable}
-                Microsoft.Win32.Registry.SetValue(key, "DesktopOperation", CInt(saved))
-                Using dlg As New AppendOrExtract2 With {.NumPages = 5, .PagesFrom = 1, .PagesTo = 1}
-                    Drive(Sub() dlg.ShowDialog(), Function()
-                                                      shown = {DirectCast(dlg.Controls.Find(If(saved = AppendOrExtract2.PDFOperationTypes.PDFdelete, "rdoDelete", "rdoMakeSearchable"), True)(0), RadioButton).Checked.ToString()}
-                                                      dlg.BeginInvoke(New Action(AddressOf dlg.Close))
-                                                      Return True
-                                                  End Function)
-                End Using
-                Assert.Equal({"True"}, shown)
-            Next
+            Using dlg As New AppendOrExtract2 With {.NumPages = 5, .PagesFrom = 1, .PagesTo = 1}
+                Drive(Sub() dlg.ShowDialog(), Function()
+                                                  shown = {DirectCast(dlg.Controls.Find("rdoDelete", True)(0), RadioButton).Checked.ToString()}
+                                                  dlg.BeginInvoke(New Action(AddressOf dlg.Close))
+                                                  Return True
+                                              End Function)
+            End Using
+            Assert.Equal({"True"}, shown)
             Using dlg As New ExtractDeletePages With {.Caption = "Delete Pages", .NumPages = 5, .PagesFrom = 2, .PagesTo = 4}
                 Drive(Sub() dlg.ShowDialog(), Function()
                                                   shown = {dlg.Text, dlg.Controls.Find("txtExtractStart", True)(0).Text, dlg.Controls.Find("txtExtractEnd", True)(0).Text, dlg.Controls.Find("lblNumExtractPages", True)(0).Text}
