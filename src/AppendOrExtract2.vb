@@ -95,7 +95,7 @@ Public Class AppendOrExtract2
     ''' Runs once, when the form is shown, so a range the user typed is kept when the form
     ''' regains focus, e.g. after the message about a bad range closes.
     ''' </summary>
-    Private Sub AppendOrExtract2_Activated(sender As Object, e As EventArgs) Handles Me.Shown
+    Private Sub AppendOrExtract2_Shown(sender As Object, e As EventArgs) Handles Me.Shown
 
         ' PagesTo of 0 hides the range boxes and disables page operations.
         If PagesTo = 0 Then

@@ -449,13 +449,13 @@ Public Class AutoRename2
             _preview_active = True
             Me.OK_Button.Enabled = False
 
-            Dim restart As Boolean
+            Dim done As Boolean
 
             ' Each pass starts out marked as final. A refresh request that arrives during DoEvents
             ' below clears the flag, which sends the loop round again with the latest settings.
             ' This replaces recursing into a second preview.
             Do
-                restart = True
+                done = True
 
                 ' Checked states are kept by row position, not by file name. If the folder gains
                 ' or loses a file between passes, a state can move to a different row. The array
@@ -533,7 +533,7 @@ Public Class AutoRename2
                         ' built so far are stale; leave and rebuild from scratch.
                         If _preview_restart Then
                             _preview_restart = False
-                            restart = False
+                            done = False
                             Exit For
                         End If
 
@@ -546,7 +546,7 @@ Public Class AutoRename2
                         row_counter += 1
                     Next
                 End If
-            Loop Until restart
+            Loop Until done
 
             RenamePreview.AutoResizeColumns(ColumnHeaderAutoResizeStyle.ColumnContent)
 

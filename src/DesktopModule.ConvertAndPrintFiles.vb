@@ -600,7 +600,7 @@ Partial Public Class DesktopModule
             Return False
         End If
     End Function
-    Private Shared Sub CopyResource(ByVal resourceName As String, ByVal file__1 As String)
+    Private Shared Sub CopyResource(ByVal resourceName As String, ByVal filename As String)
         Dim _assembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly
         Dim resources As String() = _assembly.GetManifestResourceNames
         Using resource As Stream = _assembly.GetManifestResourceStream(resourceName)
@@ -608,7 +608,7 @@ Partial Public Class DesktopModule
             If resource Is Nothing Then
                 Throw New ArgumentException("No such resource", "resourceName")
             End If
-            Using output As Stream = File.OpenWrite(file__1)
+            Using output As Stream = File.OpenWrite(filename)
                 resource.CopyTo(output)
             End Using
         End Using

@@ -14,7 +14,7 @@ Public Class ExtractDeletePages
     ''' This runs once, when the dialog is shown, so a range the user typed is kept when the dialog
     ''' regains focus, e.g. after the message about a bad range closes.
     ''' </summary>
-    Private Sub ExtractDeletePages_Activated(sender As Object, e As EventArgs) Handles MyBase.Shown
+    Private Sub ExtractDeletePages_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
         ' PagesTo = 0 marks that the paid edition is required: the range inputs are hidden and
         ' Continue stays disabled, so the dialog can only be cancelled.
         If PagesTo = 0 Then
@@ -45,7 +45,7 @@ Public Class ExtractDeletePages
                 Me.Text = Caption
             End If
         End If
-    End Sub 'ExtractDeletePages_Activated
+    End Sub 'ExtractDeletePages_Shown
 
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
         Dim ValidPageRange As Boolean = True
