@@ -138,7 +138,7 @@ Public Class AutoRename
             'to file.lst.pdf.  Check to make sure the rename does not already have
             'a .pdf extension and add one if it does not.  Not always foolproof but
             'should work most of the time.
-            If Path.GetExtension(s).ToString.ToUpper <> ".PDF" Then
+            If Path.GetExtension(s).ToUpper <> ".PDF" Then
                 s = s + ".pdf"
             End If
         End If
@@ -548,7 +548,7 @@ Public Class AutoRename
                 ' Only checked rows with a non-empty new name are moved. A row that keeps its name is
                 ' left alone, so the file itself does not count as a clash.
                 If item.Checked AndAlso (item.SubItems(1).Text.Length > 0) AndAlso item.SubItems(1).Text <> item.SubItems(0).Text Then
-                    newfile = CStr(lblAutoNameFolder.Text) + "\" + item.SubItems(1).Text
+                    newfile = lblAutoNameFolder.Text + "\" + item.SubItems(1).Text
                     Dim filename As String = newfile
                     Dim i As Integer = 1
                     'If a new filename exists, set file name to potential new file name
@@ -557,7 +557,7 @@ Public Class AutoRename
                         newfile = NextFileName(filename, i)
                         i = i + 1
                     Loop
-                    fileinfo(inx).oldfilename = CStr(lblAutoNameFolder.Text) + "\" + item.SubItems(0).Text
+                    fileinfo(inx).oldfilename = lblAutoNameFolder.Text + "\" + item.SubItems(0).Text
                     fileinfo(inx).newfilename = newfile
                     Try
                         ' Logged before the move, so the log records attempts as well as

@@ -206,7 +206,7 @@ Public Class AutoRename2
 
             ' ".pdf" is appended only on the combo path. A user-defined template must carry its
             ' own extension.
-            If Path.GetExtension(s).ToString.ToUpper <> ".PDF" Then
+            If Path.GetExtension(s).ToUpper <> ".PDF" Then
                 s += ".pdf"
             End If
         End If

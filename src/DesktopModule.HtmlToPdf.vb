@@ -97,12 +97,12 @@ Partial Public Class DesktopModule
 
         Catch ex As HtmlConverterException
 
-            Dim message = ex.Message.ToString()
+            Dim message = ex.Message
 
             ' Option Compare Text makes this "=" comparison case-insensitive.
-            If ex.Message.ToString() = "Failed to create a converter." Then
+            If ex.Message = "Failed to create a converter." Then
                 message = "Could not download HTML component. Make sure you are connected to the internet."
-            ElseIf ex.Message.ToString().Contains("ERR_NAME_NOT_RESOLVED") Then
+            ElseIf ex.Message.Contains("ERR_NAME_NOT_RESOLVED") Then
                 message = $"Could not load {urlString}. Make sure address is correct and that you are connected to the internet."
             End If
 
@@ -113,8 +113,8 @@ Partial Public Class DesktopModule
             Return False
 
         Catch ex As System.IO.IOException
-            Dim message = ex.Message.ToString()
-            If ex.Message.ToString().Contains("because it is being used by another process.") Then
+            Dim message = ex.Message
+            If ex.Message.Contains("because it is being used by another process.") Then
                 message = message & vbCrLf & vbCrLf & "Make sure the document is not open in Adobe Acrobat."
             End If
             If interactive Then MsgBox(message, MsgBoxStyle.Exclamation, WIN2PDF_DESKTOP_VERSION)

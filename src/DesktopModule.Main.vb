@@ -1079,7 +1079,7 @@ Partial Public Class DesktopModule
                                     Dim tod As Integer = 0
                                     ' An optional sixth argument that is not an integer falls back
                                     ' to 0 rather than failing the command.
-                                    If args.Length = 6 AndAlso Not Integer.TryParse(args(5).ToString, tod) Then
+                                    If args.Length = 6 AndAlso Not Integer.TryParse(args(5), tod) Then
                                         tod = 0
                                     End If
                                     If Not fc.WatchFolder(args(1), args(2), args(3), args(4), True, tod) Then

@@ -572,7 +572,7 @@ Partial Public Class DesktopModule
                                     If mode = "watermarklink" Then
                                         xobj.DrawOnBackground = True
                                     End If
-                                    myPdf.Append(CStr(file1))
+                                    myPdf.Append(file1)
                                 End If
                                 myPdf.Pages(i).Canvas.DrawXObject(xobj, 0, 0, myPdf.Pages(i).Width, myPdf.Pages(i).Height, 0)
                             Next

@@ -153,7 +153,7 @@ Partial Public Class DesktopModule
                 If Not filename1 Is Nothing AndAlso IO.File.Exists(filename1) Then
                     If verb = "append" Then
                         My.Computer.Registry.SetValue(WIN2PDF_REGISTRY_KEY, WIN2PDF_APPENDDIRECTORY,
-                                                      IO.Path.GetDirectoryName(filename1).ToString())
+                                                      IO.Path.GetDirectoryName(filename1))
 
                         ' Append: the chosen file comes first and the current file is added after
                         ' it.
@@ -166,7 +166,7 @@ Partial Public Class DesktopModule
                             MyShell(commandline, True)
                     Else
                         My.Computer.Registry.SetValue(WIN2PDF_REGISTRY_KEY, WIN2PDF_PREPENDDIRECTORY,
-                                                      IO.Path.GetDirectoryName(filename1).ToString())
+                                                      IO.Path.GetDirectoryName(filename1))
 
                         ' Prepend: the current file comes first and the chosen file follows it.
                         commandline = commandline & "\win2pdfe.exe append """ & filename & """ """ & filename1 &
@@ -188,7 +188,7 @@ Partial Public Class DesktopModule
                             DisplayException(ex)
                         End Try
                     Else
-                        MsgBox("Could not " & verb & " to " & IO.Path.GetFileName(filename1).ToString,
+                        MsgBox("Could not " & verb & " to " & IO.Path.GetFileName(filename1),
                                MsgBoxStyle.Exclamation, WIN2PDF_DESKTOP_VERSION)
                     End If
                 End If
@@ -517,8 +517,8 @@ Partial Public Class DesktopModule
             Dim parent = GetParent(Process.GetCurrentProcess())
             ' When GetParent returns Nothing this throws. The exception is logged and the window
             ' stays visible.
-            Dim parentName As String = parent.ProcessName.ToString.ToUpper()
-            Dim currentName As String = System.IO.Path.GetFileNameWithoutExtension(Reflection.Assembly.GetEntryAssembly().Location.ToString.ToUpper)
+            Dim parentName As String = parent.ProcessName.ToUpper()
+            Dim currentName As String = System.IO.Path.GetFileNameWithoutExtension(Reflection.Assembly.GetEntryAssembly().Location.ToUpper)
             ' ShowWindow with 0 is SW_HIDE.
             If Not parentName.Contains("CMD") AndAlso Not parentName.Contains(currentName) Then ShowWindow(GetConsoleWindow(), 0)
             SetForegroundWindow(CInt(Process.GetCurrentProcess().MainWindowHandle))

@@ -79,18 +79,18 @@ Module PdfPrintHelper
                                 For i As Integer = 0 To ppd.PrintDocument.PrinterSettings.PaperSources.Count - 1
                                     ' Option Compare Text makes this match case-insensitive, and
                                     ' the first tray whose name matches is used.
-                                    If paperTray = ppd.PrintDocument.PrinterSettings.PaperSources(i).SourceName.ToString Then
+                                    If paperTray = ppd.PrintDocument.PrinterSettings.PaperSources(i).SourceName Then
                                         paperSource = ppd.PrintDocument.PrinterSettings.PaperSources(i)
                                         Exit For
                                     End If
                                 Next
                                 If paperSource IsNot Nothing Then
                                     ppd.PrintDocument.DefaultPageSettings.PaperSource = paperSource
-                                    Console.WriteLine("Setting paper tray to {0}", ppd.PrintDocument.DefaultPageSettings.PaperSource.SourceName.ToString)
+                                    Console.WriteLine("Setting paper tray to {0}", ppd.PrintDocument.DefaultPageSettings.PaperSource.SourceName)
                                 Else
                                     Console.WriteLine("Paper tray {0} not found. Available paper trays:", paperTray)
                                     For i As Integer = 0 To ppd.PrintDocument.PrinterSettings.PaperSources.Count - 1
-                                        Console.WriteLine(ppd.PrintDocument.PrinterSettings.PaperSources(i).SourceName.ToString)
+                                        Console.WriteLine(ppd.PrintDocument.PrinterSettings.PaperSources(i).SourceName)
                                     Next
                                 End If
                             Else

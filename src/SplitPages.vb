@@ -66,7 +66,7 @@ Public Class SplitPages
             intv = 2
         ElseIf rdoEveryXPages.Checked Then
             ' Text that does not parse, or a spinner value below 1, splits every page.
-            If Not Integer.TryParse(nudXPages.Text.ToString, intv) OrElse intv < 1 Then intv = 1
+            If Not Integer.TryParse(nudXPages.Text, intv) OrElse intv < 1 Then intv = 1
         ElseIf rdoAfterSearch.Checked Then
             intv = 0
             ' With Option Compare Text, this comparison ignores case.
