@@ -287,11 +287,9 @@ Public Class AutoRename
     'including resolving (or not) user-defined AutoName rules.
 
     Private Function NextFileName(ByVal filename As String, ByVal i As Integer) As String
-        Dim s As String
         ' Example: ("Inv.pdf", 2) gives "<folder>\Inv(2).pdf". Only the base name is used, so a
         ' full path also works as input.
-        s = lblAutoNameFolder.Text + "\" + Path.GetFileNameWithoutExtension(filename) + "(" + i.ToString + ").pdf"
-        Return s
+        Return lblAutoNameFolder.Text + "\" + Path.GetFileNameWithoutExtension(filename) + "(" + i.ToString + ").pdf"
     End Function
     ' arguments: filename, number to append.
     ' filename is "unprocessed" filename

@@ -393,9 +393,7 @@ Public Class AutoRename2
     ''' "Report.pdf" with 2 gives "&lt;folder&gt;\Report(2).pdf".
     ''' </summary>
     Private Function NextFileName(ByVal filename As String, ByVal i As Integer) As String
-        Dim s As String = lblAutoNameFolder.Text + "\" + Path.GetFileNameWithoutExtension(filename) + "(" + i.ToString() + ").pdf"
-
-        Return s
+        Return lblAutoNameFolder.Text + "\" + Path.GetFileNameWithoutExtension(filename) + "(" + i.ToString() + ").pdf"
     End Function
 
     ''' <summary>
@@ -511,9 +509,7 @@ Public Class AutoRename2
                         ' file names are.
                         If renamed_filename <> INVALID_PDF_NAME AndAlso renamed_filename <> INCORRECT_PASSWORD Then
                             Do While PreviewContainsSubItem(renamed_filename)
-                                Dim lvsii As System.Windows.Forms.ListViewItem.ListViewSubItem = lvi.SubItems.Item(1)
-
-                                lvi.SubItems.Remove(lvsii)
+                                lvi.SubItems.Remove(lvi.SubItems.Item(1))
 
                                 renamed_filename = Path.GetFileName(NextFileName(renamed_filename_withdot, file_counter))
 
@@ -782,9 +778,7 @@ Public Class AutoRename2
                 ' being renamed.
                 _closing = True
 
-                Dim file_count = Me.RenamePreview.Items.Count
-
-                Dim renamed_file(file_count) As renamed_files
+                Dim renamed_file(Me.RenamePreview.Items.Count) As renamed_files
                 ' Index of the next free slot in renamed_file, which has one more slot than there
                 ' are rows.
                 Dim file_counter = 0
@@ -948,9 +942,7 @@ Public Class AutoRename2
     ''' </summary>
     Private Function GetStaticText() As String
         Dim new_static_text = InputBox("Enter the text to include", "Define Text")
-        Dim s As String = AutoNameConfig.validFilename(new_static_text)
-
-        Return s
+        Return AutoNameConfig.validFilename(new_static_text)
     End Function
 
     Private Sub cboIncludeOption1_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cboIncludeOption1.SelectedIndexChanged

@@ -275,8 +275,7 @@ Public NotInheritable Class CopyPageObjects
         End If
         ' The result is used as a file name: invalid characters become "-", then control
         ' characters are removed.
-        Dim t As String = ReplaceInvalidChars(s)
-        Return StripControlChars(t)
+        Return StripControlChars(ReplaceInvalidChars(s))
     End Function
     ''' <summary>
     ''' contentfield holds "page,x,y,w,h" with comma separators. Empty input returns "".

@@ -123,7 +123,6 @@ Partial Public Class DesktopModule
                 Dim si As New ProcessStartInfo(exe) With {.Arguments = args}
                 If bQuiet Then si.WindowStyle = ProcessWindowStyle.Hidden
                 Dim Proc As Process = Process.Start(si)
-                Dim id As Integer = Proc.Id
 
                 ' Blocks the calling thread until the process exits, with no timeout. After this
                 ' HasExited is true, so the exit code is always read.
@@ -271,16 +270,14 @@ Partial Public Class DesktopModule
         End If
     End Function
     Private Shared Function AutoNameEnabled() As Boolean
-        Dim fn as String = WIN2PDF_PRODUCT
-        Dim state As String = Get_infosetting(fn, "PDFFileName", RegistryValueOptions.None)
-        Dim autoname As Boolean = False
+        Dim state As String = Get_infosetting(WIN2PDF_PRODUCT, "PDFFileName", RegistryValueOptions.None)
         ' Auto naming counts as on when either registry setting is non-empty. A Nothing result
         ' compares equal to "" under VB's = and counts as unset.
         If state = "" AndAlso Get_infosetting(WIN2PDF_PRODUCT, REGSTR_DEFAULT_PDFFILENAME, RegistryValueOptions.None) = "" Then
         Else
             Return True
         End If
-        Return autoname
+        Return False
     End Function
 
     ''' <summary>
@@ -602,7 +599,6 @@ Partial Public Class DesktopModule
     End Function
     Private Shared Sub CopyResource(ByVal resourceName As String, ByVal filename As String)
         Dim _assembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly
-        Dim resources As String() = _assembly.GetManifestResourceNames
         Using resource As Stream = _assembly.GetManifestResourceStream(resourceName)
             ' Throws before the output file is opened, so a bad resource name creates no file.
             If resource Is Nothing Then

@@ -612,10 +612,7 @@ Partial Public Class DesktopModule
     End Function
 
     Public Shared Function SetPDFPrinter() As String
-        Dim pdfprinter As String
-
-        pdfprinter = GetPDFPrinterName()
-        Return (SetDefaultPrinter(pdfprinter))
+        Return SetDefaultPrinter(GetPDFPrinterName())
     End Function
 
 

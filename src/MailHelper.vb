@@ -390,9 +390,9 @@ Public Class MailHelper
             Process.Start(ExeName)
         Else
             If IsIconic(proc(0).MainWindowHandle) Then
-                Dim A As Integer = ShowWindow(proc(0).MainWindowHandle, SW_SHOWNORMAL)
+                ShowWindow(proc(0).MainWindowHandle, SW_SHOWNORMAL)
             End If
-            Dim B As Integer = SetForegroundWindow(proc(0).MainWindowHandle)
+            SetForegroundWindow(proc(0).MainWindowHandle)
         End If
     End Sub
 
@@ -509,7 +509,6 @@ Public Class MailHelper
                 End If
 
                 If Not File.Exists(thunderbirdAppPath) Then
-                    Dim strCurThunderbirdPath As String = String.Empty
                     Dim openDialog As New System.Windows.Forms.OpenFileDialog() With {
                         .Title = "Browse Thunderbird Program Location",
                         .InitialDirectory = Path.GetDirectoryName(thunderbirdAppPath),

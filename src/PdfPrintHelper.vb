@@ -25,8 +25,7 @@ Module PdfPrintHelper
 
                     If pd.ShowDialog() = Windows.Forms.DialogResult.OK Then
                         Using ppd As New PdfPrintDocument(doc, PrintSize.FitPage)
-                            Dim sc As New System.Drawing.Printing.StandardPrintController
-                            ppd.PrintDocument.PrintController = sc
+                            ppd.PrintDocument.PrintController = New System.Drawing.Printing.StandardPrintController
                             ppd.Print(pd.PrinterSettings, ppd.PrintDocument.DefaultPageSettings)
                         End Using
                     End If
@@ -64,8 +63,7 @@ Module PdfPrintHelper
                     Using ppd As New PdfPrintDocument(doc, printsize)
                         ' StandardPrintController prints without the per-page progress window that
                         ' the default controller shows.
-                        Dim sc As New System.Drawing.Printing.StandardPrintController()
-                        ppd.PrintDocument.PrintController = sc
+                        ppd.PrintDocument.PrintController = New System.Drawing.Printing.StandardPrintController()
                         ppd.PrintDocument.PrinterSettings.PrinterName = printerName
                         ppd.PrintDocument.DocumentName = IO.Path.GetFileNameWithoutExtension(originalFile)
                         If Not IsNothing(PrintFileName) Then

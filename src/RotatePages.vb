@@ -50,7 +50,6 @@ Public Class RotatePages
         Else
             deg = 0
         End If
-        Dim ifilename As String = activefile
         ' A unique name in the temp folder, so activefile is only replaced after rotation
         ' succeeds.
         Dim ofilename As String = Path.GetTempPath() & Guid.NewGuid().ToString() & ".win2pdftemp"

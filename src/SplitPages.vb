@@ -22,7 +22,6 @@ Public Class SplitPages
         ' even or odd pages (chosen by the odd flag), and anything larger is every N pages.
         Dim intv As Integer = GetSetting("BriviRex", "Win2PDF", SPLITINTERVAL, "1")
         Dim odd As Integer = GetSetting("BriviRex", "Win2PDF", SPLITODD, "0")
-        Dim split = GetSetting("BriviRex", "Win2PDF", SPLITSEARCH, "")
         ' Setting this text fires txtSearch_TextChanged, which checks rdoAfterSearch. The radio
         ' selection below must come after this line so the saved mode wins.
         txtSearch.Text = GetSetting("BriviRex", "Win2PDF", SPLITSEARCH, "")

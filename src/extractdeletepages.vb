@@ -49,10 +49,8 @@ Public Class ExtractDeletePages
 
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
         Dim ValidPageRange As Boolean = True
-        Dim PDFfile As String
         Dim StartPage As Integer
         Dim EndPage As Integer
-        PDFfile = activefile
         ' The range must satisfy 1 <= start <= end <= NumPages; with 10 pages, 3 to 12 is
         ' rejected, and empty or non-numeric text fails TryParse.
         If Integer.TryParse(txtExtractStart.Text, StartPage) AndAlso Integer.TryParse(txtExtractEnd.Text, EndPage) AndAlso StartPage > 0 And EndPage > 0 And EndPage >= StartPage And EndPage <= NumPages Then

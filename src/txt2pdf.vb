@@ -20,8 +20,7 @@ Public Class txt2pdf
             Dim pd As New PrintDocument
             AddHandler pd.PrintPage, AddressOf PrintDocument1_PrintPage
 
-            Dim pc As Printing.PrintController = New Printing.StandardPrintController
-            pd.PrintController = pc
+            pd.PrintController = New Printing.StandardPrintController
 
             Dim paperWidth As Int32 = 850
             Dim paperHeight As Int32 = 1100

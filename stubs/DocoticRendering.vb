@@ -174,7 +174,6 @@ Namespace BitMiracle.Docotic.Pdf
             Dim bytes As Byte()
             Using bitmap As New SKBitmap(New SKImageInfo(image.Width, image.Height, If(gray, SKColorType.Gray8, SKColorType.Rgba8888), SKAlphaType.Opaque))
                 Dim row = New Byte(bitmap.RowBytes - 1) {}
-                Dim channels = If(gray, 1, 3)
                 For y As Integer = 0 To image.Height - 1
                     For x As Integer = 0 To image.Width - 1
                         If gray Then
