@@ -462,7 +462,7 @@ Partial Public Class DesktopModule
                                     If Not PdfPrintHelper.ShowPrintPreview() Then
                                         e = ERROR_ACCESS_DENIED
                                     End If
-                                Loop While SaveChanges(originalfile, activefile) = 3
+                                Loop While SaveChanges(originalfile, activefile) = DialogResult.Abort
                             Else
                                 e = ERROR_INVALID_PARAMETER
                                 DisplayError(COMMAND_LINE_ERROR & String.Join(" ", args), False)
@@ -1309,7 +1309,7 @@ Partial Public Class DesktopModule
                                             DisplayError("File not found", False)
                                         Case ERROR_BAD_FORMAT
                                             DisplayError("Invalid Certificate or Wrong Password", False)
-                                        Case 0
+                                        Case ERROR_SUCCESS
                                             'nop
                                         Case Else
                                             DisplayError("Could Not Sign PDF", False)
@@ -1346,7 +1346,7 @@ Partial Public Class DesktopModule
                                             DisplayError("File not found", False)
                                         Case ERROR_BAD_FORMAT
                                             DisplayError("Invalid Certificate or Wrong Password", False)
-                                        Case 0
+                                        Case ERROR_SUCCESS
                                             'nop
                                         Case Else
                                             DisplayError("Could Not Sign PDF", False)
@@ -1450,7 +1450,7 @@ Partial Public Class DesktopModule
                                                     If Not PdfPrintHelper.ShowPrintPreview() Then
                                                         e = ERROR_ACCESS_DENIED
                                                     End If
-                                                Loop While SaveChanges(originalfile, activefile) = 3
+                                                Loop While SaveChanges(originalfile, activefile) = DialogResult.Abort
                                             Else
                                                 DisplayError("File does not exist: " & args(0), False)
                                                 DisplayUsage()
@@ -1507,7 +1507,7 @@ Partial Public Class DesktopModule
                                 If Not PdfPrintHelper.ShowPrintPreview() Then
                                     e = ERROR_ACCESS_DENIED
                                 End If
-                            Loop While SaveChanges(originalfile, activefile) = 3
+                            Loop While SaveChanges(originalfile, activefile) = DialogResult.Abort
                         End If
                     Else
                         HideWindowIfNotCMD()
@@ -1517,7 +1517,7 @@ Partial Public Class DesktopModule
                             If Not PdfPrintHelper.ShowPrintPreview() Then
                                 e = ERROR_ACCESS_DENIED
                             End If
-                        Loop While SaveChanges(originalfile, activefile) = 3
+                        Loop While SaveChanges(originalfile, activefile) = DialogResult.Abort
                     End If
                 End If
             Catch ex As Exception

@@ -520,7 +520,7 @@ Partial Public Class DesktopModule
             Dim parentName As String = parent.ProcessName.ToUpper()
             Dim currentName As String = System.IO.Path.GetFileNameWithoutExtension(Reflection.Assembly.GetEntryAssembly().Location.ToUpper)
             ' ShowWindow with 0 is SW_HIDE.
-            If Not parentName.Contains("CMD") AndAlso Not parentName.Contains(currentName) Then ShowWindow(GetConsoleWindow(), 0)
+            If Not parentName.Contains("CMD") AndAlso Not parentName.Contains(currentName) Then ShowWindow(GetConsoleWindow(), SW_HIDE)
             SetForegroundWindow(CInt(Process.GetCurrentProcess().MainWindowHandle))
         Catch ex As Exception
             WriteExceptionToEventLog("HideWindowIfNotCmd", ex)

@@ -217,7 +217,7 @@ Partial Public Class DesktopModule
 
         ' This stays the result when permissions refuse signing or the saved file is missing or
         ' empty.
-        DocoticSignPDF = 5 ' security error
+        DocoticSignPDF = ERROR_ACCESS_DENIED ' security error
 
         Try
             Dim is_sourceOverwrite As Boolean = False
@@ -300,7 +300,7 @@ Partial Public Class DesktopModule
             End If
         Catch ex As FileNotFoundException
             DisplayException(ex)
-            Return 2
+            Return ERROR_FILE_NOT_FOUND
         Catch ex As DigitalSignatureException
             DisplayException(ex)
             Return ERROR_BAD_FORMAT

@@ -43,7 +43,7 @@ Public Class PDF2Image
 
                 ' Resolution must be 1 to 1800 in each axis. Because destfilename was already
                 ' deleted, rejecting it here makes the function return False.
-                If xresolution <= 0 OrElse yresolution <= 0 OrElse xresolution > 1800 OrElse yresolution > 1800 Then
+                If xresolution <= 0 OrElse yresolution <= 0 OrElse xresolution > MAX_RESOLUTION OrElse yresolution > MAX_RESOLUTION Then
                     DisplayError(String.Format("invalid resolution for pdf {0}",
                         pdffile
                         ), False)

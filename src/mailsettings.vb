@@ -35,13 +35,13 @@ Public Class mailsettings
     'ESCAPE KEY
     '=============================================
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
-        ' 274 and 61536 are the Windows system-command message and its close command, sent when
+        ' WM_SYSCOMMAND and SC_CLOSE are the Windows system-command message and its close command, sent when
         ' the title-bar close box, Alt+F4 or Esc ends the dialog. Turning off validation on the
         ' From box lets the form close even while that box holds an invalid address. Only the From
         ' box is changed here.
-        If m.Msg = 274 Then
+        If m.Msg = WM_SYSCOMMAND Then
             'A dialog is closing. What is the identity of the closing button?
-            If m.WParam.ToInt32 = 61536 Then
+            If m.WParam.ToInt32 = SC_CLOSE Then
                 txtSMTPFrom.CausesValidation = False
                 ' bug in Net framework where errorprovider blocks escape key
                 ' we validate everytime anyway so no worries about trashing form
