@@ -34,7 +34,7 @@ Namespace Win2PDFDesktop
                         Next
                         myPdf.CompressStreams()
                         Dim saveoptions As New PdfSaveOptions With {
-                            .ProducePdfA = myPdf.GetPdfaConformance() <> PdfPdfaConformance.None,
+                            .ProducePdfA = myPdf.GetPdfaConformance() <> PdfaConformance.None,
                             .UpdateCreator = False,
                             .UpdateProducer = False
                         }

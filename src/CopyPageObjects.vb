@@ -393,7 +393,7 @@ Public NotInheritable Class CopyPageObjects
 
                         target.AppendRectangle(rs.Bounds)
                         Exit Select
-                    Case PdfPathSegmentType.Close
+                    Case PdfPathSegmentType.CloseSubpath
                         target.ClosePath()
                         Exit Select
                 End Select

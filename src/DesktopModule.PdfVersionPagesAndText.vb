@@ -27,11 +27,11 @@ Partial Public Class DesktopModule
     ''' shared password grants.
     ''' </summary>
     Private Shared Function DocoticGetDocumentPermissionFlags(ByVal fileName As String) As PdfPermissionFlags
-        Dim flags As PdfPermissionFlags = PdfPermissionFlags.All
+        Dim flags As PdfPermissionFlags = PdfPermissionFlags.Everything
 
         Dim info = PdfDocument.GetEncryptionInfo(fileName)
         If info.Algorithm = PdfEncryptionAlgorithm.None Then
-            flags = PdfPermissionFlags.All
+            flags = PdfPermissionFlags.Everything
         Else
             ' Encrypted files are opened with the shared password, so _password must be set before
             ' this call.
@@ -51,23 +51,23 @@ Partial Public Class DesktopModule
 
         Select Case Version
             Case "1"
-                Return PdfVersion.Version10
+                Return PdfVersion.Pdf10
             Case "1.0"
-                Return PdfVersion.Version10
+                Return PdfVersion.Pdf10
             Case "1.1"
-                Return PdfVersion.Version11
+                Return PdfVersion.Pdf11
             Case "1.2"
-                Return PdfVersion.Version12
+                Return PdfVersion.Pdf12
             Case "1.3"
-                Return PdfVersion.Version13
+                Return PdfVersion.Pdf13
             Case "1.4"
-                Return PdfVersion.Version14
+                Return PdfVersion.Pdf14
             Case "1.5"
-                Return PdfVersion.Version15
+                Return PdfVersion.Pdf15
             Case "1.6"
-                Return PdfVersion.Version16
+                Return PdfVersion.Pdf16
             Case "1.7"
-                Return PdfVersion.Version17
+                Return PdfVersion.Pdf17
         End Select
         ' Only "1" and "1.0" through "1.7" are accepted. Anything else throws ArgumentException,
         ' which SetPDFVersion reports as an invalid version.
@@ -76,7 +76,7 @@ Partial Public Class DesktopModule
     End Function
 
     Private Shared Function GetPDFVersion(ByVal pdffile As String) As PdfVersion
-        Dim exsistingPDFVersion As PdfVersion = PdfVersion.Version10
+        Dim exsistingPDFVersion As PdfVersion = PdfVersion.Pdf10
         Using doc As PdfDocument = New PdfDocument(pdffile, New PdfStandardDecryptionHandler(_password))
             exsistingPDFVersion = doc.Version
         End Using
@@ -85,21 +85,21 @@ Partial Public Class DesktopModule
 
     Private Shared Function PDFVersionToDouble(ByVal pdfver As PdfVersion) As Double
         Select Case pdfver
-            Case PdfVersion.Version10
+            Case PdfVersion.Pdf10
                 Return 1.0
-            Case PdfVersion.Version11
+            Case PdfVersion.Pdf11
                 Return 1.1
-            Case PdfVersion.Version12
+            Case PdfVersion.Pdf12
                 Return 1.2
-            Case PdfVersion.Version13
+            Case PdfVersion.Pdf13
                 Return 1.3
-            Case PdfVersion.Version14
+            Case PdfVersion.Pdf14
                 Return 1.4
-            Case PdfVersion.Version15
+            Case PdfVersion.Pdf15
                 Return 1.5
-            Case PdfVersion.Version16
+            Case PdfVersion.Pdf16
                 Return 1.6
-            Case PdfVersion.Version17
+            Case PdfVersion.Pdf17
                 Return 1.7
         End Select
         ' Any version not listed throws, so a file with such a version also ends up in the
@@ -207,7 +207,7 @@ Partial Public Class DesktopModule
                     doc.Info.Producer = GetPDFProducerString()
                     doc.Info.Creator = DesktopModule.WIN2PDF_DESKTOP_VERSION
                     Dim saveOptions As PdfSaveOptions = New PdfSaveOptions() With {
-                        .ProducePdfA = (doc.GetPdfaConformance <> PdfPdfaConformance.None),
+                        .ProducePdfA = (doc.GetPdfaConformance <> PdfaConformance.None),
                         .UpdateCreator = False, .UpdateProducer = False}
                     doc.SyncMetadata(False)
                     doc.Save(destfilename, saveOptions)
@@ -239,7 +239,7 @@ Partial Public Class DesktopModule
         If pagesFrom = 1 AndAlso PagesTo >= pdf.PageCount Then
             Using copy As PdfDocument = pdf.CopyPages(0, pdf.PageCount)
                 Dim so As PdfSaveOptions = New PdfSaveOptions() With {
-                    .ProducePdfA = (pdf.GetPdfaConformance <> PdfPdfaConformance.None),
+                    .ProducePdfA = (pdf.GetPdfaConformance <> PdfaConformance.None),
                     .UpdateCreator = False, .UpdateProducer = False}
                 copy.Info.Producer = GetPDFProducerString()
                 copy.Info.Creator = DesktopModule.WIN2PDF_DESKTOP_VERSION
@@ -253,7 +253,7 @@ Partial Public Class DesktopModule
             Using copy As PdfDocument = pdf.CopyPages(pagesFrom - 1, PagesTo - pagesFrom + 1)
                 pdf.RemoveUnusedResources()
                 Dim so As PdfSaveOptions = New PdfSaveOptions() With {
-                    .ProducePdfA = (pdf.GetPdfaConformance <> PdfPdfaConformance.None),
+                    .ProducePdfA = (pdf.GetPdfaConformance <> PdfaConformance.None),
                     .UpdateCreator = False, .UpdateProducer = False}
                 copy.Info.Producer = GetPDFProducerString()
                 copy.Info.Creator = DesktopModule.WIN2PDF_DESKTOP_VERSION
@@ -320,13 +320,13 @@ Partial Public Class DesktopModule
                         encryptionHandler.Algorithm = PdfEncryptionAlgorithm.None
                         saveoptions.EncryptionHandler = Nothing
                     ElseIf encryptiontype = "40" Then
-                        encryptionHandler.Algorithm = PdfEncryptionAlgorithm.Rc4_40
+                        encryptionHandler.Algorithm = PdfEncryptionAlgorithm.Standard40Bit
                     ElseIf encryptiontype = "128" Then
-                        encryptionHandler.Algorithm = PdfEncryptionAlgorithm.Rc4_128
+                        encryptionHandler.Algorithm = PdfEncryptionAlgorithm.Standard128Bit
                     ElseIf encryptiontype = "128aes" Then
-                        encryptionHandler.Algorithm = PdfEncryptionAlgorithm.Aes_128
+                        encryptionHandler.Algorithm = PdfEncryptionAlgorithm.Aes128Bit
                     Else
-                        encryptionHandler.Algorithm = PdfEncryptionAlgorithm.Aes_256
+                        encryptionHandler.Algorithm = PdfEncryptionAlgorithm.Aes256Bit
                     End If
                 Else
                     Throw New Exception("owner password required to change permissions")

@@ -202,7 +202,7 @@ Public Class PDF2Image
                 Using pdf As New PdfDocument(sourcepdf, New PdfStandardDecryptionHandler(DesktopModule._password))
                     ' A source that already claims PDF/A conformance forces PDF/A output, whatever
                     ' the caller passed.
-                    If pdf.GetPdfaConformance() <> 0 Then
+                    If pdf.GetPdfaConformance() <> PdfaConformance.None Then
                         bPDFA = True
                     End If
                     ' The TIFF has already been rendered at this point. It is still deleted below

@@ -42,8 +42,8 @@ Namespace Win2PDFDesktop
                     End If
                     For i As Integer = 0 To images.Count - 1
                         Dim frame = images(i)
-                        Dim x = If(a > 0 AndAlso b > 0, dpiX, frame.HorizontalResolution)
-                        Dim y = If(a > 0 AndAlso b > 0, dpiY, frame.VerticalResolution)
+                        Dim x = If(a > 0 AndAlso b > 0, dpiX, frame.DpiX)
+                        Dim y = If(a > 0 AndAlso b > 0, dpiY, frame.DpiY)
                         Dim width = frame.Width / If(x > 0, x, 96) * 72
                         Dim height = frame.Height / If(y > 0, y, 96) * 72
                         Dim page = If(i = 0, doc.Pages(0), doc.AddPage())

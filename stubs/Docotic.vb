@@ -32,23 +32,22 @@ End Namespace
 Namespace BitMiracle.Docotic.Pdf
 
     Public Enum PdfVersion
-        Version10 = 10
-        Version11 = 11
-        Version12 = 12
-        Version13 = 13
-        Version14 = 14
-        Version15 = 15
-        Version16 = 16
-        Version17 = 17
+        Pdf10 = 10
+        Pdf11 = 11
+        Pdf12 = 12
+        Pdf13 = 13
+        Pdf14 = 14
+        Pdf15 = 15
+        Pdf16 = 16
+        Pdf17 = 17
     End Enum
 
     Public Enum PdfEncryptionAlgorithm
         None
-        Rc4_40
-        Rc4_128
-        Aes_128
-        Aes_256
-        Aes256Bit = Aes_256
+        Standard40Bit
+        Standard128Bit
+        Aes128Bit
+        Aes256Bit
     End Enum
 
     Public Enum PdfRotation
@@ -64,7 +63,7 @@ Namespace BitMiracle.Docotic.Pdf
     End Enum
 
     ''' <summary>The PDF/A level a document claims in its XMP metadata.</summary>
-    Public Enum PdfPdfaConformance
+    Public Enum PdfaConformance
         None
         PdfA1a
         PdfA1b
@@ -76,15 +75,10 @@ Namespace BitMiracle.Docotic.Pdf
         PdfA3u
     End Enum
 
-    ''' <summary>Compared with PdfPdfaConformance by value (DesktopModule.3.vb uses this name).</summary>
-    Public Enum PdfaConformance
-        None
-    End Enum
-
     ''' <summary>The permission bits of a PDF /P entry.</summary>
     <Flags>
     Public Enum PdfPermissionFlags
-        All = &HF3C
+        Everything = &HF3C
     End Enum
 
     Public Class IncorrectPasswordException
@@ -187,7 +181,7 @@ Namespace BitMiracle.Docotic.Pdf
         Private ReadOnly _source As Byte()
         Private ReadOnly _password As String = ""
         Private ReadOnly _version As Integer
-        Private ReadOnly _permissions As New PdfPermissions(PdfPermissionFlags.All, True)
+        Private ReadOnly _permissions As New PdfPermissions(PdfPermissionFlags.Everything, True)
         Private _modifiedDate As Date?
         Private _modifiedDateRead As Boolean
         Private _pig As Pig.PdfDocument
@@ -308,7 +302,7 @@ Namespace BitMiracle.Docotic.Pdf
 
         ''' <summary>What an /Encrypt dictionary's /P entry grants.</summary>
         Private Shared Function UserPermissions(encrypt As String) As PdfPermissions
-            Dim flags = CInt(DictionaryNumber(encrypt, "P", -1) And PdfPermissionFlags.All)
+            Dim flags = CInt(DictionaryNumber(encrypt, "P", -1) And PdfPermissionFlags.Everything)
             ' Revision 2 has no assembly bit: modifying covers it.
             If DictionaryNumber(encrypt, "R", 2) = 2 AndAlso (flags And 8) <> 0 Then flags = flags Or 1024
             Return New PdfPermissions(flags, False)
@@ -330,13 +324,13 @@ Namespace BitMiracle.Docotic.Pdf
             Dim algorithm As PdfEncryptionAlgorithm
             Select Case DictionaryNumber(dictionary, "V", 0)
                 Case 2
-                    algorithm = If(DictionaryNumber(dictionary, "Length", 40) > 40, PdfEncryptionAlgorithm.Rc4_128, PdfEncryptionAlgorithm.Rc4_40)
+                    algorithm = If(DictionaryNumber(dictionary, "Length", 40) > 40, PdfEncryptionAlgorithm.Standard128Bit, PdfEncryptionAlgorithm.Standard40Bit)
                 Case 4
-                    algorithm = If(dictionary.Contains("/AESV2"), PdfEncryptionAlgorithm.Aes_128, PdfEncryptionAlgorithm.Rc4_128)
+                    algorithm = If(dictionary.Contains("/AESV2"), PdfEncryptionAlgorithm.Aes128Bit, PdfEncryptionAlgorithm.Standard128Bit)
                 Case 5
-                    algorithm = PdfEncryptionAlgorithm.Aes_256
+                    algorithm = PdfEncryptionAlgorithm.Aes256Bit
                 Case Else
-                    algorithm = PdfEncryptionAlgorithm.Rc4_40
+                    algorithm = PdfEncryptionAlgorithm.Standard40Bit
             End Select
             If Regex.IsMatch(dictionary, "/Filter\s*/Standard\b") Then Return New PdfStandardEncryptionInfo(algorithm, UserPermissions(dictionary))
             Return New PdfEncryptionInfo(algorithm)
@@ -451,16 +445,16 @@ Namespace BitMiracle.Docotic.Pdf
         Public ReadOnly Property OutlineRoot As New PdfOutlineItem(Me, Nothing)
 
         ''' <summary>Reads the pdfaid entries of the XMP metadata.</summary>
-        Public Function GetPdfaConformance() As PdfPdfaConformance
+        Public Function GetPdfaConformance() As PdfaConformance
             Dim metadata = _doc.Internals.Catalog.Elements.GetDictionary("/Metadata")
-            If metadata Is Nothing OrElse metadata.Stream Is Nothing Then Return PdfPdfaConformance.None
+            If metadata Is Nothing OrElse metadata.Stream Is Nothing Then Return PdfaConformance.None
             Dim xmp = Encoding.UTF8.GetString(metadata.Stream.UnfilteredValue)
             Dim part = Regex.Match(xmp, "pdfaid:part\s*(?:=\s*[""']|>)\s*(\d)")
             Dim level = Regex.Match(xmp, "pdfaid:conformance\s*(?:=\s*[""']|>)\s*([ABUabu])")
-            If Not part.Success Then Return PdfPdfaConformance.None
+            If Not part.Success Then Return PdfaConformance.None
             Dim name = "PdfA" & part.Groups(1).Value & If(level.Success, level.Groups(1).Value.ToLowerInvariant(), "b")
-            Dim result As PdfPdfaConformance
-            Return If([Enum].TryParse(name, result), result, PdfPdfaConformance.PdfA1b)
+            Dim result As PdfaConformance
+            Return If([Enum].TryParse(name, result), result, PdfaConformance.PdfA1b)
         End Function
 
         ''' <summary>Nothing to do: PDFsharp writes XMP metadata from Info when it saves.</summary>
@@ -1426,7 +1420,7 @@ Namespace BitMiracle.Docotic.Pdf
         Line
         Bezier
         Rectangle
-        Close
+        CloseSubpath
     End Enum
 
     Public MustInherit Class PdfPathSegment
@@ -1484,7 +1478,7 @@ Namespace BitMiracle.Docotic.Pdf
     Friend NotInheritable Class PdfCloseSegment
         Inherits PdfPathSegment
         Friend Sub New()
-            MyBase.New(PdfPathSegmentType.Close)
+            MyBase.New(PdfPathSegmentType.CloseSubpath)
         End Sub
     End Class
 
@@ -1513,8 +1507,8 @@ Namespace BitMiracle.Docotic.Pdf
             _ownerPassword = If(ownerPassword, "")
             _userPassword = If(userPassword, "")
         End Sub
-        Public Property Algorithm As PdfEncryptionAlgorithm = PdfEncryptionAlgorithm.Aes_256
-        Public ReadOnly Property UserPermissions As New PdfPermissions(PdfPermissionFlags.All, False)
+        Public Property Algorithm As PdfEncryptionAlgorithm = PdfEncryptionAlgorithm.Aes256Bit
+        Public ReadOnly Property UserPermissions As New PdfPermissions(PdfPermissionFlags.Everything, False)
 
         ''' <summary>Has doc encrypted when it is saved.</summary>
         Friend Sub Apply(doc As PS.PdfDocument)
@@ -1522,11 +1516,11 @@ Namespace BitMiracle.Docotic.Pdf
             security.OwnerPassword = _ownerPassword
             security.UserPassword = _userPassword
             Select Case Algorithm
-                Case PdfEncryptionAlgorithm.Rc4_40
+                Case PdfEncryptionAlgorithm.Standard40Bit
                     security.SetEncryptionToV1()
-                Case PdfEncryptionAlgorithm.Rc4_128
+                Case PdfEncryptionAlgorithm.Standard128Bit
                     security.SetEncryptionToV2With128Bits()
-                Case PdfEncryptionAlgorithm.Aes_128
+                Case PdfEncryptionAlgorithm.Aes128Bit
                     security.SetEncryptionToV4UsingAES(True)
                 Case Else
                     security.SetEncryptionToV5(True)

@@ -75,8 +75,8 @@ Namespace BitMiracle.Docotic.Pdf
             Me.Image = image
             Me.Width = width
             Me.Height = height
-            Me.HorizontalResolution = horizontalResolution
-            Me.VerticalResolution = verticalResolution
+            Me.DpiX = horizontalResolution
+            Me.DpiY = verticalResolution
         End Sub
 
         Friend ReadOnly Property Image As XImage
@@ -84,8 +84,8 @@ Namespace BitMiracle.Docotic.Pdf
         Public ReadOnly Property Width As Integer
         Public ReadOnly Property Height As Integer
         ''' <summary>In dots per inch.</summary>
-        Public ReadOnly Property HorizontalResolution As Double
-        Public ReadOnly Property VerticalResolution As Double
+        Public ReadOnly Property DpiX As Double
+        Public ReadOnly Property DpiY As Double
     End Class
 
     Partial Public NotInheritable Class PdfCanvas

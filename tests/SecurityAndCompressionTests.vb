@@ -74,7 +74,7 @@ Public Class SecurityAndCompressionTests
             End Using
             Assert.Throws(Of IncorrectPasswordException)(Sub() Call New PdfDocument(locked, New PdfStandardDecryptionHandler("wrong")).Dispose())
         Next
-        Assert.Equal({PdfEncryptionAlgorithm.Rc4_40, PdfEncryptionAlgorithm.Rc4_128, PdfEncryptionAlgorithm.Aes_128, PdfEncryptionAlgorithm.Aes_256},
+        Assert.Equal({PdfEncryptionAlgorithm.Standard40Bit, PdfEncryptionAlgorithm.Standard128Bit, PdfEncryptionAlgorithm.Aes128Bit, PdfEncryptionAlgorithm.Aes256Bit},
                      {"40", "128", "128aes", "256aes"}.Select(Function(x) PdfDocument.GetEncryptionInfo(Out(x & ".pdf")).Algorithm).ToArray())
     End Sub
 
