@@ -29,7 +29,7 @@ Namespace Win2PDFDesktop
                     If Not myPdf.GrantedPermissions.ModifyContents Then
                         DisplayError($"document permissions do not allow compression", False)
                     Else
-                        For Each image As PdfImageStream In myPdf.GetImages()
+                        For Each image As PdfImage In myPdf.GetImages()
                             image.RecompressWithJpeg(quality)
                         Next
                         myPdf.CompressStreams()

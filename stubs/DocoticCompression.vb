@@ -13,10 +13,10 @@ Namespace BitMiracle.Docotic.Pdf
         ''' The image XObjects of the document, whether pages use them or not; inline images are not
         ''' included. The list belongs to the document as it is now and goes stale when it is saved.
         ''' </summary>
-        Public Function GetImages() As IEnumerable(Of PdfImageStream)
+        Public Function GetImages() As IEnumerable(Of PdfImage)
             Return _doc.Internals.GetAllObjects().OfType(Of PS.PdfDictionary)().
                 Where(Function(d) d.Stream IsNot Nothing AndAlso d.Elements.GetName("/Subtype") = "/Image").
-                Select(Function(d) New PdfImageStream(Me, d)).ToList()
+                Select(Function(d) New PdfImage(Me, d)).ToList()
         End Function
 
         ''' <summary>
@@ -40,27 +40,17 @@ Namespace BitMiracle.Docotic.Pdf
         End Sub
     End Class
 
-    ''' <summary>An image XObject of a document: its dictionary and stream.</summary>
-    Public NotInheritable Class PdfImageStream
+    ''' <summary>An image XObject of a document, as GetImages gives it: its dictionary and stream.</summary>
+    Partial Public NotInheritable Class PdfImage
         Private ReadOnly _owner As PdfDocument
         Private ReadOnly _dict As PS.PdfDictionary
 
         Friend Sub New(owner As PdfDocument, dictionary As PS.PdfDictionary)
             _owner = owner
             _dict = dictionary
+            Width = _dict.Elements.GetInteger("/Width")
+            Height = _dict.Elements.GetInteger("/Height")
         End Sub
-
-        Public ReadOnly Property Width As Integer
-            Get
-                Return _dict.Elements.GetInteger("/Width")
-            End Get
-        End Property
-
-        Public ReadOnly Property Height As Integer
-            Get
-                Return _dict.Elements.GetInteger("/Height")
-            End Get
-        End Property
 
         ''' <summary>
         ''' Stores the image as JPEG at quality (1 to 100). Done for JPEG images, and for 8-bit RGB or

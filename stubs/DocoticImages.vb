@@ -68,7 +68,7 @@ Namespace BitMiracle.Docotic.Pdf
     End Class
 
     ''' <summary>An image to draw; its resolution is the file's, 0 (or 96 for some formats) when the file gives none.</summary>
-    Public NotInheritable Class PdfImage
+    Partial Public NotInheritable Class PdfImage
         Friend Sub New(image As XImage, width As Integer, height As Integer, horizontalResolution As Double, verticalResolution As Double)
             ' PDF/A-1 forbids /Interpolate true, PDFsharp's default.
             image.Interpolate = False
