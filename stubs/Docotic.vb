@@ -1,7 +1,7 @@
 ' Stand-in for the outside PDF library (BitMiracle.Docotic.Pdf): the members the program calls.
 ' Opening, page editing, document information, bookmarks, saving, encryption, watermarks and
 ' signatures hand on to PDFsharp (signatures made with BouncyCastle); text extraction and page
-' objects hand on to PdfPig. The parts still to come are in Docotic.Pending.vb.
+' objects hand on to PdfPig. Members that are only declared are in DocoticDeclaredOnly.vb.
 Imports System.Collections.ObjectModel
 Imports System.IO
 Imports System.Text

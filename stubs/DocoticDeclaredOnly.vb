@@ -1,25 +1,17 @@
-' Stand-in for the outside PDF library (BitMiracle.Docotic.Pdf), continued: the members whose work
-' comes with later issues. They are declared so the program compiles; option classes hold their
-' values, and the calls that would do the work throw NotImplementedException naming the issue.
+' Stand-in for the outside PDF library (BitMiracle.Docotic.Pdf), continued: what is only declared.
+' The calls here are reached by nothing the program runs and throw NotImplementedException; the
+' XMP string and the paper sizes are plain declarations.
 
 Namespace BitMiracle.Docotic.Pdf
-
-    Friend Module PendingIssue
-        Public Const Text As String = "Text, search, content fields and bookmarks"
-    End Module
 
 #Region "Canvas"
 
     Partial Public NotInheritable Class PdfCanvas
-        Private Shared Function Pending() As Exception
-            Return New NotImplementedException(PendingIssue.Text)
-        End Function
-
         Public Sub DrawString(charCodes As Integer())
-            Throw Pending()
+            Throw New NotImplementedException()
         End Sub
         Public Sub DrawImage(image As PdfImage, x As Double, y As Double, angle As Double)
-            Throw Pending()
+            Throw New NotImplementedException()
         End Sub
     End Class
 
@@ -27,7 +19,7 @@ Namespace BitMiracle.Docotic.Pdf
 
 #Region "Page objects"
 
-    ' PdfPage.GetObjects gives no images yet.
+    ' PdfPage.GetObjects gives no images.
     Public NotInheritable Class PdfPaintedImage
         Inherits PdfPageObject
         Friend Sub New()
@@ -41,7 +33,7 @@ Namespace BitMiracle.Docotic.Pdf
 
     Partial Public NotInheritable Class PdfTextData
         Public Function GetCharCodes() As Integer()
-            Throw New NotImplementedException(PendingIssue.Text)
+            Throw New NotImplementedException()
         End Function
     End Class
 
