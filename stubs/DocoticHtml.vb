@@ -11,7 +11,7 @@ Namespace BitMiracle.Docotic.Pdf.HtmlToPdf
     End Class
 
     ''' <summary>Paper, margins (points, 1/72 inch) and header/footer templates of the output.</summary>
-    Public NotInheritable Class HtmlPageOptions
+    Public NotInheritable Class PdfPageOptions
         Friend Sub New()
         End Sub
 
@@ -53,7 +53,7 @@ Namespace BitMiracle.Docotic.Pdf.HtmlToPdf
     End Class
 
     Public NotInheritable Class HtmlConversionOptions
-        Public ReadOnly Property Page As New HtmlPageOptions()
+        Public ReadOnly Property Page As New PdfPageOptions()
         ''' <summary>Milliseconds allowed for loading the page; zero or less keeps the default (30 s).</summary>
         Public Property Timeout As Integer
     End Class
@@ -104,7 +104,7 @@ Namespace BitMiracle.Docotic.Pdf.HtmlToPdf
                     Throw New HtmlConverterException($"Failed to load {url.AbsoluteUri}: HTTP {CInt(response.Status)} {response.StatusText}")
                 End If
 
-                Dim wh = HtmlPageOptions.Inches(pageOpts.Size)
+                Dim wh = PdfPageOptions.Inches(pageOpts.Size)
                 Dim pdf = New PdfOptions() With {
                     .Format = New PaperFormat(wh(0), wh(1)),
                     .Landscape = pageOpts.Landscape,
