@@ -439,9 +439,9 @@ Public Class MailHelper
                 ' Add the To recipients of the message.
                 objMail.To = txtAddress.Text
 
-                ' Convert.ToInt32("0") + 1 evaluates to 1, the position argument. Only subject, To
-                ' and the attachment are copied into the item.
-                objMail.Attachments.Add(smtpAttachment, NetOffice.OutlookApi.Enums.OlAttachmentType.olByValue, Convert.ToInt32("0") + 1, attachmentStripped)
+                ' 1 is the position argument. Only subject, To and the attachment are copied into
+                ' the item.
+                objMail.Attachments.Add(smtpAttachment, NetOffice.OutlookApi.Enums.OlAttachmentType.olByValue, 1, attachmentStripped)
 
                 ' The message is displayed.
                 objMail.Display(True)

@@ -180,7 +180,6 @@ Public Class txt2pdf
         Dim intReturn As Integer = 0
         Dim pageLine As Integer = 0
         Dim printFont As New Font(FontFamily.GenericMonospace, default_font_size, GraphicsUnit.Point)
-        Dim formFeed As String = vbFormFeed
 
         Dim sf As New StringFormat(StringFormat.GenericTypographic)
         Dim sz As SizeF = e.Graphics.MeasureString("a", printFont, e.MarginBounds.Size, sf)
@@ -192,7 +191,7 @@ Public Class txt2pdf
         sf.SetTabStops(0, tabStops)
 
         e.Graphics.MeasureString(stringToPrint, printFont, e.MarginBounds.Size, sf, intReturn, pageLine)
-        Dim idx As Integer = stringToPrint.IndexOf(formFeed, 0, intReturn)
+        Dim idx As Integer = stringToPrint.IndexOf(vbFormFeed, 0, intReturn)
         If idx >= 0 Then
             Dim page As String = stringToPrint.Remove(idx)
             e.Graphics.DrawString(page, printFont, Brushes.Black, e.MarginBounds, sf)
